@@ -1,0 +1,52 @@
+using System;
+using System.Linq;
+using System.Text;
+
+namespace SATDownloaderCore.Classes.Requests
+{
+    public class RequestByCancelled : RequestInfo
+    {
+        public override Enumerators.eDownloadRequestType DownloadRequestType => Enumerators.eDownloadRequestType.DOWNLOAD_BY_CANCELLED;
+
+        public override string PhpScriptName => "download_by_cancelled.php";
+
+        public DateTime StartDate { get; set; }
+
+        public DateTime EndDate { get; set; }
+
+        public Enumerators.eCfdiOrigin CfdiOrigin { get; set; }
+
+        public bool DownloadXmls { get; set; }
+
+        public bool DownloadVouchers { get; set; }
+
+        public override string GetParameters()
+        {
+            if (StartDate == DateTime.MinValue)
+            {
+                throw new Exception("No se recibió la fecha inicial.");
+            }
+
+            if (EndDate == DateTime.MinValue)
+            {
+                throw new Exception("No se recibió la fecha final.");
+            }
+
+            if (EndDate <= StartDate)
+            {
+                throw new Exception("La fecha final no puede ser menor o igual a la fecha inicial.");
+            }
+
+            StringBuilder parameters = new StringBuilder();
+
+
+            parameters.Append(base.GetParameters());
+            parameters.AppendFormat("\"{0}\" ", StartDate.ToString("dd-MM-yyyy HH:mm:ss"));
+            parameters.AppendFormat("\"{0}\" ", EndDate.ToString("dd-MM-yyyy HH:mm:ss"));
+            parameters.AppendFormat("\"{0}\" ", GetParamCfdiOrigin(CfdiOrigin));
+            parameters.AppendFormat("\"{0}\" ", DownloadXmls ? "1" : "0");
+            parameters.AppendFormat("\"{0}\" ", DownloadVouchers ? "1" : "0");
+            return parameters.ToString();
+        }
+    }
+}
