@@ -5,7 +5,8 @@ namespace SATDownloaderCore.Classes
         public enum eLoginType
         {
             FIEL,
-            CIEC
+            CIEC,
+            SatApps
 
         }
 
@@ -22,7 +23,8 @@ namespace SATDownloaderCore.Classes
         {
             ISSUED,
             RECEIVED,
-            ISSUED_RECEIVED
+            ISSUED_RECEIVED,
+            Unknown
         }
     }
 }

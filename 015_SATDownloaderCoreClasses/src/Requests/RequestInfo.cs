@@ -108,7 +108,7 @@ namespace SATDownloaderCore.Classes.Requests
                     return "E";
                 case Enumerators.eCfdiOrigin.RECEIVED:
                     return "R";
-                case Enumerators.eCfdiOrigin.ISSUED_AND_RECEIVED:
+                case Enumerators.eCfdiOrigin.ISSUED_RECEIVED:
                 default:
                     return "ER";
             }
