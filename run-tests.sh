@@ -21,10 +21,12 @@ mkdir -p "$CANCELANET_SMTP_DIR"/{tmp,new,cur}
 /usr/bin/aiosmtpd -n -l "127.0.0.1:$CANCELANET_SMTP_PORT" -c aiosmtpd.handlers.Mailbox "$CANCELANET_SMTP_DIR" & pids+=($!)
 wait_port "$CANCELANET_SMTP_PORT" || exit 1
 
-# SQL Server stand-in (stubs/SqlServer): the tests make their catalogs from the scripts in sql/.
+# SQL Server stand-in (stubs/SqlServer) with fresh eBook, Estuder and Password catalogs from sql/.
 export CANCELANET_SQL_PORT=$(free_port) CANCELANET_SQL_USER=sa CANCELANET_SQL_PASSWORD="Pw-$RANDOM$RANDOM"
 dotnet stubs/SqlServer/bin/Debug/SqlServer.dll --port "$CANCELANET_SQL_PORT" --data "$work/db" \
-  --user "$CANCELANET_SQL_USER" --password "$CANCELANET_SQL_PASSWORD" > "$work/sqlserver.log" 2>&1 & pids+=($!)
+  --user "$CANCELANET_SQL_USER" --password "$CANCELANET_SQL_PASSWORD" \
+  --init eBook=sql/eBook.sql --init Estuder=sql/Estuder.sql --init Password=sql/Password.sql \
+  > "$work/sqlserver.log" 2>&1 & pids+=($!)
 wait_port "$CANCELANET_SQL_PORT" || { cat "$work/sqlserver.log"; exit 1; }
 
 status=0; passed=0; failed=0

@@ -435,7 +435,7 @@ Public Class CLS_Execute
 
 
                 'Obiene los resultados y crea el excel
-                Dim FacturasCanBAL As New BusinessLayer.CLS_FacturasCancelacion_BAL
+                Dim FacturasCanBAL As New DataLayer.CLS_FacturasCancelacion_DAL
                 Dim ComplementosNomina As DataTable = FacturasCanBAL.GetComprobantesSinAcuse
                 If Not ComplementosNomina Is Nothing AndAlso ComplementosNomina.Rows.Count > 0 Then
                     NumberOfFound = ComplementosNomina.Rows.Count
@@ -651,7 +651,7 @@ Public Class CLS_Execute
                 sat.InitialDate = Date.MinValue
                 sat.EndDate = Date.MinValue
                 sat.UUIDS = ListFilesUUID
-                sat.CurrentProcess = If(Convert.ToInt32(ParameterList(0)) = 0, CLS_SATCFDI.Process.SearchIssuedDocuments, CLS_SATCFDI.Process.SearchReceivedDocuments)
+                sat.CurrentProcess = If(Convert.ToInt32(ParameterList(0)) = 0, CLS_SATCFDI.Process.InvoicesIssued, CLS_SATCFDI.Process.InvoicesReceived)
                 sat.DownloadPath = DirectoryDownload
             End If
 
@@ -688,7 +688,7 @@ Public Class CLS_Execute
                 sat.InitialDate = dateInitial
                 sat.EndDate = dateFinal
                 sat.UUIDS = Nothing
-                sat.CurrentProcess = If(Convert.ToInt32(ParameterList(0)) = 0, CLS_SATCFDI.Process.SearchIssuedDocuments, CLS_SATCFDI.Process.SearchReceivedDocuments)
+                sat.CurrentProcess = If(Convert.ToInt32(ParameterList(0)) = 0, CLS_SATCFDI.Process.InvoicesIssued, CLS_SATCFDI.Process.InvoicesReceived)
                 sat.DownloadPath = DirectoryDownload
             End If
 

@@ -18,7 +18,7 @@ Partial Public Class CancelacionCfdiForm
 #Region "EVENTS"
   Private Sub ShowDocumentationForm(ByVal uuid As String)
     Try '**************************************************************************************************************
-      Using managerForm As New DocumentationForm
+      Using managerForm As New xCNP150010
         managerForm.UUID = uuid
         managerForm.ShowDialog()
       End Using

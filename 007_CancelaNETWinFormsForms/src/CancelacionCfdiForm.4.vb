@@ -152,7 +152,7 @@ Partial Public Class CancelacionCfdiForm
             If String.IsNullOrWhiteSpace(GetXmlTask.Result) Then Exit Try
 
             ImageSplash.Hide()
-            Dim frmComprobanteXml As Form = New AcuseXmlForm(New CLS_ComprobanteInfo With {.CFDXML = GetXmlTask.Result}) With {.StartPosition = FormStartPosition.CenterParent}
+            Dim frmComprobanteXml As Form = New xFEC750010(New CLS_ComprobanteInfo With {.CFDXML = GetXmlTask.Result}) With {.StartPosition = FormStartPosition.CenterParent}
             frmComprobanteXml.ShowDialog()
 
         Catch ex As Exception
@@ -261,7 +261,7 @@ Partial Public Class CancelacionCfdiForm
             End If
 
             Dim QuestionMssg As String = $"¿ACEPTAR la cancelación del comprobante [Serie: {FacturasCancelacionInfo.FolioSerie}] [Folio: {FacturasCancelacionInfo.FolioNumber}] [Proveedor: {FacturasCancelacionInfo.RFCEmisor}]?"
-            Dim frmResponderFactura As New ReplyConfirmationForm With {.Email = EmailTo, .QuestionMssg = QuestionMssg}
+            Dim frmResponderFactura As New xCNC120010 With {.Email = EmailTo, .QuestionMssg = QuestionMssg}
             ' Any answer other than Yes leaves without sending the acceptance.
             If frmResponderFactura.ShowDialog <> DialogResult.Yes Then Exit Try
 

@@ -113,7 +113,7 @@ Partial Public Class CancelacionCfdiForm
 
                 Dim strQuestion = $"¿RECHAZAR la cancelación del comprobante [Serie: {oFacturaFinal.FolioSerie}] [Folio: {oFacturaFinal.FolioNumber}] [Proveedor: {oFacturaFinal.RFCEmisor}]?"
 
-                Dim xc = New ReplyConfirmationForm With {
+                Dim xc = New xCNC120010 With {
                     .Email = sEmail,
                     .QuestionMssg = strQuestion
                 }

@@ -122,7 +122,7 @@ Partial Public Class CancelacionCfdiForm
                                                     }, uuid, comprobanteId, eCFDModules.AuditaNet, True)
 
             Me.ImageSplash.Hide()
-            Dim archivo As Form = New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.AcuseXmlForm(New LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo With {.CFDXML = acuse})
+            Dim archivo As Form = New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.xFEC750010(New LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo With {.CFDXML = acuse})
             archivo.StartPosition = FormStartPosition.CenterParent
             archivo.ShowDialog()
         Catch ex As Exception

@@ -74,8 +74,8 @@ Partial Public Class CancelacionFacturasForm
             Me.FormNameBarStaticItem.Caption = Me.Name
 
             'inicializa objetos *****************************************************************
-            LoadingSplash = New EVRERA.Controls.CTRL_LoadingSplash(Me, EVRERA.Controls.CTRL_LoadingSplash.eLoadingType.DefaultTheme, DevExpress.Utils.HorzAlignment.Center)
-            Callback = New EVRERA.BackgroundTask.CLS_BackgroundCallBack
+            LoadingSplash = New PROCNASA.Controls.CTRL_LoadingSplash(Me, PROCNASA.Controls.CTRL_LoadingSplash.eLoadingType.DefaultTheme, DevExpress.Utils.HorzAlignment.Center)
+            Callback = New PROCNASA.BackgroundTask.CLS_BackgroundCallBack
             AddHandler Callback.GralCallBack, AddressOf callback_GralCallBack
             LoadXMLConfig()
             ' One project adds its RFC to the title, several add "[MULTIEMPRESA]", and none leaves
@@ -191,14 +191,14 @@ Partial Public Class CancelacionFacturasForm
         Try
             ' Paired with HIDELOADING in the Finally block, so the loading indicator is always
             ' dismissed.
-            Callback.FireEvent(New EVRERA.BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "SHOWLOADING"})
+            Callback.FireEvent(New PROCNASA.BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "SHOWLOADING"})
             If dtFacturas IsNot Nothing AndAlso dtFacturas.Rows.Count > 0 Then
                 Dim cont As Integer = 0
                 For Each factura As DataRow In dtFacturas.Rows
 
                     ' Percentage of rows handled; for example, the 2nd of 3 rows gives CInt(66.67)
                     ' = 67.
-                    Callback.FireEvent(New EVRERA.BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "PROGRESS", .MssgGral = "Espere un momento", .MssgDet = String.Format("Obteniendo UUID de documentos {0} de {1}", cont + 1, dtFacturas.Rows.Count), .IntValue = CInt(100 * (cont + 1) / Math.Max(1, dtFacturas.Rows.Count))})
+                    Callback.FireEvent(New PROCNASA.BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "PROGRESS", .MssgGral = "Espere un momento", .MssgDet = String.Format("Obteniendo UUID de documentos {0} de {1}", cont + 1, dtFacturas.Rows.Count), .IntValue = CInt(100 * (cont + 1) / Math.Max(1, dtFacturas.Rows.Count))})
 
                     ' Rows are keyed by issuer RFC for client responses and by receiver RFC
                     ' otherwise.
@@ -224,9 +224,9 @@ Partial Public Class CancelacionFacturasForm
             ' Reached only when the loop finishes without an error.
             isLoadEvent = False
         Catch ex As Exception
-            Callback.FireEvent(New EVRERA.BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "ERROR", .StrValue = String.Format("LoadPendientes: {0}", ex.Message)})
+            Callback.FireEvent(New PROCNASA.BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "ERROR", .StrValue = String.Format("LoadPendientes: {0}", ex.Message)})
         Finally
-            Callback.FireEvent(New EVRERA.BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "HIDELOADING"})
+            Callback.FireEvent(New PROCNASA.BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "HIDELOADING"})
         End Try
     End Sub
 

@@ -420,7 +420,7 @@ Partial Public Class CancelacionFacturasForm
 
             ' The window receives the text through CFDXML of a new CLS_ComprobanteInfo. No other
             ' field of it is set.
-            Dim XmlReaderForm As New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.AcuseXmlForm(New CLS_ComprobanteInfo() With {.CFDXML = xmlText})
+            Dim XmlReaderForm As New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.xFEC750010(New CLS_ComprobanteInfo() With {.CFDXML = xmlText})
             XmlReaderForm.StartPosition = FormStartPosition.CenterParent
             XmlReaderForm.ShowDialog()
 
@@ -488,7 +488,7 @@ Partial Public Class CancelacionFacturasForm
 
             If Splash.IsSplashFormVisible Then Splash.CloseWaitForm()
 
-            Dim XmlReaderForm As New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.AcuseXmlForm(New CLS_ComprobanteInfo() With {.CFDXML = xmlText})
+            Dim XmlReaderForm As New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.xFEC750010(New CLS_ComprobanteInfo() With {.CFDXML = xmlText})
             XmlReaderForm.StartPosition = FormStartPosition.CenterParent
             XmlReaderForm.ShowDialog()
 

@@ -128,7 +128,7 @@ Partial Public Class CancelacionFacturasForm
 
                 Dim QuestionMssg As String = $"¿ACEPTAR la cancelación del comprobante [Serie: {FacturasCancelacionInfo1.FolioSerie}] [Folio: {FacturasCancelacionInfo1.FolioNumber}] [Proveedor: {FacturasCancelacionInfo1.RFCEmisor}]?"
 
-                Dim ConfirmForm = New ReplyConfirmationForm() With {.Email = Email, .QuestionMssg = QuestionMssg}
+                Dim ConfirmForm = New xCNC120010() With {.Email = Email, .QuestionMssg = QuestionMssg}
 
                 ' Any result other than Yes sends nothing.
                 If ConfirmForm.ShowDialog = DialogResult.Yes Then
@@ -296,7 +296,7 @@ Partial Public Class CancelacionFacturasForm
 
                 Dim QuestionMssg As String = $"¿RECHAZAR la cancelación del comprobante [Serie: {FacturasCancelacionInfo1.FolioSerie}] [Folio: {FacturasCancelacionInfo1.FolioNumber}] [Proveedor: {FacturasCancelacionInfo1.RFCEmisor}]?"
 
-                Dim ConfirmForm = New ReplyConfirmationForm() With {.Email = Email, .QuestionMssg = QuestionMssg}
+                Dim ConfirmForm = New xCNC120010() With {.Email = Email, .QuestionMssg = QuestionMssg}
 
                 If ConfirmForm.ShowDialog = DialogResult.Yes Then
                     SplashManager.ShowWaitForm()

@@ -434,7 +434,7 @@ Partial Public Class CancelacionFacturasForm
 
     Private Sub ShowDocumentationForm(uuid As String)
         Try
-            Using xf As New DocumentationForm With {
+            Using xf As New xCNP150010 With {
             .UUID = uuid
             }
 

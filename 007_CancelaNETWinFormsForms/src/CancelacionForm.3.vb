@@ -351,7 +351,7 @@ Partial Public Class CancelacionForm
 
             ' The XML is wrapped in a CLS_ComprobanteInfo through CFDXML. The same viewer form
             ' serves both the invoice XML and the acknowledgment.
-            Dim MyForm As New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.AcuseXmlForm(New LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo With {.CFDXML = Xml})
+            Dim MyForm As New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.xFEC750010(New LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo With {.CFDXML = Xml})
             MyForm.StartPosition = FormStartPosition.CenterParent
             MyForm.ShowDialog()
         Catch ex As Exception
@@ -424,7 +424,7 @@ Partial Public Class CancelacionForm
             End If
 
             ' The acknowledgment XML goes in CFDXML so the same viewer can display it.
-            Dim MyForm As New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.AcuseXmlForm(New LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo With {.CFDXML = AcuseXml})
+            Dim MyForm As New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.xFEC750010(New LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo With {.CFDXML = AcuseXml})
             MyForm.StartPosition = FormStartPosition.CenterParent
             MyForm.ShowDialog()
         Catch ex As Exception

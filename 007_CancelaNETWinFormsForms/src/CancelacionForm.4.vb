@@ -132,7 +132,7 @@ Partial Public Class CancelacionForm
             Dim Mssg As String = $"¿ACEPTAR la cancelación del comprobante [Serie: {FacturasCancelacion_Info.FolioSerie}] [Folio: {FacturasCancelacion_Info.FolioNumber}] [Proveedor: {FacturasCancelacion_Info.RFCEmisor}]?"
             ' The dialog can edit the email. Whatever it holds afterwards is the address that gets
             ' notified.
-            Dim QuestionDialog As New ReplyConfirmationForm With {.Email = Email, .QuestionMssg = Mssg}
+            Dim QuestionDialog As New xCNC120010 With {.Email = Email, .QuestionMssg = Mssg}
 
             If QuestionDialog.ShowDialog() = Windows.Forms.DialogResult.Yes Then
 
@@ -300,7 +300,7 @@ Partial Public Class CancelacionForm
             If String.IsNullOrWhiteSpace(Email) Then Email = LoadSupplierEmail(FacturasCancelacion_Info.RFCEmisor)
 
             Dim Mssg As String = $"¿RECHAZAR la cancelación del comprobante [Serie: {FacturasCancelacion_Info.FolioSerie}] [Folio: {FacturasCancelacion_Info.FolioNumber}] [Proveedor: {FacturasCancelacion_Info.RFCEmisor}]?"
-            Dim QuestionDialog As New ReplyConfirmationForm With {.Email = Email, .QuestionMssg = Mssg}
+            Dim QuestionDialog As New xCNC120010 With {.Email = Email, .QuestionMssg = Mssg}
 
             If QuestionDialog.ShowDialog() = Windows.Forms.DialogResult.Yes Then
 

@@ -165,7 +165,7 @@ Partial Public Class CancelacionMonitorForm
                 If splashManager.IsSplashFormVisible Then splashManager.CloseWaitForm()
 
                 ' The viewer gets a new comprobante object with only CFDXML filled in.
-                Dim vistaXml As New eFacturasWinForms.AcuseXmlForm(New Facturak.CLS_ComprobanteInfo With {
+                Dim vistaXml As New eFacturasWinForms.xFEC750010(New Facturak.CLS_ComprobanteInfo With {
                     .CFDXML = cfdiXml
                 })
                 vistaXml.StartPosition = FormStartPosition.CenterParent
@@ -242,7 +242,7 @@ Partial Public Class CancelacionMonitorForm
 
                 If splashManager.IsSplashFormVisible Then splashManager.CloseWaitForm()
 
-                Dim vistaXml As New eFacturasWinForms.AcuseXmlForm(New Facturak.CLS_ComprobanteInfo With {
+                Dim vistaXml As New eFacturasWinForms.xFEC750010(New Facturak.CLS_ComprobanteInfo With {
                     .CFDXML = cfdiXml
                 })
                 vistaXml.StartPosition = FormStartPosition.CenterParent
@@ -382,7 +382,7 @@ Partial Public Class CancelacionMonitorForm
                                                        cancelacionInfo.FolioSerie,
                                                        cancelacionInfo.FolioNumber,
                                                        cancelacionInfo.RFCEmisor)
-                Dim dialogForm = New ReplyConfirmationForm With {
+                Dim dialogForm = New xCNC120010 With {
                     .Email = SupplierEMail,
                     .QuestionMssg = Question
                 }

@@ -140,7 +140,7 @@ Partial Public Class CancelacionMonitorForm
                 End If
 
                 Dim QuestionMssg As String = $"¿RECHAZAR la cancelación del comprobante [Serie: {dataDB.FolioSerie}] [Folio: {dataDB.FolioNumber}] [Proveedor: {dataDB.RFCEmisor}]?"
-                Dim WinMotivo = New ReplyConfirmationForm With {.Email = Email, .QuestionMssg = QuestionMssg}
+                Dim WinMotivo = New xCNC120010 With {.Email = Email, .QuestionMssg = QuestionMssg}
 
                 If WinMotivo.ShowDialog = Windows.Forms.DialogResult.Yes Then
                     ' The wait form is shown only after the dialog returns Yes, so it never covers

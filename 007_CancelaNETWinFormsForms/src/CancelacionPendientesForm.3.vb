@@ -334,7 +334,7 @@ Partial Public Class CancelacionPendientesForm
                                               eCFDModules.eFacturasCancelacion, eCFDModules.eFacturasSolicitudCancelacion), True)
 
             If (SplashMng.IsSplashFormVisible) Then SplashMng.CloseWaitForm()
-            Dim FormPlugIn = New eFacturasWinForms.AcuseXmlForm(New CLS_ComprobanteInfo With {.CFDXML = strXml})
+            Dim FormPlugIn = New eFacturasWinForms.xFEC750010(New CLS_ComprobanteInfo With {.CFDXML = strXml})
             FormPlugIn.StartPosition = FormStartPosition.CenterParent
             FormPlugIn.ShowDialog()
 
@@ -399,7 +399,7 @@ Partial Public Class CancelacionPendientesForm
                                               eCFDModules.eFacturasCancelacion, eCFDModules.eFacturasSolicitudCancelacion), True)
 
             If (SplashMng.IsSplashFormVisible) Then SplashMng.CloseWaitForm()
-            Dim FormPlugIn = New eFacturasWinForms.AcuseXmlForm(New CLS_ComprobanteInfo With {.CFDXML = strXml})
+            Dim FormPlugIn = New eFacturasWinForms.xFEC750010(New CLS_ComprobanteInfo With {.CFDXML = strXml})
 
             FormPlugIn.StartPosition = FormStartPosition.CenterParent
             FormPlugIn.ShowDialog()

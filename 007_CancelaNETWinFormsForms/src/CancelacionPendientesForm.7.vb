@@ -216,7 +216,7 @@ Partial Public Class CancelacionPendientesForm
     End Function
     Private Sub ShowDocumentationForm(ByVal uuid As String)
         Try
-            Using DocumentationDialog As New DocumentationForm
+            Using DocumentationDialog As New xCNP150010
                 DocumentationDialog.UUID = uuid
                 DocumentationDialog.ShowDialog()
             End Using

@@ -158,7 +158,7 @@ Partial Public Class CancellationForm
                             Me.splash.Invoke(New Action(Sub() Me.splash.Hide()))
 
                             Me.Invoke(New Action(Sub()
-                                                     Dim v_frm As Form = New AcuseXmlForm(New CLS_ComprobanteInfo With {.CFDXML = cfdXML})
+                                                     Dim v_frm As Form = New xFEC750010(New CLS_ComprobanteInfo With {.CFDXML = cfdXML})
                                                      v_frm.StartPosition = FormStartPosition.CenterParent
                                                      v_frm.ShowDialog()
                                                  End Sub))

@@ -424,7 +424,7 @@ Public Class PendingCancellationsForm
                 End If
 
                 ' The invoice XML is shown in AcuseXmlForm through CFDXML.
-                Dim frm As New AcuseXmlForm(New CLS_ComprobanteInfo With {.CFDXML = XmlContent})
+                Dim frm As New xFEC750010(New CLS_ComprobanteInfo With {.CFDXML = XmlContent})
                 frm.StartPosition = FormStartPosition.CenterParent
                 frm.ShowDialog()
             Catch ex As Exception
@@ -497,7 +497,7 @@ Public Class PendingCancellationsForm
                     SpLoading.CloseWaitForm()
                 End If
 
-                Dim frm As New AcuseXmlForm(New CLS_ComprobanteInfo With {.CFDXML = XmlContent})
+                Dim frm As New xFEC750010(New CLS_ComprobanteInfo With {.CFDXML = XmlContent})
                 frm.StartPosition = FormStartPosition.CenterParent
                 frm.ShowDialog()
             Catch ex As Exception
@@ -621,7 +621,7 @@ Public Class PendingCancellationsForm
 
                     Dim EmailEmisor = Me.FacturasGridView.GetRowCellValue(linea, "EmailEmisor").ToString
                     Dim QuestionMssg = String.Format("¿ACEPTAR la cancelación del comprobante [Serie: {0}] [Folio: {1}] [Proveedor: {2}]?", Cancelacion.FolioSerie, Cancelacion.FolioNumber, Cancelacion.RFCEmisor)
-                    Dim Frm As New ReplyConfirmationForm With {.Email = EmailEmisor, .QuestionMssg = QuestionMssg}
+                    Dim Frm As New xCNC120010 With {.Email = EmailEmisor, .QuestionMssg = QuestionMssg}
 
                     If Frm.ShowDialog() = Windows.Forms.DialogResult.Yes Then
                         SpLoading.ShowWaitForm()
@@ -724,7 +724,7 @@ Public Class PendingCancellationsForm
                     If String.IsNullOrWhiteSpace(RFCEmisor) Then
                         MessageBox.Show("El comprobante no se encuentra en el sistema. Importe el comprobante correspondiente en uno de los sistemas e intente nuevamente (Guardata, AuditaNet, ValidaNet).", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Else
-                        Using FrmConfirmarCancelacion = New ReplyConfirmationForm
+                        Using FrmConfirmarCancelacion = New xCNC120010
 
                             With FrmConfirmarCancelacion
                                 ' LoadSupplierEmail switches the active connection to the
@@ -848,7 +848,7 @@ Public Class PendingCancellationsForm
 
                 Dim EmailEmisor = Me.FacturasGridView.GetRowCellValue(linea, "EmailEmisor").ToString
                 Dim QuestionMssg = String.Format("¿RECHAZAR la cancelación del comprobante [Serie: {0}] [Folio: {1}] [Proveedor: {2}]?", Cancelacion.FolioSerie, Cancelacion.FolioNumber, Cancelacion.RFCEmisor)
-                Dim Frm As New ReplyConfirmationForm With {.Email = EmailEmisor, .QuestionMssg = QuestionMssg}
+                Dim Frm As New xCNC120010 With {.Email = EmailEmisor, .QuestionMssg = QuestionMssg}
 
                 If Frm.ShowDialog() = Windows.Forms.DialogResult.Yes Then
                     SpLoading.ShowWaitForm()
@@ -945,7 +945,7 @@ Public Class PendingCancellationsForm
                     If String.IsNullOrWhiteSpace(RFCEmisor) Then
                         MessageBox.Show("El comprobante no se encuentra en el sistema. Importe el comprobante correspondiente en uno de los sistemas e intente nuevamente (Guardata, AuditaNet, ValidaNet).", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Else
-                        Using FrmConfirmarCancelacion = New ReplyConfirmationForm
+                        Using FrmConfirmarCancelacion = New xCNC120010
 
                             With FrmConfirmarCancelacion
                                 .Email = Me.LoadSupplierEmail(RFCEmisor, RFCReceptor)

@@ -440,7 +440,7 @@ Public Class PendingCancellationsForm2
 
                 ' The XML is wrapped in a ComprobanteInfo because AcuseXmlForm takes the document
                 ' through CFDXML.
-                Dim tmfrm As Form = New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.AcuseXmlForm(New LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo() With {.CFDXML = documentXml})
+                Dim tmfrm As Form = New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.xFEC750010(New LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo() With {.CFDXML = documentXml})
                 tmfrm.StartPosition = FormStartPosition.CenterParent
                 tmfrm.ShowDialog()
 
@@ -497,7 +497,7 @@ Public Class PendingCancellationsForm2
                 Dim documentXml As String = MOD_Funciones.GetAcuseCancelado(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {{MOD_Funciones.eCFDModules.Guardata, GeneralConfigInfo.IdGuardataProject}}, UUID, ComprobanteBookId, If(TipoPendiente = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.Clientes, MOD_Funciones.eCFDModules.eFacturas, MOD_Funciones.eCFDModules.AuditaNet), True)
                 If SplashScreenManager.IsSplashFormVisible Then SplashScreenManager.CloseWaitForm()
 
-                Dim tmfrm As Form = New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.AcuseXmlForm(New LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo() With {.CFDXML = documentXml})
+                Dim tmfrm As Form = New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.xFEC750010(New LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo() With {.CFDXML = documentXml})
                 tmfrm.StartPosition = FormStartPosition.CenterParent
                 tmfrm.ShowDialog()
 
@@ -586,7 +586,7 @@ Public Class PendingCancellationsForm2
                 If String.IsNullOrWhiteSpace(EmailEmisor) Then EmailEmisor = LoadSupplierEmail(ComprobanteInfo.RFCEmisor)
 
                 Dim QuestionMssg As String = $"¿ACEPTAR la cancelación del comprobante [Serie: {ComprobanteInfo.FolioSerie}] [Folio: {ComprobanteInfo.FolioNumber}] [Proveedor: {ComprobanteInfo.RFCEmisor}]?"
-                Dim Frm As New ReplyConfirmationForm With {
+                Dim Frm As New xCNC120010 With {
                     .Email = EmailEmisor,
                     .QuestionMssg = QuestionMssg
                 }
@@ -707,7 +707,7 @@ Public Class PendingCancellationsForm2
                 If String.IsNullOrWhiteSpace(EmailEmisor) Then EmailEmisor = LoadSupplierEmail(ComprobanteInfo.RFCEmisor)
 
                 Dim QuestionMssg As String = $"¿RECHAZAR la cancelación del comprobante [Serie: {ComprobanteInfo.FolioSerie}] [Folio: {ComprobanteInfo.FolioNumber}] [Proveedor: {ComprobanteInfo.RFCEmisor}]?"
-                Dim Frm As New ReplyConfirmationForm With {
+                Dim Frm As New xCNC120010 With {
                     .Email = EmailEmisor,
                     .QuestionMssg = QuestionMssg
                 }
@@ -1441,7 +1441,7 @@ Public Class PendingCancellationsForm2
     Private Sub ShowDocumentationForm(uuid As String)
         Try
             ' Using disposes the dialog once it closes.
-            Using documentationForm As New DocumentationForm
+            Using documentationForm As New xCNP150010
                 documentationForm.UUID = uuid
                 documentationForm.ShowDialog()
             End Using

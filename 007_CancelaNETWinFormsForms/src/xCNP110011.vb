@@ -458,7 +458,7 @@ Public Class xCNP110011
                     SplashScreenManager.CloseWaitForm()
                 End If
 
-                Dim ChildForm As Form = New AcuseXmlForm(New CLS_ComprobanteInfo() With {.CFDXML = XML})
+                Dim ChildForm As Form = New xFEC750010(New CLS_ComprobanteInfo() With {.CFDXML = XML})
                 ChildForm.StartPosition = FormStartPosition.CenterParent
                 ChildForm.ShowDialog()
 
@@ -540,7 +540,7 @@ Public Class xCNP110011
                 End If
 
 
-                Dim ChildForm As Form = New AcuseXmlForm(New CLS_ComprobanteInfo() With {.CFDXML = XML})
+                Dim ChildForm As Form = New xFEC750010(New CLS_ComprobanteInfo() With {.CFDXML = XML})
                 ChildForm.StartPosition = FormStartPosition.CenterParent
                 ChildForm.ShowDialog()
 
@@ -652,7 +652,7 @@ Public Class xCNP110011
                 End If
                 Dim message As String = String.Format("¿ACEPTAR la cancelación del comprobante [Serie: {0}] [Folio: {1}] [Proveedor: {2}]?",
                                           FacturasCancelacionInfo.FolioSerie, FacturasCancelacionInfo.FolioNumber, FacturasCancelacionInfo.RFCEmisor)
-                Dim ReplyForm = New ReplyConfirmationForm With {.Email = SupplierEmail, .QuestionMssg = message}
+                Dim ReplyForm = New xCNC120010 With {.Email = SupplierEmail, .QuestionMssg = message}
                 If ReplyForm.ShowDialog() = DialogResult.Yes Then
                     SplashScreenManager.ShowWaitForm()
                     SplashScreenManager.SetWaitFormCaption("Espere un momento...")
@@ -796,7 +796,7 @@ Public Class xCNP110011
                 End If
                 Dim message As String = String.Format("¿RECHAZAR la cancelación del comprobante [Serie: {0}] [Folio: {1}] [Proveedor: {2}]?",
                                           FacturasCancelacionInfo.FolioSerie, FacturasCancelacionInfo.FolioNumber, FacturasCancelacionInfo.RFCEmisor)
-                Dim ReplyForm = New ReplyConfirmationForm With {.Email = SupplierEmail, .QuestionMssg = message}
+                Dim ReplyForm = New xCNC120010 With {.Email = SupplierEmail, .QuestionMssg = message}
                 If ReplyForm.ShowDialog() = DialogResult.Yes Then
                     SplashScreenManager.ShowWaitForm()
                     SplashScreenManager.SetWaitFormCaption("Espere un momento...")

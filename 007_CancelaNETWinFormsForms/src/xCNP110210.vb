@@ -689,7 +689,7 @@ Public Class xCNP110210
 
                 ' The invoice XML is shown through CFDXML in AcuseXmlForm, the same viewer used
                 ' for the acknowledgment.
-                Dim FEC750010 As Form = New AcuseXmlForm(New CLS_ComprobanteInfo With {.CFDXML = xml})
+                Dim FEC750010 As Form = New xFEC750010(New CLS_ComprobanteInfo With {.CFDXML = xml})
                 FEC750010.StartPosition = FormStartPosition.CenterParent
                 FEC750010.ShowDialog
 
@@ -764,7 +764,7 @@ Public Class xCNP110210
 
                 If WCF.IsSplashFormVisible Then WCF.CloseWaitForm()
 
-                Dim FEC750010 As Form = New AcuseXmlForm(New CLS_ComprobanteInfo With {.CFDXML = AcuseXml})
+                Dim FEC750010 As Form = New xFEC750010(New CLS_ComprobanteInfo With {.CFDXML = AcuseXml})
                 FEC750010.StartPosition = FormStartPosition.CenterParent
                 FEC750010.ShowDialog
 

@@ -1,4 +1,4 @@
-Imports LORVAVEX.EVRERA
+Imports LORVAVEX.PROCNASA
 Imports System.Collections.Generic
 Imports LORVAVEX.MINETRA.CoreFoundation.Chk_Net.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.CHK_NET.EntityObjects
@@ -7,7 +7,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.Facturak
 Imports LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects
 Imports LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms
-Imports LORVAVEX.EVRERA.DataAccess
+Imports LORVAVEX.PROCNASA.DataAccess
 Imports LORVAVEX.MINETRA.WinForms.Common.Classes
 Imports DevExpress.Utils
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET.Classes
@@ -513,7 +513,7 @@ Public Class xCNR100011
 
                         If SplashScreenManager.IsSplashFormVisible Then SplashScreenManager.CloseWaitForm()
 
-                        Dim frm As Form = New AcuseXmlForm(New LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo With {.CFDXML = xml})
+                        Dim frm As Form = New xFEC750010(New LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo With {.CFDXML = xml})
                         frm.StartPosition = FormStartPosition.CenterParent
                         frm.ShowDialog()
 
@@ -705,11 +705,11 @@ Public Class xCNR100011
                             If (Cancelacion IsNot Nothing) Then
                                 If (Not String.IsNullOrWhiteSpace(Cancelacion.AcuseCancelacionSolicitud)) Then
                                     Dim filePath As String = BAL.GetFile(Cancelacion.Id, "AcuseCancelacionSolicitud")
-                                    LORVAVEX.EVRERA.BusinessLayer.CLS_FileAccess.MoveToDirectory(filePath, dialog.SelectedPath)
+                                    LORVAVEX.PROCNASA.BusinessLayer.CLS_FileAccess.MoveToDirectory(filePath, dialog.SelectedPath)
                                 End If
                                 If (Not String.IsNullOrWhiteSpace(Cancelacion.AcuseCancelacionFinal)) Then
                                     Dim filePath As String = BAL.GetFile(Cancelacion.Id, "AcuseCancelacionFinal")
-                                    LORVAVEX.EVRERA.BusinessLayer.CLS_FileAccess.MoveToDirectory(filePath, dialog.SelectedPath)
+                                    LORVAVEX.PROCNASA.BusinessLayer.CLS_FileAccess.MoveToDirectory(filePath, dialog.SelectedPath)
                                     ' Estatus holds upper-case text, as stored by CargarDatos and
                                     ' the status check.
                                     If (Cancelacion.Estatus = "CANCELADO") Then

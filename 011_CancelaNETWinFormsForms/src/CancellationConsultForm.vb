@@ -16,7 +16,7 @@ Partial Public Class CancellationConsultForm
     ''' </summary>
     Private LoadedUUIDsDictionary As Dictionary(Of String, List(Of String))
     Private CancelacionConfigInfo As CLS_CancelacionConfig_Info
-    Private Callback As LORVAVEX.EVRERA.BackgroundTask.CLS_BackgroundCallBack
+    Private Callback As LORVAVEX.PROCNASA.BackgroundTask.CLS_BackgroundCallBack
     ''' <summary>
     ''' Cleared after a successful consult.
     ''' </summary>

@@ -416,7 +416,7 @@ Public Class PendingCancelationsForm
                 ' The wait form is closed before ShowDialog. Finally runs only after the viewer
                 ' closes, so an open wait form would otherwise stay up the whole time.
                 If SplashScreen1.IsSplashFormVisible Then SplashScreen1.CloseWaitForm()
-                Dim XmlViewer As New eFacturasWinForms.CfdXmlViewForm(New CLS_ComprobanteInfo() With {.CFDXML = XmlContent})
+                Dim XmlViewer As New eFacturasWinForms.xFEC750010(New CLS_ComprobanteInfo() With {.CFDXML = XmlContent})
                 XmlViewer.StartPosition = FormStartPosition.CenterParent
                 XmlViewer.ShowDialog()
 
@@ -479,7 +479,7 @@ Public Class PendingCancelationsForm
                                                 True)
 
                 If SplashScreen1.IsSplashFormVisible Then SplashScreen1.CloseWaitForm()
-                Dim AcuseXmlViewer As New eFacturasWinForms.CfdXmlViewForm(New CLS_ComprobanteInfo() With {.CFDXML = AcuseXmlContent})
+                Dim AcuseXmlViewer As New eFacturasWinForms.xFEC750010(New CLS_ComprobanteInfo() With {.CFDXML = AcuseXmlContent})
                 AcuseXmlViewer.StartPosition = FormStartPosition.CenterParent
                 AcuseXmlViewer.ShowDialog()
 

@@ -7,7 +7,7 @@ Imports LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects
 Imports LORVAVEX.MINETRA.WinForms
 Imports LORVAVEX.MINETRA.WinForms.Common.Classes
-Imports LORVAVEX.EVRERA.BackgroundTask
+Imports LORVAVEX.PROCNASA.BackgroundTask
 
 Partial Public Class PendingCancellationForm
   Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm

@@ -1,5 +1,5 @@
 Option Explicit On
-Imports LORVAVEX.EVRERA.DataAccess
+Imports LORVAVEX.PROCNASA.DataAccess
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET.EntityObjects
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET.BusinessLayer
@@ -8,8 +8,8 @@ Imports LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects
 Imports LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks
-Imports LORVAVEX.EVRERA.BackgroundTask
-Imports LORVAVEX.EVRERA.Controls
+Imports LORVAVEX.PROCNASA.BackgroundTask
+Imports LORVAVEX.PROCNASA.Controls
 Imports DevExpress.XtraGrid.Views.Grid
 Imports DevExpress.Data
 Imports DevExpress.XtraGrid.Views.Base
@@ -36,7 +36,7 @@ Public Class xCNP110210
     ''' GLOBAL.CONFIG.ProjectCode. It therefore keeps naming the starting project's config file for
     ''' the life of the form.
     ''' </summary>
-    Private ProjectId As String = LORVAVEX.EVRERA.GLOBAL.CONFIG.ProjectCode
+    Private ProjectId As String = LORVAVEX.PROCNASA.GLOBAL.CONFIG.ProjectCode
 
     Private CancelacionConfigInfo As CLS_CancelacionConfig_Info
     Private Callback As CLS_BackgroundCallBack
@@ -319,7 +319,7 @@ Public Class xCNP110210
                             ' Login and password are quoted because they may hold spaces or
                             ' quotes. ProjectId is numeric and goes in bare. The last argument is
                             ' 1 in automatic mode and 0 otherwise.
-                            process.StartInfo.Arguments = String.Format("{0} {1} PCAMWSCM 1 {2} {3} ", QuoteArgument(LORVAVEX.EVRERA.GLOBAL.gUsuario.Login), QuoteArgument(LORVAVEX.EVRERA.GLOBAL.gUsuario.Password), projects.ProjectId, If(IsAutomatic = True, 1, 0))
+                            process.StartInfo.Arguments = String.Format("{0} {1} PCAMWSCM 1 {2} {3} ", QuoteArgument(LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login), QuoteArgument(LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password), projects.ProjectId, If(IsAutomatic = True, 1, 0))
                             process.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                             process.Start()
                             ' Blocks the UI thread until the external process ends, so the reload
@@ -891,13 +891,13 @@ Public Class xCNP110210
         End If
         CancelacionConfigInfo = New CLS_CancelacionConfig_Info
         CancelacionConfigInfo.ProjectsConfig = New List(Of CancelacionConfigProjectsConfig)
-        CancelacionConfigInfo.ProjectsConfig.Add(New CancelacionConfigProjectsConfig With {.RFC = objInfo.Rfc, .ProjectId = LORVAVEX.EVRERA.GLOBAL.CONFIG.ProjectCode})
+        CancelacionConfigInfo.ProjectsConfig.Add(New CancelacionConfigProjectsConfig With {.RFC = objInfo.Rfc, .ProjectId = LORVAVEX.PROCNASA.GLOBAL.CONFIG.ProjectCode})
         ' The cleared list is what LoadOrSaveFromFile receives on the next line.
         If CurrentProject Then CancelacionConfigInfo.ProjectsConfig.Clear()
         CancelacionConfigInfo = CancelacionConfigInfo.LoadOrSaveFromFile(String.Format("CancelacionConfig_{0}.xml", ProjectId))
         If CancelacionConfigInfo.ProjectsConfig.Count <= 1 Then
             CancelacionConfigInfo.ProjectsConfig.Clear()
-            CancelacionConfigInfo.ProjectsConfig.Add(New CancelacionConfigProjectsConfig With {.RFC = objInfo.Rfc, .ProjectId = LORVAVEX.EVRERA.GLOBAL.CONFIG.ProjectCode})
+            CancelacionConfigInfo.ProjectsConfig.Add(New CancelacionConfigProjectsConfig With {.RFC = objInfo.Rfc, .ProjectId = LORVAVEX.PROCNASA.GLOBAL.CONFIG.ProjectCode})
         End If
         If CancelacionConfigInfo.ProjectsConfig.Count > 1 Then
             CancelacionConfigInfo.GeneralConfig.Attemps = 0
@@ -925,7 +925,7 @@ Public Class xCNP110210
 
                 Dim ProjectName = String.Empty
                 If projectInfo IsNot Nothing AndAlso projectInfo.Id > 0 Then
-                    With LORVAVEX.EVRERA.GLOBAL.CONFIG
+                    With LORVAVEX.PROCNASA.GLOBAL.CONFIG
                         .ProjectName = projectInfo.ConfigurationName
                         .LicenseSerial = projectInfo.LicenseSerial
                         .LicenseObjectId = projectInfo.LicenseObjectId

@@ -4,8 +4,8 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.InternalBooks
 Imports System.Data
-Imports LORVAVEX.EVRERA.GLOBAL
-Imports LORVAVEX.EVRERA.DataAccess
+Imports LORVAVEX.PROCNASA.GLOBAL
+Imports LORVAVEX.PROCNASA.DataAccess
 Imports LORVAVEX.MINETRA.WinForms.eBook.Forms
 
 Public Class frmSucursales
@@ -1047,7 +1047,7 @@ Public Class frmSucursales
             oFileAttachBAL.ConnectionString = CONFIG.SystemConnectionString
             Dim RPTTablero_FileAttach As CLS_FileAttachInfo = oFileAttachBAL.GetFileAttach("EFCONF20_CR", DashBoardId, True)
             If Not String.IsNullOrEmpty(RPTTablero_FileAttach.FileName) Then
-                RPTTablero_FilePath = LORVAVEX.EVRERA.Funciones.mod_path_(LORVAVEX.EVRERA.Funciones.mod_path_(Path) + "RPT")
+                RPTTablero_FilePath = LORVAVEX.PROCNASA.Funciones.mod_path_(LORVAVEX.PROCNASA.Funciones.mod_path_(Path) + "RPT")
 
                 RPTTablero_FileName = oFileAttachBAL.DownloadFileData(RPTTablero_FileAttach, RPTTablero_FilePath)
             End If

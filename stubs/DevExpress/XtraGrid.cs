@@ -250,7 +250,6 @@ namespace DevExpress.XtraGrid
             view.ExportSpreadsheet(filePath);
         }
 
-
         public void BeginInit() { }
         public void EndInit() { }
 

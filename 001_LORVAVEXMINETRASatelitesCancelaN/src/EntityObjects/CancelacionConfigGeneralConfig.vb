@@ -146,5 +146,7 @@ Public Class CancelacionConfigGeneralConfig
             Me.dataSourceToFill = value
         End Set
     End Property
+    Public Property MultipleSelectionMode As Boolean
+    Public Property UniqueSupplierSelection As Boolean
 End Class
 End Namespace

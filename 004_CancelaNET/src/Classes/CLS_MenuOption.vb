@@ -209,7 +209,7 @@ Public Class CLS_MenuOption
             End If
 
             Dim UUID As String = Me.ParameterList.Item(0)
-            Using frmC As New Forms.xCNP150010
+            Using frmC As New CancelaNETWinForms.Forms.xCNP150010
                 frmC.UUID = UUID
                 frmC.ShowDialog()
             End Using
@@ -254,8 +254,8 @@ Public Class CLS_MenuOption
                     Case CLS_FacturasCancelacion_Info.eTipoCancelacion.facturak_Directo, _
                          CLS_FacturasCancelacion_Info.eTipoCancelacion.facturak_Proveedor
 
-                        oForm = New Forms.xCNP180013
-                        CType(oForm, Forms.xCNP180013).TipoPendiente = oTipoCancelacion
+                        oForm = New CancelaNETWinForms.Forms.CancelacionForm
+                        CType(oForm, CancelaNETWinForms.Forms.CancelacionForm).TipoPendiente = oTipoCancelacion
                         MOD_Funciones.ExecuteUniqueForm(oForm)
                     Case Else
 
@@ -290,8 +290,8 @@ Public Class CLS_MenuOption
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.facturak_Directo, _
                              CLS_FacturasCancelacion_Info.eTipoCancelacion.facturak_Proveedor
 
-                            oForm = New Forms.xCNP110111
-                            CType(oForm, Forms.xCNP110111).TipoPendiente = oTipoCancelacion
+                            oForm = New CancelaNETWinForms.Forms.CancelacionMonitorForm
+                            CType(oForm, CancelaNETWinForms.Forms.CancelacionMonitorForm).TipoPendiente = oTipoCancelacion
                             MOD_Funciones.ExecuteUniqueForm(oForm)
                         Case Else
 
@@ -302,7 +302,7 @@ Public Class CLS_MenuOption
                     ' converts to. The form then opens modally with ProcessAuto and ExecuteClic
                     ' set.
                     If CType(Me.ParameterList(0), Double) = 1 And CType(Me.ParameterList(1), Double) = 1 Then
-                        Dim frmCIEL As New Forms.xCNP110111
+                        Dim frmCIEL As New CancelaNETWinForms.Forms.CancelacionMonitorForm
                         frmCIEL.TipoPendiente = oTipoCancelacion
                         frmCIEL.ProcessAuto = True
                         frmCIEL.ExecuteClic = True
@@ -339,7 +339,7 @@ Public Class CLS_MenuOption
                     Case CLS_FacturasCancelacion_Info.eTipoCancelacion.facturak_Directo, _
                          CLS_FacturasCancelacion_Info.eTipoCancelacion.facturak_Proveedor
 
-                        Dim form = New Forms.xCNP110111
+                        Dim form = New CancelaNETWinForms.Forms.CancelacionMonitorForm
                         form.ChangeConfig99Connection(CType(Me.ParameterList(1), Integer))
                         ' The value is compared as a number, so "1.0" also counts as 1.
                         If CType(Me.ParameterList(2), Double) = 1 Then
@@ -469,8 +469,8 @@ Public Class CLS_MenuOption
                                  True)
             End If
 
-            oForm = New Forms.xCNP100010
-            CType(oForm, Forms.xCNP100010).RunAndClose = RunAndClose
+            oForm = New CancelaNETWinForms.Forms.xCNP100010
+            CType(oForm, CancelaNETWinForms.Forms.xCNP100010).RunAndClose = RunAndClose
             MOD_Funciones.ExecuteUniqueForm(oForm)
         Catch ex As Exception
             MessageBox.Show(String.Format("PerformOptionMonitorCancelacions: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -492,8 +492,8 @@ Public Class CLS_MenuOption
                     Case CLS_FacturasCancelacion_Info.eTipoCancelacion.facturak_Directo, _
                          CLS_FacturasCancelacion_Info.eTipoCancelacion.facturak_Proveedor
 
-                        oForm = New Forms.xCNP180013
-                        CType(oForm, Forms.xCNP180013).TipoPendiente = oTipoCancelacion
+                        oForm = New CancelaNETWinForms.Forms.CancelacionForm
+                        CType(oForm, CancelaNETWinForms.Forms.CancelacionForm).TipoPendiente = oTipoCancelacion
                         MOD_Funciones.ExecuteUniqueForm(oForm)
                     Case Else
 
@@ -517,8 +517,8 @@ Public Class CLS_MenuOption
             ' PCANB and PCAND instead look only at parameter 1 and ignore case.
             Dim Autostart As Boolean = (Me.ParameterList IsNot Nothing AndAlso Me.ParameterList.Contains("AUTOSTART"))
 
-            oForm = New Forms.xCNP180014
-            CType(oForm, Forms.xCNP180014).ProcessAuto = Autostart
+            oForm = New CancelaNETWinForms.Forms.CancelacionCfdiForm
+            CType(oForm, CancelaNETWinForms.Forms.CancelacionCfdiForm).ProcessAuto = Autostart
             MOD_Funciones.ExecuteUniqueForm(oForm)
         Catch ex As Exception
             MessageBox.Show(String.Format("PerformOptionSuppliersCancellationRequests: {0}", ex.Message), _
@@ -545,11 +545,11 @@ Public Class CLS_MenuOption
                     Case CLS_FacturasCancelacion_Info.eTipoCancelacion.facturak_Directo, _
                          CLS_FacturasCancelacion_Info.eTipoCancelacion.facturak_Proveedor
 
-                        oForm = New Forms.xCNP180013
-                        CType(oForm, Forms.xCNP180013).TipoPendiente = oTipoCancelacion
-                        CType(oForm, Forms.xCNP180013).ProcessAuto = True
-                        CType(oForm, Forms.xCNP180013).ExecuteClic = True
-                        CType(oForm, Forms.xCNP180013).isWSC = True
+                        oForm = New CancelaNETWinForms.Forms.CancelacionForm
+                        CType(oForm, CancelaNETWinForms.Forms.CancelacionForm).TipoPendiente = oTipoCancelacion
+                        CType(oForm, CancelaNETWinForms.Forms.CancelacionForm).ProcessAuto = True
+                        CType(oForm, CancelaNETWinForms.Forms.CancelacionForm).ExecuteClic = True
+                        CType(oForm, CancelaNETWinForms.Forms.CancelacionForm).isWSC = True
 
                         MOD_Funciones.ExecuteUniqueForm(oForm)
                     Case Else
@@ -584,10 +584,10 @@ Public Class CLS_MenuOption
                     Case CLS_FacturasCancelacion_Info.eTipoCancelacion.facturak_Directo, _
                          CLS_FacturasCancelacion_Info.eTipoCancelacion.facturak_Proveedor
 
-                        oForm = New Forms.xCNP110210
-                        CType(oForm, Forms.xCNP110210).TipoPendiente = oTipoCancelacion
-                        CType(oForm, Forms.xCNP110210).IsAutomatic = Autostart
-                        CType(oForm, Forms.xCNP110210).CurrentProject = Me.CurrentProject
+                        oForm = New CancelaNETWinForms.Forms.xCNP110210
+                        CType(oForm, CancelaNETWinForms.Forms.xCNP110210).TipoPendiente = oTipoCancelacion
+                        CType(oForm, CancelaNETWinForms.Forms.xCNP110210).IsAutomatic = Autostart
+                        CType(oForm, CancelaNETWinForms.Forms.xCNP110210).CurrentProject = Me.CurrentProject
                         MOD_Funciones.ExecuteUniqueForm(oForm)
                     Case Else
 
@@ -605,7 +605,7 @@ Public Class CLS_MenuOption
 
     Private Sub PerformOptionConfiguracionCancelaciones()
         Try
-            Dim oForm As New Forms.xCNC100120
+            Dim oForm As New CancelaNETWinForms.Forms.CancelacionConfigForm
 
             oForm.ShowDialog()
         Catch ex As Exception
@@ -621,7 +621,7 @@ Public Class CLS_MenuOption
     ''' </summary>
     Private Sub PerformOptionConfiguracionCancelacionesAutomaticas()
         Try
-            Dim oForm As New Forms.xCNC100120
+            Dim oForm As New CancelaNETWinForms.Forms.CancelacionConfigForm
 
             oForm.ShowDialog()
         Catch ex As Exception
@@ -909,7 +909,7 @@ Public Class CLS_MenuOption
 
     Private Sub PerformOptionClasificacionUsuarios()
         Try
-            Dim frmCNC130010 As New CancelaNET.Forms.xCNC130010
+            Dim frmCNC130010 As New CancelaNETWinForms.Forms.UsersByClassificationForm
 
             frmCNC130010.ShowDialog()
         Catch ex As Exception
@@ -922,7 +922,7 @@ Public Class CLS_MenuOption
 
     Private Sub PerformOptionConfiguracionGeneral()
         Try
-            Dim frmCNC140010 As New CancelaNET.Forms.xCNC140010
+            Dim frmCNC140010 As New CancelaNETWinForms.Forms.CancellationConfigForm
 
             frmCNC140010.ShowDialog()
         Catch ex As Exception
@@ -949,8 +949,8 @@ Public Class CLS_MenuOption
                     Case CLS_FacturasCancelacion_Info.eTipoCancelacion.facturak_Directo, _
                          CLS_FacturasCancelacion_Info.eTipoCancelacion.facturak_Proveedor
 
-                        oForm = New Forms.xCNP110110
-                        CType(oForm, Forms.xCNP110110).TipoPendiente = oTipoCancelacion
+                        oForm = New CancelaNETWinForms.Forms.PendingCancellationsForm
+                        CType(oForm, CancelaNETWinForms.Forms.PendingCancellationsForm).TipoPendiente = oTipoCancelacion
                         MOD_Funciones.ExecuteUniqueForm(oForm)
                     Case Else
 
@@ -982,7 +982,7 @@ Public Class CLS_MenuOption
 
     Private Sub PerformOptionCargarComprobantes()
         Try
-            Using frmCNP120010 As New CancelaNET.Forms.xCNP120010
+            Using frmCNP120010 As New CancelaNETWinForms.Forms.CancelacionComprobantesForm
                 frmCNP120010.ShowDialog()
             End Using
         Catch ex As Exception
@@ -998,7 +998,7 @@ Public Class CLS_MenuOption
 
             If Not Me.ParameterList Is Nothing AndAlso Me.ParameterList.Count > 0 Then
 
-                Using frmReport As New Forms.xCNR100010
+                Using frmReport As New CancelaNETWinForms.Forms.CancellationForm
                     ' TipoComprobante must be an integer; Integer.Parse throws on anything else
                     ' and the Catch shows it.
                     frmReport._TipoComprobante = Integer.Parse(Me.ParameterList(0))
@@ -1025,7 +1025,7 @@ Public Class CLS_MenuOption
 
             If Not Me.ParameterList Is Nothing AndAlso Me.ParameterList.Count > 0 Then
 
-                Using frmReport As New Forms.xCNR100011
+                Using frmReport As New CancelaNETWinForms.Forms.xCNR100011
                     ' TipoComprobante must be an integer; Integer.Parse throws on anything else
                     ' and the Catch shows it.
                     frmReport._TipoComprobante = Integer.Parse(Me.ParameterList(0))
@@ -1049,7 +1049,7 @@ Public Class CLS_MenuOption
 
     Private Sub PerformRespuestasForzadas()
         Try
-            Using frmCNP130010 As New CancelaNET.Forms.xCNP130010
+            Using frmCNP130010 As New CancelaNETWinForms.Forms.xCNP130010
                 frmCNP130010.ShowDialog()
             End Using
         Catch ex As Exception
@@ -1062,7 +1062,7 @@ Public Class CLS_MenuOption
 
     Private Sub PerformTest()
         Try
-            Dim frmCNP140010 As New CancelaNET.Forms.xCNP140010
+            Dim frmCNP140010 As New CancelaNETWinForms.Forms.CanceledInvoiceAcksForm
 
             frmCNP140010.ShowDialog()
         Catch ex As Exception
@@ -1166,7 +1166,7 @@ Public Class CLS_MenuOption
 
     Private Sub PerformOptionInvoicesIssuedToCustomers()
         Try
-            Dim frmCNP190010 As New CancelaNET.Forms.xCNP190010
+            Dim frmCNP190010 As New CancelaNETWinForms.Forms.CfdiCancellationForm
 
             frmCNP190010.ShowDialog()
         Catch ex As Exception
@@ -1210,11 +1210,11 @@ Public Class CLS_MenuOption
                     Case CLS_FacturasCancelacion_Info.eTipoCancelacion.facturak_Directo, _
                          CLS_FacturasCancelacion_Info.eTipoCancelacion.facturak_Proveedor
 
-                        oForm = New Forms.xCNP180011
-                        CType(oForm, Forms.xCNP180011).TipoPendiente = oTipoCancelacion
-                        CType(oForm, Forms.xCNP180011).ProcessAuto = lAutostart
-                        CType(oForm, Forms.xCNP180011).ExecuteClic = lExecuteClick
-                        CType(oForm, Forms.xCNP180011).isFacturak = IsFacturak
+                        oForm = New CancelaNETWinForms.Forms.CancelacionFacturasForm
+                        CType(oForm, CancelaNETWinForms.Forms.CancelacionFacturasForm).TipoPendiente = oTipoCancelacion
+                        CType(oForm, CancelaNETWinForms.Forms.CancelacionFacturasForm).ProcessAuto = lAutostart
+                        CType(oForm, CancelaNETWinForms.Forms.CancelacionFacturasForm).ExecuteClic = lExecuteClick
+                        CType(oForm, CancelaNETWinForms.Forms.CancelacionFacturasForm).isFacturak = IsFacturak
                         MOD_Funciones.ExecuteUniqueForm(oForm)
                     Case Else
 

@@ -836,7 +836,7 @@ Namespace BusinessLayer
                 Dim Proveedor As New CLS_SupplierBAL
                 Dim respondesolicitud As New CLS_CancelacionCFDI
                 Dim Cancelacion As New CLS_Cancelacion_BAL
-                Dim GeneralConfigBAL As New CLS_GeneralConfigBAL
+                Dim GeneralConfigBAL As New Facturak.BusinessLayer.CLS_GeneralConfigBAL
                 Dim GeneralConfigInfo As New CLS_GeneralConfigInfo
 
                 Dim RFC As String

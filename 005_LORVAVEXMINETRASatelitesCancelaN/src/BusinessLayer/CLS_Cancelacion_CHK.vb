@@ -1,5 +1,6 @@
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.Facturak
+Imports LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata
 Imports LORVAVEX.PROCNASA.DataAccess
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK

@@ -419,7 +419,7 @@ Namespace BusinessLayer
                 If CancelacionInfoList Is Nothing OrElse CancelacionInfoList.Count <= 0 Then Exit Sub
 
                 Dim ReceivedBAL As New CLS_ReceivedComprobanteBAL()
-                Dim ConnectionString As String = MOD_Funciones.GetProjectConnectionString(MOD_General.gGeneralConfig.IdGuardataProject)
+                Dim ConnectionString As String = Facturak.MOD_Funciones.GetProjectConnectionString(MOD_General.gGeneralConfig.IdGuardataProject)
 
                 Dim gMaetraBAL As New CLS_gMaestraBAL()
                 gMaetraBAL.ConnectionString = ConnectionString

@@ -228,7 +228,7 @@ Namespace Classes
         ''' </summary>
         Public Overrides Sub StartProcess()
             Try
-                FielConfig = New BusinessLayer.CLS_FielTemporal_BAL(ConnectionString).GetFielInfo()
+                FielConfig = New Facturak.BusinessLayer.CLS_FielTemporal_BAL(ConnectionString).GetFielInfo()
                 If FielConfig IsNot Nothing Then
                     CreateDirectoryDownload(FielConfig.RFC)
                     If Not DownloadCerKey(FielConfig) Then Throw New Exception("No se pudo obtener archivos de la fiel")

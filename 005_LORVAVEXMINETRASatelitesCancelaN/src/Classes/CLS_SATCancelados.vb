@@ -24,6 +24,8 @@ Public Class CLS_SATCancelados
         CanceledInvoicesIssued
         CanceledInvoicesReceived
         GetUUIDIssued
+        DescargarAcusesEmitidos = CanceledInvoicesIssued : DescargarAcusesRecibidos = CanceledInvoicesReceived : ConsultarUUID = GetUUIDIssued
+        Emitidos = CanceledInvoicesIssued : Recibidos = CanceledInvoicesReceived
     End Enum
 
     Public Enum Steps

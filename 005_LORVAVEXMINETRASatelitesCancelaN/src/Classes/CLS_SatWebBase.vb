@@ -2,7 +2,7 @@ Imports System.IO
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET.EntityObjects
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET.BusinessLayer
 Imports System.Security.Cryptography.X509Certificates
-Imports LORVAVEX.MINETRA.InvoicesFramework.BusinessLogic
+Imports AuditaNET.Classes
 Imports LORVAVEX.PROCNASA.BusinessLayer
 
 Namespace Classes

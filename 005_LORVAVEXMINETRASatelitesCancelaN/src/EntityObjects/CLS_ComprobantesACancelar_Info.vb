@@ -27,6 +27,7 @@ Public Class CLS_ComprobantesACancelar_Info
 		Public Const MotivoSAT As String = "MotivoSAT"
 		Public Const FolioSustitucion As String = "FolioSustitucion"
 	End Class
+	Public Class InfoEnum : Inherits FieldName : End Class
 
 	Private _Id As Integer
 	Public Property Id As Integer

@@ -1,4 +1,4 @@
-Imports LORVAVEX.MINETRA.Satelites.CancelaNET.EntityObjects.CLS_ComprobanteInfo
+Imports LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo
 Namespace EntityObjects
 ''' <summary>
 ''' A cancellation request, with its query history in Details. EstatusCancelacion uses the

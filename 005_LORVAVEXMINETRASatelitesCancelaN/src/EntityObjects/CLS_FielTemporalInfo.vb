@@ -79,6 +79,11 @@ Public Class CLS_FielTemporalInfo
 			_FechaVencimiento = value
 		End Set
 	End Property
+	Public Property NoSerie As String
+	Public Property DesActivaAuto As Boolean
+	Public Property ContrasenaSAT As String
+	Public Property AppName As String
+	Public Property Configuration As String
 #End Region
 End Class
 End Namespace

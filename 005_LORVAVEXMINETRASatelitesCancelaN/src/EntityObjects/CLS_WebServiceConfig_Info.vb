@@ -96,6 +96,7 @@ Public Class CLS_WebServiceConfig_Info
         Public Const URL As String = "URL"
         Public Const XMLNS As String = "XMLNS"
     End Class
+    Public Class InfoEnum : Inherits FieldName : End Class
 #End Region
 
 End Class

@@ -1,6 +1,3 @@
-using LORVAVEX.MINETRA.CoreFoundation.Captura.BusinessLayer;
-using LORVAVEX.MINETRA.CoreFoundation.Captura.DataLayer;
-using LORVAVEX.MINETRA.CoreFoundation.Captura.EntityObjects;
 using LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL;
 using LORVAVEX.MINETRA.CoreFoundation.Estuder.BusinessLayer;
 using LORVAVEX.MINETRA.CoreFoundation.Estuder.DataLayer;

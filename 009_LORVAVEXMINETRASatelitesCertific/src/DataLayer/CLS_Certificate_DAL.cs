@@ -8,6 +8,7 @@ using LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.DataLayer;
 using LORVAVEX.PROCNASA;
 
 using LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer;
+using ModEnums = LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.ModEnums;
 using LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer;
 using LORVAVEX.PROCNASA.DataAccess;
 

@@ -399,7 +399,7 @@ Namespace Classes
                 If ParameterList IsNot Nothing AndAlso ParameterList.Count > 0 Then
                     Dim TipoCan As LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion = CInt(ParameterList(0))
                     If TipoCan = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.EntregaLibre OrElse TipoCan = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.ValidaNet Then
-                        Dim xForm As New Forms.xCNP180013 With {.TipoPendiente = TipoCan}
+                        Dim xForm As New Forms.CancelacionForm With {.TipoPendiente = TipoCan}
                         xForm.ShowDialog()
                     End If
                 Else
@@ -422,13 +422,13 @@ Namespace Classes
                     Dim TipoCan As LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion = CInt(ParameterList(0))
                     If ParameterList.Count = 1 Then
                         If TipoCan = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.EntregaLibre OrElse TipoCan = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.ValidaNet Then
-                            Dim xForm As New Forms.xCNP110111 With {.TipoPendiente = TipoCan}
+                            Dim xForm As New Forms.CancelacionMonitorForm With {.TipoPendiente = TipoCan}
                             xForm.ShowDialog()
                         End If
                     End If
                     If ParameterList.Count = 2 Then
                         If CDbl(ParameterList(0)) = 1 And CDbl(ParameterList(1)) = 1 Then
-                            Dim xForm As New Forms.xCNP110111 With {.TipoPendiente = TipoCan, .ProcessAuto = True, .ExecuteClic = True}
+                            Dim xForm As New Forms.CancelacionMonitorForm With {.TipoPendiente = TipoCan, .ProcessAuto = True, .ExecuteClic = True}
                             xForm.ShowDialog()
                         End If
                     End If
@@ -450,7 +450,7 @@ Namespace Classes
                 If ParameterList IsNot Nothing AndAlso ParameterList.Count > 0 Then
                     Dim TipoCan As LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion = CInt(ParameterList(0))
                     If TipoCan = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.EntregaLibre OrElse TipoCan = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.ValidaNet Then
-                        Dim xForm As New Forms.xCNP110111
+                        Dim xForm As New Forms.CancelacionMonitorForm
                         ' The connection is switched on the form before ShowDialog, so its work
                         ' runs against that project.
                         xForm.ChangeConfig99Connection(CInt(ParameterList(1)))     'Cambio de conexion
@@ -577,7 +577,7 @@ Namespace Classes
                 If ParameterList IsNot Nothing AndAlso ParameterList.Count > 0 Then
                     Dim TipoCan As LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion = CInt(ParameterList(0))
                     If TipoCan = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.EntregaLibre OrElse TipoCan = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.ValidaNet Then
-                        Dim xForm As New Forms.xCNP180013 With {.TipoPendiente = TipoCan}
+                        Dim xForm As New Forms.CancelacionForm With {.TipoPendiente = TipoCan}
                         xForm.ShowDialog()
                     End If
                 Else
@@ -596,7 +596,7 @@ Namespace Classes
             Try
 
                 Dim processAuto As Boolean = (ParameterList IsNot Nothing AndAlso ParameterList.Contains("AUTOSTART"))
-                Dim xForm As New Forms.xCNP180014 With {.ProcessAuto = processAuto}
+                Dim xForm As New Forms.CancelacionCfdiForm With {.ProcessAuto = processAuto}
                 xForm.ShowDialog()
             Catch ex As Exception
                 MessageBox.Show(String.Format("PerformOptionSuppliersCancellationRequests: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -611,7 +611,7 @@ Namespace Classes
                 If ParameterList IsNot Nothing AndAlso ParameterList.Count > 0 Then
                     Dim TipoCan As LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion = CInt(ParameterList(0))
                     If TipoCan = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.EntregaLibre OrElse TipoCan = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.ValidaNet Then
-                        Dim xForm As New Forms.xCNP180013 With {.TipoPendiente = TipoCan, .ProcessAuto = True, .ExecuteClic = True, .isWSC = True}
+                        Dim xForm As New Forms.CancelacionForm With {.TipoPendiente = TipoCan, .ProcessAuto = True, .ExecuteClic = True, .isWSC = True}
                         xForm.ShowDialog()
                     End If
                 Else
@@ -649,7 +649,7 @@ Namespace Classes
 
         Private Sub PerformOptionConfiguracionCancelaciones()
             Try
-                Dim xForm As New Forms.xCNC100120
+                Dim xForm As New Forms.CancelacionConfigForm
                 xForm.ShowDialog()
             Catch ex As Exception
                 MessageBox.Show(String.Format("PerformOptionConfiguracionCancelaciones: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -660,7 +660,7 @@ Namespace Classes
         ''' </summary>
         Private Sub PerformOptionConfiguracionCancelacionesAutomaticas()
             Try
-                Dim xForm As New Forms.xCNC100120
+                Dim xForm As New Forms.CancelacionConfigForm
                 xForm.ShowDialog()
             Catch ex As Exception
                 MessageBox.Show(String.Format("PerformOptionConfiguracionCancelaciones: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -860,7 +860,7 @@ Namespace Classes
 
         Private Sub PerformOptionConfiguracionGeneral()
             Try
-                Dim xForm As New Forms.xCNC140010
+                Dim xForm As New Forms.CancellationConfigForm
                 xForm.ShowDialog()
 
             Catch ex As Exception
@@ -872,7 +872,7 @@ Namespace Classes
                 If ParameterList IsNot Nothing AndAlso ParameterList.Count > 0 Then
                     Dim TipoCan As LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion = CInt(ParameterList(0))
                     If TipoCan = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.EntregaLibre OrElse TipoCan = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.ValidaNet Then
-                        Dim xForm As New Forms.xCNP110110 With {.TipoPendiente = TipoCan}
+                        Dim xForm As New Forms.PendingCancellationsForm With {.TipoPendiente = TipoCan}
                         xForm.ShowDialog()
                     End If
                 Else
@@ -884,7 +884,7 @@ Namespace Classes
         End Sub
         Private Sub PerformOptionCustomWebService()
             Try
-                Dim xForm As New Forms.xCNC150010
+                Dim xForm As New CancelaNET.Forms.xCNC150010
                 xForm.ShowDialog()
             Catch ex As Exception
                 MessageBox.Show(String.Format("PerformOptionCustomWebService: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -893,7 +893,7 @@ Namespace Classes
 
         Private Sub PerformOptionCargarComprobantes()
             Try
-                Using xForm As New Forms.xCNP120010
+                Using xForm As New Forms.CancelacionComprobantesForm
                     xForm.ShowDialog()
                 End Using
             Catch ex As Exception
@@ -908,7 +908,7 @@ Namespace Classes
         Private Sub PerformOptionReport()
             Try
                 If Me.ParameterList IsNot Nothing AndAlso Me.ParameterList.Count > 0 Then
-                    Using xForm As New Forms.xCNR100010
+                    Using xForm As New Forms.CancellationForm
                         xForm._TipoComprobante = Integer.Parse(Me.ParameterList(0))
                         xForm.ShowDialog()
                     End Using
@@ -953,7 +953,7 @@ Namespace Classes
         Private Sub PerformTest()
             Try
 
-                Dim xForm As New Forms.xCNP140010
+                Dim xForm As New Forms.CanceledInvoiceAcksForm
                 xForm.ShowDialog()
             Catch ex As Exception
                 MessageBox.Show(String.Format("PerformOptionConfiguracionCancelaciones: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -1073,7 +1073,7 @@ Namespace Classes
                     End If
 
                     If TipoCan = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.EntregaLibre OrElse TipoCan = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.ValidaNet Then
-                        Dim xForm As New Forms.xCNP180011 With {.TipoPendiente = TipoCan, .ProcessAuto = isAuto, .ExecuteClic = clicexecute, .isFacturak = isFacturak}
+                        Dim xForm As New Forms.CancelacionFacturasForm With {.TipoPendiente = TipoCan, .ProcessAuto = isAuto, .ExecuteClic = clicexecute, .isFacturak = isFacturak}
                         xForm.ShowDialog()
                     End If
                 Else

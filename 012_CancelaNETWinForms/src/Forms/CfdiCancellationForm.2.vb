@@ -397,7 +397,7 @@ Partial Public Class CfdiCancellationForm
             If (MessageBox.Show("El comprobante seleccionado ya está cancelada, se mostrará su información de cancelación.", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information) = Windows.Forms.DialogResult.OK) Then
                 gMaestraSATBAL = New Satelites.AuditaNET.Core.BusinessLayer.CLS_gMaestraSAT_BAL
 
-                Dim dialog = New CancelationDialog
+                Dim dialog = New InternalCancellationForm
                 dialog.UUIDToCancel = TryCast(TempGridCheckMarkSelection.GetSelectedRow(0), DataRowView)("uuid").ToString
                 dialog.esConsulta = True
                 dialog.ShowDialog()

@@ -67,7 +67,7 @@ Namespace Forms
                                                                      eEsCancelable))
 
                     ' //Se solicita al usuario el motivo de cancelación 
-                    Dim oForm As New CancelationDialog
+                    Dim oForm As New InternalCancellationForm
                     With oForm
                         ' //Si el estatus actual es de Cancelado, se muestra la opción de Cancelación Interna 
                         .UUIDToCancel = oCFDI.uuid

@@ -14,9 +14,9 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 Imports LORVAVEX.MINETRA.WinForms.Common
 Imports LORVAVEX.MINETRA.WinForms.Common.Classes
-Imports LORVAVEX.EVRERA.BackgroundTask
-Imports LORVAVEX.EVRERA.Controls
-Imports LORVAVEX.EVRERA.[GLOBAL]
+Imports LORVAVEX.PROCNASA.BackgroundTask
+Imports LORVAVEX.PROCNASA.Controls
+Imports LORVAVEX.PROCNASA.[GLOBAL]
 
 Namespace Forms
 Partial Public Class CfdiCancellationForm

@@ -1,5 +1,5 @@
 Imports DevExpress.XtraBars
-Imports LORVAVEX.EVRERA.BusinessLayer
+Imports LORVAVEX.PROCNASA.BusinessLayer
 Namespace Forms
 
 Public Class xCNC120010

@@ -74,7 +74,7 @@ Public Class xCNP100010
                     StartBarButtonItem.PerformClick()
                 End If
                 Try
-                    Dim frm As New CancelaNETWinForms.Forms.xCNC100120
+                    Dim frm As New CancelaNETWinForms.Forms.CancelacionConfigForm
                     frm.CancelacionConfigInfo = CancelacionConfigInfo
                     ' Same rule as in Initialize: with more than one company, Attemps is set to 0.
                     If CancelacionConfigInfo.ProjectsConfig.Count > 1 Then

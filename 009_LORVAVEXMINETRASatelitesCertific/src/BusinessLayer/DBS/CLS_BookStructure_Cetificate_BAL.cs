@@ -61,7 +61,7 @@ namespace LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.BusinessLayer.DBS
                 aBookInfo.InitialFolio = 1;
                 // Reads the global user when the structure is built, so a user must be logged in
                 // before this is called.
-                aBookInfo.LastUser = LORVAVEX.EVRERA.GLOBAL.gUsuario.Login;
+                aBookInfo.LastUser = LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login;
                 aBookInfo.Name = "eFact_Certificates";
                 aBookInfo.Description = "Certificados";
                 aBookInfo.Status = CLS_BookInfo.eStatus.abierto;

@@ -142,7 +142,7 @@ namespace LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.BusinessLayer.DBS
             aBookInfo.ActualFolio = 1;
             aBookInfo.InitialFolio = 1;
             // Needs a logged-in global user when the structure is built.
-            aBookInfo.LastUser = LORVAVEX.EVRERA.GLOBAL.gUsuario.Login;
+            aBookInfo.LastUser = LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login;
             aBookInfo.Name = BookName;
             aBookInfo.Description = "FIEL Temporal.";
             aBookInfo.HeaderTableName = BookName;

@@ -1,10 +1,6 @@
 using System;
-using LORVAVEX.PROCNASA.Common;
-using LORVAVEX.PROCNASA.GLOBAL;
-using LORVAVEX.MINETRA.CoreFoundation.Common.GLOBAL;
-using LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Metadata;
+using static LORVAVEX.PROCNASA.GLOBAL;
 using LORVAVEX.PROCNASA.DataAccess;
-using LORVAVEX.MINETRA.CoreFoundation.Common.BusinessLayer;
 using LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL;
 using LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.DataLayer;
 using LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer;

@@ -1,0 +1,22 @@
+Imports LORVAVEX.MINETRA.CoreFoundation.Estuder.EntityObjects
+
+Namespace BusinessLayer
+
+    ''' <summary>Repairs the table check applies to older installations (CLS_Fixes_DAL).</summary>
+    Public Class CLS_Fixes_BAL
+
+        Public Sub AlterEmailTemplateBody()
+            Call New DataLayer.CLS_Fixes_DAL().AlterEmailTemplateBody()
+        End Sub
+
+        Public Function RemoveMenuOptionByEntityObject(MenuInfo As CLS_MenuInfo) As Integer
+            Return New DataLayer.CLS_Fixes_DAL().RemoveMenuOptionByEntityObject(MenuInfo)
+        End Function
+
+        Public Sub FixCancellationRequests()
+            Call New DataLayer.CLS_Fixes_DAL().FixCancellationRequests()
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,176 @@
+Imports System.IO
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
+Imports LORVAVEX.MINETRA.Satelites.CancelaNET
+Imports LORVAVEX.MINETRA.Satelites.CancelaNET.BusinessLayer
+Imports LORVAVEX.MINETRA.Satelites.CancelaNET.EntityObjects
+Imports LORVAVEX.PROCNASA
+Imports LORVAVEX.PROCNASA.BackgroundTask
+Imports LORVAVEX.PROCNASA.BusinessLayer
+Imports LORVAVEX.PROCNASA.DataAccess
+Imports Xunit
+
+''' <summary>The table check (CHK / CHKAUTO) on a fresh database.</summary>
+Public Class TableCheckTests
+    Implements IClassFixture(Of CheckedProject)
+
+    Private ReadOnly project As CheckedProject
+
+    Public Sub New(project As CheckedProject)
+        Me.project = project
+        project.Activate()
+    End Sub
+
+    <Fact>
+    Public Sub TableCheckOnAFreshDatabaseCreatesTheCancellationBookAndThePendingProcedure()
+        Assert.False(TypeOf project.CheckResult Is String, $"La verificación de tablas falló: {project.CheckResult}")
+        Assert.True(New CLS_Book With {.ConnectionString = project.Book}.ChkifBookExists("eFactCancelacion"))
+        Assert.True(SqlHelper.StoreProcedureExists("SP_CancelaNet_CancelacionesPendientes"))
+        Dim pending = project.Query("EXEC SP_CancelaNet_CancelacionesPendientes @p0, @p1", 1, 1)
+        Assert.Contains("UUID", pending.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
+    End Sub
+
+End Class
+
+''' <summary>The jobs of the CancelaNET business layer, run against one checked project and the stand-ins.</summary>
+Public Class CancelaNetJobTests
+    Implements IClassFixture(Of BookedProject)
+
+    Private Const Proveedor As String = "PRO010101BBB"
+    Private ReadOnly project As BookedProject
+
+    Public Sub New(project As BookedProject)
+        Me.project = project
+        project.Activate()
+    End Sub
+
+    ''' <summary>Runs a background job of the business layer on this thread and keeps every message it fires.</summary>
+    Private Shared Function Run(job As Action(Of CLS_BackgroundCallBack)) As List(Of CLS_BackgroundResponseInfo)
+        Dim messages As New List(Of CLS_BackgroundResponseInfo)
+        Dim callback As New CLS_BackgroundCallBack()
+        AddHandler callback.GralCallBack, Sub(sender, e) messages.Add(e.Response)
+        job(callback)
+        Return messages
+    End Function
+
+    Private Function MassCancellationRow(uuid As String, motive As String) As DataRow
+        Dim table As New DataTable()
+        For Each column In {"UUID", "RFCEmisor", "RFCReceptor", "Total", "FechaEmision", "FechaTimbrado", "Serie", "Folio", "MotivoSAT", "FolioSustitucion", "IsValid"}
+            table.Columns.Add(column)
+        Next
+        Return table.Rows.Add(uuid, Project.Rfc, "CLI010101CCC", "1160", "2024-05-01", "2024-05-01", "A", "15", motive, "", True)
+    End Function
+
+    Private Sub ReadyForCancellation(folios As Integer)
+        project.SetDocument("eFact_GeneralConfig", "CFDIEnProduccion", True, "CFDVersion", 2, "PSECFDI", 0)
+        LORVAVEX.MINETRA.Satelites.Facturak.MOD_General.gGeneralConfig = Nothing
+        project.SetDocument("eFact_CompanyInfo", "Rfc", Project.Rfc, "RazonSocial", "Emisor de pruebas")
+        project.SetDocument("eFact_ConfiguracionPAC", "PAC", "Comercial", "Usuario", "cuenta", "Password", "secreto")
+        project.SetDocument("eFact_Certificates", "SerialNumber", "30001000000400002434", "ValidFrom", Now.AddYears(-1), "ValidTo", Now.AddYears(1), "Active", True, "PfxPassword", "pfx")
+        project.SetDocument("eFact_FoliosControl", "FoliosComprados", folios, "FolioConsumidos", 0)
+    End Sub
+
+    <Fact>
+    Public Sub MassCancellationCancelsAValidCfdiAtThePacAndKeepsTheAcuse()
+        ReadyForCancellation(10)
+        Dim uuid As String = Guid.NewGuid().ToString().ToUpperInvariant()
+        project.AddCfdi(uuid, Project.Rfc, "CLI010101CCC", 1160, "Cancelable sin aceptación")
+
+        Dim messages = Run(Sub(callback) Call New CLS_ComprobantesACancelar_BAL().CancelacionMasiva(New List(Of DataRow) From {MassCancellationRow(uuid, "02")}, callback, "", ""))
+
+        Dim stored = New CLS_ComprobantesACancelar_BAL().GetEntityObject(uuid)
+        Assert.True(stored.Cancelado, stored.Observaciones)
+        Assert.Contains(uuid, stored.Acuse)
+        Assert.Contains("FINISHED", messages.Select(Function(m) m.StepCustom))
+    End Sub
+
+    <Fact>
+    Public Sub MassCancellationRefusesAReasonOutsideTheCatalog()
+        ReadyForCancellation(10)
+        Dim uuid As String = Guid.NewGuid().ToString().ToUpperInvariant()
+        project.AddCfdi(uuid, Project.Rfc, "CLI010101CCC", 1160, "Cancelable sin aceptación")
+
+        Dim messages = Run(Sub(callback) Call New CLS_ComprobantesACancelar_BAL().CancelacionMasiva(New List(Of DataRow) From {MassCancellationRow(uuid, "07")}, callback, "", ""))
+
+        Assert.Contains(messages, Function(m) m.StepCustom = "ROWMESSAGE" AndAlso m.StrValue.Contains("07"))
+        Assert.DoesNotContain(uuid, project.PacLog())
+    End Sub
+
+    Private Function PendingRequests(count As Integer) As DataTable
+        Dim bal As New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_FacturasCancelacion_BAL()
+        For i = 1 To count
+            bal.Save(New LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info With {
+                .UUID = Guid.NewGuid().ToString().ToUpperInvariant(), .Tipo = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.RespuestaPendienteAProveedor,
+                .RFCEmisor = Proveedor, .RFCReceptor = Project.Rfc, .EmailEmisor = "proveedor@correo.example", .FechaEmision = Today, .FechaSolicitud = Now,
+                .Total = 100 * i, .EstatusCancelacion = LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo.eEstatusCancelacion.EnProceso,
+                .MotivoCancelacion = "Operación aceptada"})
+        Next
+        Dim rows = project.Query("SELECT * FROM eFactCancelacion WHERE NUM_DOC > 0 AND Tipo = 1 AND EstatusCancelacion = 6")
+        rows.Columns.Add("CorreoInterno").DefaultValue = "interno@correo.example"
+        For Each row As DataRow In rows.Rows
+            row("CorreoInterno") = "interno@correo.example"
+        Next
+        Return rows
+    End Function
+
+    <Fact>
+    Public Sub AnsweringRequestsRecordsTheAnswerOfEverySelectedRow()
+        ReadyForCancellation(10)
+        project.SetDocument("eFact_GeneralConfig", "CFDIEnProduccion", False, "CFDVersion", 2, "PSECFDI", 0)
+        Dim rows = PendingRequests(2)
+
+        Dim messages = Run(Sub(callback) Call New CLS_Cancelacion_BAL() With {.CurrentDirectory = project.Folder}.ReponderSolicitudesCancelacion(callback, rows, True))
+
+        Assert.Contains(messages, Function(m) m.StepCustom = "FINISHED")
+        Assert.Equal(0, project.Query("SELECT * FROM eFactCancelacion WHERE NUM_DOC > 0 AND Tipo = 1 AND EstatusCancelacion = 6").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AnsweringStopsWhenFewerFoliosRemainThanRowsSelected()
+        ReadyForCancellation(1)
+        Dim rows = PendingRequests(2)
+
+        Dim messages = Run(Sub(callback) Call New CLS_Cancelacion_BAL() With {.CurrentDirectory = project.Folder}.ReponderSolicitudesCancelacion(callback, rows, True))
+
+        Assert.Contains(messages, Function(m) m.StepCustom = "ERROR" AndAlso m.MssgError.Contains("Quedan 1 Folios disponibles"))
+        Assert.Equal(rows.Rows.Count, project.Query("SELECT * FROM eFactCancelacion WHERE NUM_DOC > 0 AND Tipo = 1 AND EstatusCancelacion = 6").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub CustomerServiceVerdictComesFromTheService()
+        Dim data = Path.Combine(project.Folder, "wellario.json")
+        File.WriteAllText(data, "{""AAAAAAAA-0000-0000-0000-000000000001"": {""estado"": 0, ""mensaje"": ""Cancelable""}}")
+        Dim port = Project.FreePort()
+        Using service = Project.StartStub("Wellario", "wellario.py", $"--port {port} --data ""{data}""")
+            Try
+                Dim url = $"http://127.0.0.1:{port}/ws"
+                Project.WaitFor(url)
+                Dim wellario As New CLS_WELLARIO_BAL With {.WebServiceUrl = url}
+
+                Dim known = wellario.ComprobarFacturasaCancelar("P", "aaaaaaaa-0000-0000-0000-000000000001", Proveedor, "")
+                Dim unknown = wellario.ComprobarFacturasaCancelar("P", Guid.NewGuid().ToString(), Proveedor, "")
+
+                Assert.Equal(0, known.estado)
+                Assert.Equal("Cancelable", known.mensaje)
+                Assert.Equal(1, unknown.estado)
+            Finally
+                service.Kill()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ServerOptionCncsaNotifiesTheCancelledInvoicesWithoutAcuse()
+        Dim uuid As String = Guid.NewGuid().ToString().ToUpperInvariant()
+        Call New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_FacturasCancelacion_BAL().Save(New LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info With {
+            .UUID = uuid, .Tipo = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.RespuestaPendienteAProveedor,
+            .RFCEmisor = Proveedor, .RFCReceptor = Project.Rfc, .Estatus = "CANCELADO", .FechaEmision = Today, .FechaSolicitud = Now, .Total = 58})
+
+        Dim response = CType(New CLS_Execute() With {.ExecutionKey = "PRUEBA-CNCSA"}.ExecuteOption(Nothing, $"{Project.User} {Project.Password} CNCSA", project.Folder), CLS_ServerZeroClient.Response)
+
+        Assert.True(response.OK, response.Description)
+        Assert.True(String.IsNullOrEmpty(CLS_Execute.ErrorMessage), CLS_Execute.ErrorMessage)
+        Dim details = project.Query("SELECT d.Data9 FROM NotificacionesProcesoDet d INNER JOIN NotificacionesProceso p ON p.Id = d.IdProceso WHERE p.Clave = 'CNCSA' AND d.ExecutionKey = 'PRUEBA-CNCSA'")
+        Assert.Contains(uuid, details.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+    End Sub
+
+End Class
