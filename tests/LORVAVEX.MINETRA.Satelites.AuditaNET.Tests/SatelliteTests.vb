@@ -92,15 +92,16 @@ Public Class CertificateExpiryMailTests
             .RFC = "XAXX010101000", .RutaCertificado = "fiel.cer", .RutaKey = "fiel.key", .ClavePrivada = "clave",
             .ValidoDe = Now.AddYears(-4), .ValidoHasta = Now.AddDays(5).AddHours(12)})
         Dim inbox = IO.Path.Combine(Environment.GetEnvironmentVariable("CANCELANET_SMTP_DIR"), "new")
-        Dim before = IO.Directory.GetFiles(inbox).Length
+        Dim before = IO.Directory.GetFiles(inbox)
 
         Call New CLS_MailCertificate_BAL With {.DiasAvisos = 3}.SendMailFIEL()
-        Assert.Equal(before, IO.Directory.GetFiles(inbox).Length)
+        Assert.Empty(IO.Directory.GetFiles(inbox).Except(before))
         Call New CLS_MailCertificate_BAL With {.DiasAvisos = 30}.SendMailFIEL()
 
-        Dim mail = IO.Directory.GetFiles(inbox).Select(Function(f) IO.File.ReadAllText(f)).Where(Function(t) t.Contains("admin2@empresa.test")).Single()
-        Assert.Contains("admin1@empresa.test", mail)
-        Assert.Contains("quedan", mail)
+        Dim mail = IO.File.ReadAllText(IO.Directory.GetFiles(inbox).Except(before).Single())
+        Assert.Contains("To: admin1@empresa.test, admin2@empresa.test", mail)
+        Dim body = Text.Encoding.UTF8.GetString(Convert.FromBase64String(mail.Substring(mail.IndexOf(vbLf & vbLf)).Replace(vbLf, "").Replace(vbCr, "")))
+        Assert.Contains("le quedan <u><strong>5 </strong></u> días", body)
     End Sub
 
 End Class
