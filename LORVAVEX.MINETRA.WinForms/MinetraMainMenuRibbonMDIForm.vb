@@ -3,8 +3,8 @@ Imports DevExpress.XtraBars.Ribbon
 
 ''' <summary>
 ''' Base of a program's main window: an MDI container whose ribbon pages are the program's menu,
-''' with an application menu, a tool bar at the right and a status bar that shows the user and a
-''' program message. bEnableEvents is True between handlers, as in eBookGeneralRibbonForm.
+''' with an application menu, a tool bar at the right and a status bar that shows a program
+''' message. bEnableEvents is True between handlers, as in eBookGeneralRibbonForm.
 ''' </summary>
 Public Class MinetraMainMenuRibbonMDIForm
     Inherits RibbonForm
@@ -16,7 +16,6 @@ Public Class MinetraMainMenuRibbonMDIForm
     Public WithEvents LargeImage As DevExpress.Utils.ImageCollection
     Public WithEvents SmallImageStatus As DevExpress.Utils.ImageCollection
     Public WithEvents XtraMinetraToolBar1 As ToolStrip
-    Public WithEvents UserBarStaticItem As BarStaticItem
     Public WithEvents ProgramMessageBarStaticItem As BarStaticItem
 
     Public bEnableEvents As Boolean = True
@@ -34,7 +33,6 @@ Public Class MinetraMainMenuRibbonMDIForm
         Me.LargeImage = New DevExpress.Utils.ImageCollection()
         Me.SmallImageStatus = New DevExpress.Utils.ImageCollection()
         Me.XtraMinetraToolBar1 = New ToolStrip()
-        Me.UserBarStaticItem = New BarStaticItem()
         Me.ProgramMessageBarStaticItem = New BarStaticItem()
         Me.SuspendLayout()
 
@@ -42,16 +40,14 @@ Public Class MinetraMainMenuRibbonMDIForm
         Me.RibbonControl.Name = "RibbonControl"
         Me.RibbonControl.Dock = DockStyle.Top
         Me.RibbonControl.LargeImages = Me.LargeImage
-        Me.RibbonControl.Items.AddRange(New BarItem() {Me.UserBarStaticItem, Me.ProgramMessageBarStaticItem})
+        Me.RibbonControl.Items.AddRange(New BarItem() {Me.ProgramMessageBarStaticItem})
         Me.RibbonControl.StatusBar = Me.RibbonStatusBar
         Me.MainApplicationMenu.Ribbon = Me.RibbonControl
 
-        Me.UserBarStaticItem.Name = "UserBarStaticItem"
         Me.ProgramMessageBarStaticItem.Name = "ProgramMessageBarStaticItem"
         Me.RibbonStatusBar.Name = "RibbonStatusBar"
         Me.RibbonStatusBar.Dock = DockStyle.Bottom
         Me.RibbonStatusBar.Ribbon = Me.RibbonControl
-        Me.RibbonStatusBar.ItemLinks.Add(Me.UserBarStaticItem)
         Me.RibbonStatusBar.ItemLinks.Add(Me.ProgramMessageBarStaticItem)
 
         Me.XtraMinetraToolBar1.Name = "XtraMinetraToolBar1"
@@ -70,11 +66,5 @@ Public Class MinetraMainMenuRibbonMDIForm
     Public Sub SetProgramMessage(ByVal Message As String)
         Me.ProgramMessageBarStaticItem.Caption = If(Message, String.Empty)
         Me.RibbonStatusBar.Refresh()
-    End Sub
-
-    Protected Overrides Sub OnLoad(e As EventArgs)
-        Dim Usuario = LORVAVEX.PROCNASA.GLOBAL.gUsuario
-        If Usuario IsNot Nothing Then Me.UserBarStaticItem.Caption = Usuario.Login
-        MyBase.OnLoad(e)
     End Sub
 End Class

@@ -18,6 +18,8 @@ Public Class eBookGeneralRibbonForm
     Public WithEvents ProgramMessageBarStaticItem As BarStaticItem
 
     Public bEnableEvents As Boolean = True
+    ''' <summary>True until a form's first Load has run (012 xCNP150010 loads its data once).</summary>
+    Public bStart As Boolean = True
 
     Public Property DescripcionFormulario As String = String.Empty
     Public Property FechaCreacionFormulario As Date

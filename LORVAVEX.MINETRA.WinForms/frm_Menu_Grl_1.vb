@@ -10,7 +10,6 @@ Public Class frm_Menu_Grl_1
     Public WithEvents pnlTools As Panel
     Public WithEvents pnlCentro As Panel
     Public WithEvents staMain As StatusStrip
-    Public WithEvents stalblUser As ToolStripStatusLabel
     Public WithEvents stapgbProgress As ToolStripProgressBar
 
     Public bInicio As Boolean = True
@@ -22,7 +21,6 @@ Public Class frm_Menu_Grl_1
         Me.pnlTools = New Panel()
         Me.pnlCentro = New Panel()
         Me.staMain = New StatusStrip()
-        Me.stalblUser = New ToolStripStatusLabel()
         Me.stapgbProgress = New ToolStripProgressBar()
         Me.SuspendLayout()
 
@@ -35,8 +33,7 @@ Public Class frm_Menu_Grl_1
         Me.pnlCentro.Name = "pnlCentro"
         Me.pnlCentro.Dock = DockStyle.Fill
         Me.staMain.Name = "staMain"
-        Me.staMain.Items.AddRange(New ToolStripItem() {Me.stalblUser, Me.stapgbProgress})
-        Me.stalblUser.Name = "stalblUser"
+        Me.staMain.Items.AddRange(New ToolStripItem() {Me.stapgbProgress})
         Me.stapgbProgress.Name = "stapgbProgress"
 
         Me.Controls.Add(Me.pnlCentro)
@@ -44,11 +41,5 @@ Public Class frm_Menu_Grl_1
         Me.Controls.Add(Me.pnlHeader)
         Me.Controls.Add(Me.staMain)
         Me.ResumeLayout(False)
-    End Sub
-
-    Protected Overrides Sub OnLoad(e As EventArgs)
-        Dim Usuario = LORVAVEX.PROCNASA.GLOBAL.gUsuario
-        If Usuario IsNot Nothing Then Me.stalblUser.Text = Usuario.Login
-        MyBase.OnLoad(e)
     End Sub
 End Class

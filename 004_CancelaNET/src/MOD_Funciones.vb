@@ -16,21 +16,11 @@ Imports LORVAVEX.MINETRA.WinForms.eBook
 ''' Helpers for the main menu that locate an invoice by UUID across the linked modules and open its
 ''' printed format, XML or cancellation acknowledgement.
 ''' </summary>
-Module MOD_Funciones
+Public Module MOD_Funciones
 
 #Region " Funciones para menu principal "
 
-    ''' <summary>
-    ''' CreateParameters writes these numeric values into its string, so renumbering them changes
-    ''' strings produced before the change. Search order comes from the Add calls in each lookup,
-    ''' not from these values.
-    ''' </summary>
-    Public Enum eCFDModules
-        Guardata = 0
-        AuditaNet = 1
-        ValidaNet = 2
-        Facturak = 3
-    End Enum
+    ' eCFDModules is LORVAVEX.MINETRA.Satelites.Facturak.MOD_Funciones.eCFDModules (one enum for 004, 007 and Facturak).
 
     ''' <summary>
     ''' Shows frm modally unless a form with the same project code, process name and form name

@@ -240,12 +240,12 @@ Partial Public Class CancelacionCfdiForm
     ''' RFC matching is case-insensitive. The error text depends on whether the XML lists several
     ''' projects or only the company's own.
     ''' </summary>
-    Private Sub ChangeConfig99ConnectionByRFC(RFC As String)
+    Private Function ChangeConfig99ConnectionByRFC(RFC As String) As Boolean
 
         Dim r As CancelacionConfigProjectsConfig = CancelacionConfigInfo.ProjectsConfig.Find(Function(X) String.Compare(X.RFC, RFC, True) = 0)
 
         If r IsNot Nothing Then
-            ChangeConfig99Connection(r.ProjectId)
+            Return ChangeConfig99Connection(r.ProjectId)
         Else
             If CancelacionConfigInfo.ProjectsConfig.Count > 1 Then
                 Throw New Exception($"No se encuentra el proyecto configurado con el RFC: {RFC}, revisar el XML de configuración del monitor.")
@@ -255,7 +255,7 @@ Partial Public Class CancelacionCfdiForm
             End If
         End If
 
-    End Sub
+    End Function
     ''' <summary>
     ''' Gives the cancellation object its invoice and Guardata helpers before any accept or reject
     ''' call.

@@ -71,7 +71,7 @@ Partial Public Class CancelacionCfdiForm
                                                  ' Guardata project id comes from that receiver's
                                                  ' configuration.
                                                  ChangeConfig99ConnectionByRFC(RfcReceptor)
-                                                 Dim configInfo As CLS_GeneralConfigInfo = (New CLS_GeneralConfigBAL).LoadGeneralConfiguracion()
+                                                 Dim configInfo As CLS_GeneralConfigInfo = (New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_GeneralConfigBAL).LoadGeneralConfiguracion()
                                                  Return New Dictionary(Of eCFDModules, Integer) From {{eCFDModules.Guardata, configInfo.IdGuardataProject}}
                                              Catch ex As Exception
                                                  ShowMessageBox(ex.Message, "Información", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -84,7 +84,7 @@ Partial Public Class CancelacionCfdiForm
 
             ImageSplash.Hide()
             ' CInt throws if the cell text is not numeric. The outer Catch reports that error.
-            MOD_Funciones.VerFormato(GetFormatTask.Result, uuid, CInt(comprobanteBookId), eCFDModules.AuditaNet, True)
+            CancelaNET.MOD_Funciones.VerFormato(GetFormatTask.Result, uuid, CInt(comprobanteBookId), eCFDModules.AuditaNet, True)
 
         Catch ex As Exception
             ImageSplash.Hide()
@@ -139,7 +139,7 @@ Partial Public Class CancelacionCfdiForm
             Dim GetXmlTask = Task.Run(Function()
                                           Try
                                               ChangeConfig99ConnectionByRFC(RfcReceptor)
-                                              Dim configInfo As CLS_GeneralConfigInfo = (New CLS_GeneralConfigBAL).LoadGeneralConfiguracion()
+                                              Dim configInfo As CLS_GeneralConfigInfo = (New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_GeneralConfigBAL).LoadGeneralConfiguracion()
                                               Return GetXml(New Dictionary(Of eCFDModules, Integer) From {{eCFDModules.Guardata, configInfo.IdGuardataProject}}, uuid, comprobanteBookId, eCFDModules.AuditaNet, True)
                                           Catch ex As Exception
                                               ShowMessageBox(ex.Message, "Información", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -205,7 +205,7 @@ Partial Public Class CancelacionCfdiForm
             Dim NumDoc As Integer = lstFacturas(0)
             Dim RfcReceptor As String = FacturasGridView.GetRowCellValue(NumDoc, "RFCReceptor".ToUpper)
             ChangeConfig99ConnectionByRFC(RfcReceptor)
-            Dim configInfo As CLS_GeneralConfigInfo = (New CLS_GeneralConfigBAL).LoadGeneralConfiguracion()
+            Dim configInfo As CLS_GeneralConfigInfo = (New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_GeneralConfigBAL).LoadGeneralConfiguracion()
 
             Dim ComprobanteBal As CLS_ComprobanteBAL = New CLS_ComprobanteBAL
 

@@ -60,7 +60,7 @@ Partial Public Class CancelacionCfdiForm
                 ' invoice is loaded below; keep this order.
                 Me.ChangeConfig99ConnectionByRFC(rfcPrincipal)
 
-                Dim oConfigBAL As New CLS_GeneralConfigBAL()
+                Dim oConfigBAL As New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_GeneralConfigBAL()
                 oConfigBAL.LoadGeneralConfiguracion()
 
                 Dim oComprobanteBAL As New CLS_ComprobanteBAL

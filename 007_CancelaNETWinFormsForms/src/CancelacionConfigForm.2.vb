@@ -19,7 +19,7 @@ Partial Public Class CancelacionConfigForm
 
 #Region "Buttons"
 
-    Private Sub OkSimpleButton_Click(sender As Object, e As EventArgs)
+    Private Sub OkSimpleButton_Click(sender As Object, e As EventArgs) Handles OkSimpleButton.Click
         If bEnableEvents = True Then
             Try
                 Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
@@ -68,7 +68,7 @@ Partial Public Class CancelacionConfigForm
         End If
     End Sub
 
-    Private Sub CancelSimpleButton_Click(sender As Object, e As EventArgs)
+    Private Sub CancelSimpleButton_Click(sender As Object, e As EventArgs) Handles CancelSimpleButton.Click
         If bEnableEvents = True Then
             Try
                 ' The flag stays False while the handler runs, so events raised during it are
@@ -85,7 +85,7 @@ Partial Public Class CancelacionConfigForm
             End Try
         End If
     End Sub
-    Private Sub ConfigEmailSimpleButton_Click(sender As Object, e As EventArgs)
+    Private Sub ConfigEmailSimpleButton_Click(sender As Object, e As EventArgs) Handles ConfigEmailSimpleButton.Click
         If bEnableEvents = True Then
             bEnableEvents = False
             Cursor = Cursors.WaitCursor
@@ -134,7 +134,7 @@ Partial Public Class CancelacionConfigForm
 
 #End Region
 
-    Private Sub RadioButton1_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub RadioButton1_CheckedChanged(sender As Object, e As EventArgs) Handles RadioButton1.CheckedChanged
         If RadioButton1.Checked Then
             ' The first option means previous months are never rejected, so the count is forced to
             ' 0 and locked.
@@ -144,7 +144,7 @@ Partial Public Class CancelacionConfigForm
         End If
     End Sub
 
-    Private Sub RadioButton2_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub RadioButton2_CheckedChanged(sender As Object, e As EventArgs) Handles RadioButton2.CheckedChanged
         If RadioButton2.Checked Then
             ' The second option needs at least one month; a larger value already entered is kept.
             If RejectPreviousMonthsSpinEdit.Value < 1 Then

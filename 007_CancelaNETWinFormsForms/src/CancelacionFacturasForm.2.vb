@@ -11,7 +11,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.Facturak
 Imports LORVAVEX.MINETRA.SAT.Satelites.CFDI.Common
 Imports LORVAVEX.MINETRA.Satelites.eFacturas.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.eFacturas.EntityObjects
-Imports LORVAVEX.EVRERA.Seguridad.BusinessLayer
+Imports LORVAVEX.PROCNASA.Seguridad.BusinessLayer
 
 Partial Public Class CancelacionFacturasForm
     Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
@@ -257,7 +257,7 @@ Partial Public Class CancelacionFacturasForm
 
     Private m_SerieBAL As New CLS_SerieBAL
 
-    Private ProjectId As String = EVRERA.[GLOBAL].CONFIG.ProjectCode
+    Private ProjectId As String = PROCNASA.[GLOBAL].CONFIG.ProjectCode
 
 
 #End Region

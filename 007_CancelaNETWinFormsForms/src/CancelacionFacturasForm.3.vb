@@ -352,7 +352,7 @@ Partial Public Class CancelacionFacturasForm
             If Splash.IsSplashFormVisible Then Splash.CloseWaitForm()
             ' The module follows the list type: Guardata for issued invoices, eCFD for received
             ' ones.
-            MOD_Funciones.VerFormato(ProjectsConfig, UUID, CInt(ComprobanteId), If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.Emitidas, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.eCFD), True)
+            CancelaNET.MOD_Funciones.VerFormato(ProjectsConfig, UUID, CInt(ComprobanteId), If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.Emitidas, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.eCFD), True)
 
         Catch ex As Exception
             If Splash.IsSplashFormVisible Then Splash.CloseWaitForm()
@@ -414,7 +414,7 @@ Partial Public Class CancelacionFacturasForm
             Dim ProjectsConfig As New Dictionary(Of MOD_Funciones.eCFDModules, Integer)
             ProjectsConfig.Add(MOD_Funciones.eCFDModules.Guardata, gGeneralConfig.IdGuardataProject)
 
-            Dim xmlText As String = MOD_Funciones.GetXml(ProjectsConfig, UUID, ComprobanteId, If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.Emitidas, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.eCFD), True)
+            Dim xmlText As String = CancelaNET.MOD_Funciones.GetXml(ProjectsConfig, UUID, ComprobanteId, If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.Emitidas, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.eCFD), True)
 
             If Splash.IsSplashFormVisible Then Splash.CloseWaitForm()
 
@@ -484,7 +484,7 @@ Partial Public Class CancelacionFacturasForm
             Dim ProjectsConfig As New Dictionary(Of MOD_Funciones.eCFDModules, Integer)
             ProjectsConfig.Add(MOD_Funciones.eCFDModules.Guardata, gGeneralConfig.IdGuardataProject)
 
-            Dim xmlText As String = MOD_Funciones.GetAcuseCancelado(ProjectsConfig, UUID, ComprobanteId, If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.Emitidas, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.eCFD), True)
+            Dim xmlText As String = CancelaNET.MOD_Funciones.GetAcuseCancelado(ProjectsConfig, UUID, ComprobanteId, If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.Emitidas, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.eCFD), True)
 
             If Splash.IsSplashFormVisible Then Splash.CloseWaitForm()
 

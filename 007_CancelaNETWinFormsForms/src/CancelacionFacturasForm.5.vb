@@ -35,7 +35,7 @@ Partial Public Class CancelacionFacturasForm
 
                 ' With no data source nothing is exported and no message is shown.
                 If FacturasGridControl IsNot Nothing AndAlso FacturasGridControl.DataSource IsNot Nothing Then
-                    CLS_Excel.ExportAndOpenExcelFile(FacturasGridControl)
+                    LORVAVEX.MINETRA.WinForms.Common.Classes.CLS_Excel.ExportAndOpenExcelFile(FacturasGridControl)
                 End If
 
             Catch ex As Exception

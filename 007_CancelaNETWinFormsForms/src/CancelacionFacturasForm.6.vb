@@ -53,7 +53,7 @@ Partial Public Class CancelacionFacturasForm
                     Select Case DataSource.ToUpper
                         Case "AUDITANET"
                             If existeAuditanet Then
-                                Dim gmBAL = New Auditanet.Core.BusinessLayer.CLS_gMaestraSAT_BAL()
+                                Dim gmBAL = New LORVAVEX.MINETRA.Satelites.AuditaNET.Core.BusinessLayer.CLS_gMaestraSAT_BAL()
                                 Dim Fields As New CLS_gMaestraSATFieldNames
                                 Dim gMaestraInfo = DirectCast(gmBAL, Guardata.Core.BusinessLayer.CLS_gMaestraBAL).GetEntityObjectsByUUID(fcInfo.UUID, New CLS_gMaestraSATFieldNames)
                                 If gMaestraInfo Is Nothing Then

@@ -14,7 +14,7 @@ Partial Public Class CancelacionFacturasForm
 
     Public Function ObtenerEstatusDeCancelacion(ComprobanteInfo As Facturak.CLS_ComprobanteInfo,
                                                 CancelacionInfo As Facturak.EntityObjects.CLS_FacturasCancelacion_Info,
-                                                ByRef AcuseXML As String) As CancelaNET.CLS_ComprobanteInfo.eEstatusCancelacion
+                                                ByRef AcuseXML As String) As Facturak.CLS_ComprobanteInfo.eEstatusCancelacion
 
         Dim CancelacionSat As Facturak.EntityObjects.CLS_CfdiStatusInfo = Nothing
         Dim cancelacionFac As CFDLib.Bussines.FacturaHandler.CfdiStatusInfo

@@ -1,6 +1,7 @@
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET.EntityObjects
 Imports LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info
 Imports LORVAVEX.PROCNASA.BackgroundTask
+Imports LORVAVEX.MINETRA.Satelites.Facturak
 
 Partial Public Class CancelacionForm
     Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
@@ -277,7 +278,7 @@ Partial Public Class CancelacionForm
             End If
             ' ComprobanteBookId was read as a string and is converted here. A non-numeric value
             ' throws and is reported by the catch.
-            MOD_Funciones.VerFormato(ProjectId, guid, CInt(ComprobanteBookId), If(TipoPendiente = eTipoCancelacion.Clientes, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.RecepsoftV2), True)
+            CancelaNET.MOD_Funciones.VerFormato(ProjectId, guid, CInt(ComprobanteBookId), If(TipoPendiente = eTipoCancelacion.Clientes, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.RecepsoftV2), True)
         Catch ex As Exception
             If SplashForm.IsSplashFormVisible Then
                 SplashForm.CloseWaitForm()
@@ -342,7 +343,7 @@ Partial Public Class CancelacionForm
             cGeneralConfig = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.Facturak.CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
             ' Uses the same module choice as the printable format: Guardata for customers,
             ' RecepsoftV2 for suppliers.
-            Dim Xml = MOD_Funciones.GetXml(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {
+            Dim Xml = CancelaNET.MOD_Funciones.GetXml(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {
                 {MOD_Funciones.eCFDModules.Guardata, cGeneralConfig.IdGuardataProject}
             }, guid, ComprobanteBookId, If(TipoPendiente = eTipoCancelacion.Clientes, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.RecepsoftV2), True)
             If SplashForm.IsSplashFormVisible Then
@@ -416,7 +417,7 @@ Partial Public Class CancelacionForm
             ChangeConfig99ConnectionByRFC(RFC)
             Dim cGeneralConfig As LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.Facturak.CLS_GeneralConfigInfo
             cGeneralConfig = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.Facturak.CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
-            Dim AcuseXml = MOD_Funciones.GetAcuseCancelado(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {
+            Dim AcuseXml = CancelaNET.MOD_Funciones.GetAcuseCancelado(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {
                 {MOD_Funciones.eCFDModules.Guardata, cGeneralConfig.IdGuardataProject}
             }, guid, ComprobanteBookId, If(TipoPendiente = eTipoCancelacion.Clientes, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.RecepsoftV2), True)
             If SplashForm.IsSplashFormVisible Then

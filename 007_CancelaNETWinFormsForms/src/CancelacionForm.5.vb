@@ -272,7 +272,7 @@ Partial Public Class CancelacionForm
             Dim dtHeaderAll = New DataTable()
             Dim dtDetailsAll = New DataTable()
 
-            For Each _Project In CancelacionConfigInfo.ProjectsConfig
+            For Each _Project As CancelacionConfigProjectsConfig In CancelacionConfigInfo.ProjectsConfig
 
                 ' This rewrites the global connection settings, so the BAL created on the next
                 ' line reads this company's database.

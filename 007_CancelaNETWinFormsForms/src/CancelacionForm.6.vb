@@ -239,7 +239,7 @@ Partial Public Class CancelacionForm
 
             ' Builds a quoted, comma-separated list for the DataTable IN filter, skipping blank
             ' UUIDs. For example, two UUIDs a and b give 'a','b'.
-            For Each UUID In UUIDList
+            For Each UUID As String In UUIDList
 
                 If Not String.IsNullOrWhiteSpace(UUID) Then
                     If Not String.IsNullOrWhiteSpace(FiltroStr) Then FiltroStr &= ","
@@ -552,7 +552,7 @@ Partial Public Class CancelacionForm
                 ' the launch fails.
                 EnviarUUID = String.Empty
                 Dim p As New Process()
-                p.StartInfo.FileName = Path.Combine(Application.StartupPath, "AuditaNET.exe")
+                p.StartInfo.FileName = System.IO.Path.Combine(Application.StartupPath, "AuditaNET.exe")
                 p.StartInfo.Arguments = arguments
                 p.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                 p.Start()

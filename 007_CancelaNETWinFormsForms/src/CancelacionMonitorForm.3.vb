@@ -87,7 +87,7 @@ Partial Public Class CancelacionMonitorForm
 
                 ' The last-but-one argument is 3 for emitted and 2 otherwise. GetXml and
                 ' GetAcuseCancelado receive the same mapping, so keep the three calls aligned.
-                MOD_Funciones.VerFormato(Docs, UUID, CInt(ComprobanteBookId), If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.Emitida, 3, 2), True) 'Ver PDF
+                CancelaNET.MOD_Funciones.VerFormato(Docs, UUID, CInt(ComprobanteBookId), If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.Emitida, 3, 2), True) 'Ver PDF
 
             Catch ex As Exception
                 If splashManager.IsSplashFormVisible Then splashManager.CloseWaitForm()
@@ -160,7 +160,7 @@ Partial Public Class CancelacionMonitorForm
 
                 Dim Docs = New Dictionary(Of MOD_Funciones.eCFDModules, Integer)
                 Docs.Add(MOD_Funciones.eCFDModules.Guardata, eFacturasConfig.IdGuardataProject)
-                Dim cfdiXml As String = MOD_Funciones.GetXml(Docs, UUID, ComprobanteBookId, If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.Emitida, 3, 2), True)
+                Dim cfdiXml As String = CancelaNET.MOD_Funciones.GetXml(Docs, UUID, ComprobanteBookId, If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.Emitida, 3, 2), True)
 
                 If splashManager.IsSplashFormVisible Then splashManager.CloseWaitForm()
 
@@ -238,7 +238,7 @@ Partial Public Class CancelacionMonitorForm
                 Dim Docs = New Dictionary(Of MOD_Funciones.eCFDModules, Integer)
                 Docs.Add(MOD_Funciones.eCFDModules.Guardata, eFacturasConfig.IdGuardataProject)
                 ' The cancellation receipt XML is shown in the same viewer as the invoice XML.
-                Dim cfdiXml As String = MOD_Funciones.GetAcuseCancelado(Docs, UUID, ComprobanteBookId, If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.Emitida, 3, 2), True)
+                Dim cfdiXml As String = CancelaNET.MOD_Funciones.GetAcuseCancelado(Docs, UUID, ComprobanteBookId, If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.Emitida, 3, 2), True)
 
                 If splashManager.IsSplashFormVisible Then splashManager.CloseWaitForm()
 

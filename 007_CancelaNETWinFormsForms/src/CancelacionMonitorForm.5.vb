@@ -79,7 +79,7 @@ Partial Public Class CancelacionMonitorForm
 
                     columnindex.ToString()
 
-                    Dim generalConfig As CLS_GeneralConfigInfo = New CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
+                    Dim generalConfig As CLS_GeneralConfigInfo = New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
 
                     ' The same flag is written to every row, so grouping by this column gives one
                     ' group. Nothing here hides or ungroups the column again when the flag is
@@ -418,7 +418,7 @@ Partial Public Class CancelacionMonitorForm
 
                         Case "GUARDATA"
                             If hasgmaestra Then
-                                Dim gmaestraInfo As CLS_gMaestraInfo = gMaestraBAL.GetEntityObjectsByUUID(facturaPendiente.UUID, GuardataConnectionString)
+                                Dim gmaestraInfo As LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_gMaestraInfo = gMaestraBAL.GetEntityObjectsByUUID(facturaPendiente.UUID, GuardataConnectionString)
                                 If gmaestraInfo IsNot Nothing Then
                                     facturaPendiente.TipoComprobante = gmaestraInfo.TipoComprobante.ToString.Substring(0, 1).ToUpper()
                                     facturaPendiente.FechaEmision = gmaestraInfo.FechaFacturacion

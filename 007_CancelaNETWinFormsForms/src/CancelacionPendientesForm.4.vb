@@ -114,7 +114,7 @@ Partial Public Class CancelacionPendientesForm
             ' can still change it.
             If String.IsNullOrWhiteSpace(Email) Then Email = LoadSupplierEmail(FacturaCancelacion.RFCEmisor)
             qMsg = $"¿ACEPTAR la cancelación del comprobante [Serie: {FacturaCancelacion.FolioSerie}] [Folio: {FacturaCancelacion.FolioNumber}] [Proveedor: {FacturaCancelacion.RFCEmisor}]?"
-            Dim FormRespuesta As New CancelacionRespuestaForm With {.Email = Email, .QuestionMssg = qMsg}
+            Dim FormRespuesta As New xCNC120010 With {.Email = Email, .QuestionMssg = qMsg}
             ' Any result other than Yes ends here without contacting SAT or the supplier.
             If FormRespuesta.ShowDialog() <> DialogResult.Yes Then
                 Exit Sub
@@ -253,7 +253,7 @@ Partial Public Class CancelacionPendientesForm
             Email = FacturasGridView.GetRowCellValue(iRowInx, "EmailEmisor".ToUpper).ToString()
             If String.IsNullOrWhiteSpace(Email) Then Email = LoadSupplierEmail(FacturaCancelacion.RFCEmisor)
             qMsg = $"¿RECHAZAR la cancelación del comprobante [Serie: {FacturaCancelacion.FolioSerie}] [Folio: {FacturaCancelacion.FolioNumber}] [Proveedor: {FacturaCancelacion.RFCEmisor}]?"
-            Dim FormRespuesta As New CancelacionRespuestaForm With {.Email = Email, .QuestionMssg = qMsg}
+            Dim FormRespuesta As New xCNC120010 With {.Email = Email, .QuestionMssg = qMsg}
             If FormRespuesta.ShowDialog() <> DialogResult.Yes Then
                 Exit Sub
             End If

@@ -198,7 +198,7 @@ Partial Public Class CancelacionPendientesForm
 
                         Case "GUARDATA"
                             If (BookGuardata) Then
-                                Dim G_COMP As LORVAVEX.MINETRA.Satelites.Facturak.Entity.CLS_gMaestraInfo = BOOK_MAESTRA.GetEntityObjectsByUUID(ITM.UUID, ConnString)
+                                Dim G_COMP As LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_gMaestraInfo = BOOK_MAESTRA.GetEntityObjectsByUUID(ITM.UUID, ConnString)
 
                                 If (Not G_COMP Is Nothing) Then
 

@@ -424,7 +424,7 @@ Partial Public Class CancellationForm
                 ' Every ribbon group, both date pickers and the search button are disabled during
                 ' the export. Finally re-enables them even if the export fails.
                 EnableButtons(False)
-                If (ComprobantesGridControl IsNot Nothing) Then CLS_Excel.ExportAndOpenExcelFile(ComprobantesGridControl)
+                If (ComprobantesGridControl IsNot Nothing) Then LORVAVEX.MINETRA.WinForms.Common.Classes.CLS_Excel.ExportAndOpenExcelFile(ComprobantesGridControl)
 
             Catch ex As Exception
                 MessageBox.Show(String.Format("ExcelBarButtonItem_ItemClick: {0}", ex.Message), "Informacion",

@@ -20,6 +20,7 @@ Imports LORVAVEX.MINETRA.WinForms
 Imports LORVAVEX.PROCNASA
 Imports LORVAVEX.PROCNASA.Controls
 Imports LORVAVEX.PROCNASA.EntityObjects
+Imports LORVAVEX.MINETRA.Satelites.Facturak
 
 Partial Public Class CancellationForm
     Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
@@ -113,13 +114,13 @@ Partial Public Class CancellationForm
                     ' message.
                     Select Case ConfigSource.ToUpper()
                         Case "AUDITANET", "SAT"
-                            MOD_Funciones.VerFormato(Modules, UUID, ComprobanteBookId, MOD_Funciones.eCFDModules.AuditaNet, True)
+                            CancelaNET.MOD_Funciones.VerFormato(Modules, UUID, ComprobanteBookId, MOD_Funciones.eCFDModules.AuditaNet, True)
                         Case "GUARDATA"
-                            MOD_Funciones.VerFormato(Modules, UUID, ComprobanteBookId, MOD_Funciones.eCFDModules.Guardata, True)
+                            CancelaNET.MOD_Funciones.VerFormato(Modules, UUID, ComprobanteBookId, MOD_Funciones.eCFDModules.Guardata, True)
                         Case "VALIDANET"
-                            MOD_Funciones.VerFormato(Modules, UUID, ComprobanteBookId, MOD_Funciones.eCFDModules.ValidaNet, True)
+                            CancelaNET.MOD_Funciones.VerFormato(Modules, UUID, ComprobanteBookId, MOD_Funciones.eCFDModules.ValidaNet, True)
                         Case "FACTURAK"
-                            MOD_Funciones.VerFormato(Modules, UUID, ComprobanteBookId, MOD_Funciones.eCFDModules.Facturak, True)
+                            CancelaNET.MOD_Funciones.VerFormato(Modules, UUID, ComprobanteBookId, MOD_Funciones.eCFDModules.Facturak, True)
                     End Select
                 Else
                     MessageBox.Show("No se ha configurado el origen de datos, por tal motivo no es posible visualizar el PDF.", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -146,13 +146,13 @@ Partial Public Class CancellationForm
                             Select Case dataSource.ToUpper
                                 Case "AUDITANET",
                                      "SAT"
-                                    cfdXML = MOD_Funciones.GetXml(projectIds, UUID, ComprobanteBookId, MOD_Funciones.eCFDModules.AuditaNet, True)
+                                    cfdXML = CancelaNET.MOD_Funciones.GetXml(projectIds, UUID, ComprobanteBookId, MOD_Funciones.eCFDModules.AuditaNet, True)
                                 Case "GUARDATA"
-                                    cfdXML = MOD_Funciones.GetXml(projectIds, UUID, ComprobanteBookId, MOD_Funciones.eCFDModules.Guardata, True)
+                                    cfdXML = CancelaNET.MOD_Funciones.GetXml(projectIds, UUID, ComprobanteBookId, MOD_Funciones.eCFDModules.Guardata, True)
                                 Case "VALIDANET"
-                                    cfdXML = MOD_Funciones.GetXml(projectIds, UUID, ComprobanteBookId, MOD_Funciones.eCFDModules.ValidaNet, True)
+                                    cfdXML = CancelaNET.MOD_Funciones.GetXml(projectIds, UUID, ComprobanteBookId, MOD_Funciones.eCFDModules.ValidaNet, True)
                                 Case "FACTURAK"
-                                    cfdXML = MOD_Funciones.GetXml(projectIds, UUID, ComprobanteBookId, MOD_Funciones.eCFDModules.Facturak, True)
+                                    cfdXML = CancelaNET.MOD_Funciones.GetXml(projectIds, UUID, ComprobanteBookId, MOD_Funciones.eCFDModules.Facturak, True)
                             End Select
 
                             Me.splash.Invoke(New Action(Sub() Me.splash.Hide()))

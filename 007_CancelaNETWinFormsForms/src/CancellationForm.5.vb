@@ -96,7 +96,7 @@ Partial Public Class CancellationForm
                 Await taskResult
                 splash.SetDescription("Recargando datos...")
                 Dim taskResultReload = Task.Run(Function()
-                                                    Dim tResult = ReloadData()
+                                                    Dim tResult = TryReloadData()
                                                     Return tResult
                                                 End Function)
                 Await taskResultReload

@@ -258,7 +258,7 @@ Public Class CancellationResponseForm
                             ' are never cached, so they are looked up again for each of their
                             ' requests.
                             Dim _Dic_SupplierEmail As New Dictionary(Of String, String)
-                            Dim _FacturasCancelacion_BAL As New CLS_FacturasCancelacion_BAL()
+                            Dim _FacturasCancelacion_BAL As New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_FacturasCancelacion_BAL()
                             Dim _Supplier_Bal As New CLS_SupplierBAL()
                             Dim _Supplier_Info As CLS_SupplierInfo
                             For Each uuidRow In rowsUUID

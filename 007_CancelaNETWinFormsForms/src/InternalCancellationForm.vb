@@ -154,7 +154,7 @@ Public Class InternalCancellationForm
             ' fields stay empty but are still disabled.
             If Me.esConsulta Then
 
-                Dim cls_FacturasCancelacion_BAL As New CLS_FacturasCancelacion_BAL
+                Dim cls_FacturasCancelacion_BAL As New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_FacturasCancelacion_BAL
                 Dim oCLS_Facturas_Cancelacion_Info As New CLS_Facturas_Cancelacion_Info
 
                 oCLS_Facturas_Cancelacion_Info = cls_FacturasCancelacion_BAL.GetCancelacionInfo(Me.UUIDToCancel)

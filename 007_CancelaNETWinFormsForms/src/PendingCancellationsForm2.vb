@@ -8,6 +8,7 @@ Imports DevExpress.XtraBars
 Imports DevExpress.XtraGrid
 Imports DevExpress.XtraGrid.Columns
 Imports DevExpress.XtraGrid.Views.Grid
+Imports LORVAVEX.MINETRA.Satelites.Facturak
 
 Public Class PendingCancellationsForm2
     Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
@@ -384,7 +385,7 @@ Public Class PendingCancellationsForm2
                 Dim execProjects As New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {{MOD_Funciones.eCFDModules.Guardata, GeneralConfigInfo.IdGuardataProject}}
                 ' Closed before VerFormato so the viewer does not open behind the wait form.
                 If SplashScreenManager.IsSplashFormVisible Then SplashScreenManager.CloseWaitForm()
-                MOD_Funciones.VerFormato(execProjects, UUID, CInt(ComprobanteBookId), If(TipoPendiente = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.Clientes, MOD_Funciones.eCFDModules.eFacturas, MOD_Funciones.eCFDModules.AuditaNet), True)
+                CancelaNET.MOD_Funciones.VerFormato(execProjects, UUID, CInt(ComprobanteBookId), If(TipoPendiente = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.Clientes, MOD_Funciones.eCFDModules.eFacturas, MOD_Funciones.eCFDModules.AuditaNet), True)
             Catch ex As Exception
                 If SplashScreenManager.IsSplashFormVisible Then SplashScreenManager.CloseWaitForm()
                 MessageBox.Show($"{NameOf(VerPDFBarButtonItem_ItemClick)}: {ex.Message}", "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -435,7 +436,7 @@ Public Class PendingCancellationsForm2
 
                 ChangeConfig99ConnectionByRFC(RFC)
                 Dim GeneralConfigInfo As LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.Facturak.CLS_GeneralConfigInfo = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.Facturak.CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
-                Dim documentXml As String = MOD_Funciones.GetXml(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {{MOD_Funciones.eCFDModules.Guardata, GeneralConfigInfo.IdGuardataProject}}, UUID, ComprobanteBookId, If(TipoPendiente = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.Clientes, MOD_Funciones.eCFDModules.eFacturas, MOD_Funciones.eCFDModules.AuditaNet), True)
+                Dim documentXml As String = CancelaNET.MOD_Funciones.GetXml(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {{MOD_Funciones.eCFDModules.Guardata, GeneralConfigInfo.IdGuardataProject}}, UUID, ComprobanteBookId, If(TipoPendiente = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.Clientes, MOD_Funciones.eCFDModules.eFacturas, MOD_Funciones.eCFDModules.AuditaNet), True)
                 If SplashScreenManager.IsSplashFormVisible Then SplashScreenManager.CloseWaitForm()
 
                 ' The XML is wrapped in a ComprobanteInfo because AcuseXmlForm takes the document
@@ -494,7 +495,7 @@ Public Class PendingCancellationsForm2
 
                 ChangeConfig99ConnectionByRFC(RFC)
                 Dim GeneralConfigInfo As LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.Facturak.CLS_GeneralConfigInfo = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.Facturak.CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
-                Dim documentXml As String = MOD_Funciones.GetAcuseCancelado(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {{MOD_Funciones.eCFDModules.Guardata, GeneralConfigInfo.IdGuardataProject}}, UUID, ComprobanteBookId, If(TipoPendiente = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.Clientes, MOD_Funciones.eCFDModules.eFacturas, MOD_Funciones.eCFDModules.AuditaNet), True)
+                Dim documentXml As String = CancelaNET.MOD_Funciones.GetAcuseCancelado(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {{MOD_Funciones.eCFDModules.Guardata, GeneralConfigInfo.IdGuardataProject}}, UUID, ComprobanteBookId, If(TipoPendiente = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.Clientes, MOD_Funciones.eCFDModules.eFacturas, MOD_Funciones.eCFDModules.AuditaNet), True)
                 If SplashScreenManager.IsSplashFormVisible Then SplashScreenManager.CloseWaitForm()
 
                 Dim tmfrm As Form = New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.xFEC750010(New LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo() With {.CFDXML = documentXml})
@@ -1183,7 +1184,7 @@ Public Class PendingCancellationsForm2
                             End If
                         Case "GUARDATA"
                             If Not ExistsGuardataBook Then Continue For
-                            Dim gMaestraInfo As LORVAVEX.MINETRA.Satelites.Facturak.Entity.CLS_gMaestraInfo = gMaestraBAL.GetEntityObjectsByUUID(CancelacionInfo.UUID, ProjectConnectionString)
+                            Dim gMaestraInfo As LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_gMaestraInfo = gMaestraBAL.GetEntityObjectsByUUID(CancelacionInfo.UUID, ProjectConnectionString)
                             If gMaestraInfo IsNot Nothing Then
                                 CancelacionInfo.TipoComprobante = gMaestraInfo.TipoComprobante.ToString.Substring(0, 1).ToUpper
                                 CancelacionInfo.FechaEmision = gMaestraInfo.FechaFacturacion

@@ -451,7 +451,7 @@ Public Class xCNP110011
                 Dim GeneralConfig As CLS_GeneralConfigInfo = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.Facturak.CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
                 Dim XML As String
 
-                XML = MOD_Funciones.GetXml(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {{MOD_Funciones.eCFDModules.Guardata, GeneralConfig.IdGuardataProject}}, UUID,
+                XML = CancelaNET.MOD_Funciones.GetXml(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {{MOD_Funciones.eCFDModules.Guardata, GeneralConfig.IdGuardataProject}}, UUID,
                                            ComprobanteBookId, If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.CanceladosPorLosClientes, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.ValidaNet), True)
 
                 If SplashScreenManager.IsSplashFormVisible Then
@@ -532,7 +532,7 @@ Public Class xCNP110011
                 Dim GeneralConfig As CLS_GeneralConfigInfo = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.Facturak.CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
                 Dim XML As String
 
-                XML = MOD_Funciones.GetAcuseCancelado(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {{MOD_Funciones.eCFDModules.Guardata, GeneralConfig.IdGuardataProject}}, UUID,
+                XML = CancelaNET.MOD_Funciones.GetAcuseCancelado(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {{MOD_Funciones.eCFDModules.Guardata, GeneralConfig.IdGuardataProject}}, UUID,
                                            ComprobanteBookId, If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.CanceladosPorLosClientes, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.ValidaNet), True)
 
                 If SplashScreenManager.IsSplashFormVisible Then

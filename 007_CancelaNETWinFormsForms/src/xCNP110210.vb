@@ -614,7 +614,7 @@ Public Class xCNP110210
                 ' shows.
                 If WCF.IsSplashFormVisible Then WCF.CloseWaitForm()
 
-                MOD_Funciones.VerFormato(projectIds, UUID, cbid, If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.eCancelacionesPendientesPorResponderCliente, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.Audita), True)
+                CancelaNET.MOD_Funciones.VerFormato(projectIds, UUID, cbid, If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.eCancelacionesPendientesPorResponderCliente, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.Audita), True)
 
                 Exit Sub
 
@@ -683,7 +683,7 @@ Public Class xCNP110210
                 Dim projectIds As New Dictionary(Of MOD_Funciones.eCFDModules, Integer)
                 projectIds.Add(eCFDModules.Guardata, GeneralConfigInfo.IdGuardataProject)
 
-                Dim xml = MOD_Funciones.GetXml(projectIds, UUID, cbid, If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.eCancelacionesPendientesPorResponderCliente, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.Audita), True)
+                Dim xml = CancelaNET.MOD_Funciones.GetXml(projectIds, UUID, cbid, If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.eCancelacionesPendientesPorResponderCliente, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.Audita), True)
 
                 If WCF.IsSplashFormVisible Then WCF.CloseWaitForm()
 
@@ -760,7 +760,7 @@ Public Class xCNP110210
                 Dim projectIds As New Dictionary(Of MOD_Funciones.eCFDModules, Integer)
                 projectIds.Add(eCFDModules.Guardata, GeneralConfigInfo.IdGuardataProject)
 
-                Dim AcuseXml = MOD_Funciones.GetAcuseCancelado(projectIds, UUID, cbid, If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.eCancelacionesPendientesPorResponderCliente, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.Audita), True)
+                Dim AcuseXml = CancelaNET.MOD_Funciones.GetAcuseCancelado(projectIds, UUID, cbid, If(TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.eCancelacionesPendientesPorResponderCliente, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.Audita), True)
 
                 If WCF.IsSplashFormVisible Then WCF.CloseWaitForm()
 
@@ -982,7 +982,7 @@ Public Class xCNP110210
 
             Try
                 If Not FacturasGridControl Is Nothing AndAlso Not FacturasGridControl.DataSource Is Nothing Then
-                    CLS_Excel.ExportAndOpenExcelFile(FacturasGridControl)
+                    LORVAVEX.MINETRA.WinForms.Common.Classes.CLS_Excel.ExportAndOpenExcelFile(FacturasGridControl)
                 End If
 
                 Exit Sub

@@ -15,6 +15,7 @@ Imports DevExpress.XtraSplashScreen
 Imports System.IO
 Imports System.Threading
 Imports LORVAVEX.MINETRA.WinForms
+Imports LORVAVEX.MINETRA.Satelites.Facturak
 
 Public Class xCNR100011
 
@@ -413,7 +414,7 @@ Public Class xCNR100011
                     ' The switch must come before LoadGeneralConfiguracion, so the Guardata
                     ' project id is read under the row's project.
                     ChangeConfig99ConnectionByRFC(RFC)
-                    Dim configGeneralInfo As LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.Facturak.CLS_GeneralConfigInfo = New CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
+                    Dim configGeneralInfo As LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.Facturak.CLS_GeneralConfigInfo = New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
 
                     Dim projectIds As New Dictionary(Of eCFDModules, Integer)
                     projectIds.Add(eCFDModules.Guardata, configGeneralInfo.IdGuardataProject)
@@ -488,7 +489,7 @@ Public Class xCNR100011
                     Dim Id As Integer = CType(ComprobantesGridView.GetRowCellValue(RowIndex, "ComprobanteBookId"), Integer)
 
                     ChangeConfig99ConnectionByRFC(RFC)
-                    Dim configGeneralInfo As LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.Facturak.CLS_GeneralConfigInfo = New CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
+                    Dim configGeneralInfo As LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.Facturak.CLS_GeneralConfigInfo = New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
 
                     Dim projectIds As New Dictionary(Of eCFDModules, Integer)
                     projectIds.Add(eCFDModules.Guardata, configGeneralInfo.IdGuardataProject)

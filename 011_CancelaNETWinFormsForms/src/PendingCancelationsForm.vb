@@ -355,7 +355,7 @@ Public Class PendingCancelationsForm
                 Dim GuardataModule As MOD_Funciones.eCFDModules = If(Me.TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.PorCancelarPorCliente, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.ValidaNet)
                 ' ComprobanteBookId must convert to Integer. Entries completed from the AUDITANET
                 ' or GUARDATA sources carry 0.
-                MOD_Funciones.VerFormato(ProjectsDictionary, UUID, CType(ComprobanteBookId, Integer), GuardataModule, True)
+                CancelaNET.MOD_Funciones.VerFormato(ProjectsDictionary, UUID, CType(ComprobanteBookId, Integer), GuardataModule, True)
 
             Catch ex As Exception
                 If SplashScreen1.IsSplashFormVisible Then SplashScreen1.CloseWaitForm()
@@ -407,7 +407,7 @@ Public Class PendingCancelationsForm
                 Dim bal As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.Facturak.CLS_GeneralConfigBAL
                 Dim generalConfig As CLS_GeneralConfigInfo = bal.LoadGeneralConfiguracion
 
-                Dim XmlContent As String = MOD_Funciones.GetXml(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {{MOD_Funciones.eCFDModules.Guardata, generalConfig.IdGuardataProject}},
+                Dim XmlContent As String = CancelaNET.MOD_Funciones.GetXml(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {{MOD_Funciones.eCFDModules.Guardata, generalConfig.IdGuardataProject}},
                                                 uuid,
                                                 idBook,
                                                 If(Me.TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.PorCancelarPorCliente, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.ValidaNet),
@@ -472,7 +472,7 @@ Public Class PendingCancelationsForm
                 Dim bal As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.Facturak.CLS_GeneralConfigBAL
                 Dim generalConfig As CLS_GeneralConfigInfo = bal.LoadGeneralConfiguracion
 
-                Dim AcuseXmlContent As String = MOD_Funciones.GetAcuseCancelado(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {{MOD_Funciones.eCFDModules.Guardata, generalConfig.IdGuardataProject}},
+                Dim AcuseXmlContent As String = CancelaNET.MOD_Funciones.GetAcuseCancelado(New Dictionary(Of MOD_Funciones.eCFDModules, Integer) From {{MOD_Funciones.eCFDModules.Guardata, generalConfig.IdGuardataProject}},
                                                 uuid,
                                                 idBook,
                                                 If(Me.TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.PorCancelarPorCliente, MOD_Funciones.eCFDModules.Guardata, MOD_Funciones.eCFDModules.ValidaNet),
@@ -1118,7 +1118,7 @@ Public Class PendingCancelationsForm
                         Case "GUARDATA"
                             If ExisteGuardata Then
                                 'Se buscara el comprobante en el gMaestra
-                                Dim Comprobante As LORVAVEX.MINETRA.Satelites.Facturak.Entity.CLS_gMaestraInfo = gMaestraBal.GetEntityObjectsByUUID(pendiente.UUID, projectConnectionString)
+                                Dim Comprobante As LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_gMaestraInfo = gMaestraBal.GetEntityObjectsByUUID(pendiente.UUID, projectConnectionString)
                                 If Not Comprobante Is Nothing Then
                                     pendiente.TipoComprobante = Comprobante.TipoComprobante.ToString.Substring(0, 1).ToUpper
                                     pendiente.FechaEmision = Comprobante.FechaFacturacion
@@ -1423,7 +1423,7 @@ Public Class PendingCancelationsForm
     Private Sub ShowDocumentationForm(uuid As String)
         Try
             ' Using disposes the form once its dialog closes.
-            Using xDocSupport = New DocumentationSupportForm
+            Using xDocSupport = New xCNP150010
                 xDocSupport.UUID = uuid
                 xDocSupport.ShowDialog()
             End Using

@@ -6,7 +6,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Namespace BusinessLayer
 
     ''' <summary>The issued CFDIs (eFact_CFD) and SAT's status of any CFDI.</summary>
-    Public Class CLS_ComprobanteBAL
+    Partial Public Class CLS_ComprobanteBAL
 
         Public Property ConnectionString As String = [GLOBAL].CONFIG.SystemConnectionString
 

@@ -80,6 +80,7 @@ Namespace EntityObjects
             EnCancelacion = CLS_ComprobanteInfo.eEstatusCancelacion.EnProceso
             enPendienteAuto = CLS_ComprobanteInfo.eEstatusCancelacion.EnProceso
             PreCancelado = CLS_ComprobanteInfo.eEstatusCancelacion.EnProceso
+            EnProcesoDeCancelacion = CLS_ComprobanteInfo.eEstatusCancelacion.EnProceso
         End Enum
 
         ''' <summary>The text kept in Estatus: the CFDI's state at SAT.</summary>

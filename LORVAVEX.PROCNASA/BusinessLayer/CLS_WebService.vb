@@ -8,7 +8,7 @@ Namespace BusinessLayer
     Public Class CLS_WebService
 
         ''' <summary>
-        ''' A SOAP 1.1 or 1.2 call over HTTP POST. The request is the caller's own text
+        ''' A SOAP 1.1 call over HTTP POST. The request is the caller's own text
         ''' (CustomSoapRequestString: a whole envelope, or only the body element, which is then
         ''' wrapped in an envelope) or, when that is empty, MethodName with its Params under
         ''' Xmlns. The outcome, good or bad, comes back in a WsResponseInfo.
@@ -17,9 +17,7 @@ Namespace BusinessLayer
 
             Public Enum eSoapVersion
                 Soap11 = 0
-                Soap12 = 1
                 v1_1 = Soap11
-                v1_2 = Soap12
             End Enum
 
             Public Class WsRequestInfo
@@ -76,12 +74,8 @@ Namespace BusinessLayer
                 Try
                     Dim http = CType(WebRequest.Create(Me.Url), HttpWebRequest)
                     http.Method = "POST"
-                    If Me.SoapVersion = eSoapVersion.Soap12 Then
-                        http.ContentType = "application/soap+xml; charset=utf-8; action=" & request.SoapAction
-                    Else
-                        http.ContentType = "text/xml; charset=utf-8"
-                        http.Headers.Add("SOAPAction", If(String.IsNullOrEmpty(request.SoapAction), """""", request.SoapAction))
-                    End If
+                    http.ContentType = "text/xml; charset=utf-8"
+                    http.Headers.Add("SOAPAction", If(String.IsNullOrEmpty(request.SoapAction), """""", request.SoapAction))
                     Dim data = Encoding.UTF8.GetBytes(result.RequestString)
                     http.ContentLength = data.Length
                     Using stream = http.GetRequestStream()
@@ -115,8 +109,7 @@ Namespace BusinessLayer
                 ElseIf body.IndexOf("Envelope", StringComparison.OrdinalIgnoreCase) >= 0 Then
                     Return body
                 End If
-                Dim envelopeNs = If(Me.SoapVersion = eSoapVersion.Soap12, "http://www.w3.org/2003/05/soap-envelope", "http://schemas.xmlsoap.org/soap/envelope/")
-                Return String.Format("<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:xsd=""http://www.w3.org/2001/XMLSchema"" xmlns:soap=""{0}""><soap:Body>{1}</soap:Body></soap:Envelope>", envelopeNs, body)
+                Return String.Format("<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:xsd=""http://www.w3.org/2001/XMLSchema"" xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body>{0}</soap:Body></soap:Envelope>", body)
             End Function
 
             Private Shared Function ReadBody(response As HttpWebResponse) As String
@@ -125,12 +118,12 @@ Namespace BusinessLayer
                 End Using
             End Function
 
-            ''' <summary>The faultstring (SOAP 1.1) or Reason/Text (SOAP 1.2) of a fault body; Nothing if none.</summary>
+            ''' <summary>The faultstring of a fault body; Nothing if none.</summary>
             Private Shared Function GetFaultText(body As String) As String
                 If String.IsNullOrWhiteSpace(body) Then Return Nothing
                 Try
                     Dim doc = XDocument.Parse(body)
-                    Dim fault = doc.Descendants().FirstOrDefault(Function(x) x.Name.LocalName = "faultstring" OrElse (x.Name.LocalName = "Text" AndAlso x.Parent IsNot Nothing AndAlso x.Parent.Name.LocalName = "Reason"))
+                    Dim fault = doc.Descendants().FirstOrDefault(Function(x) x.Name.LocalName = "faultstring")
                     Return If(fault Is Nothing OrElse String.IsNullOrWhiteSpace(fault.Value), Nothing, fault.Value.Trim())
                 Catch
                     Return Nothing

@@ -101,11 +101,47 @@ namespace DevExpress.Utils
         }
     }
 
-    /// <summary>Serialized images of an ImageCollection as a designer resource carries them.</summary>
+    /// <summary>The images of an ImageCollection as a designer resource carries them.</summary>
     [Serializable]
+    [TypeConverter(typeof(ImageCollectionStreamerConverter))]
     public class ImageCollectionStreamer
     {
         public List<Image> Images { get; } = new List<Image>();
+    }
+
+    /// <summary>Reads an ImageCollectionStreamer from resource bytes: zero or more PNG files one after another.</summary>
+    public class ImageCollectionStreamerConverter : TypeConverter
+    {
+        private static readonly byte[] Signature = { 137, 80, 78, 71, 13, 10, 26, 10 };
+
+        public override bool CanConvertFrom(ITypeDescriptorContext context, Type sourceType) =>
+            sourceType == typeof(byte[]) || base.CanConvertFrom(context, sourceType);
+
+        public override object ConvertFrom(ITypeDescriptorContext context, CultureInfo culture, object value)
+        {
+            if (!(value is byte[] bytes)) return base.ConvertFrom(context, culture, value);
+            var result = new ImageCollectionStreamer();
+            int pos = 0;
+            while (pos + Signature.Length <= bytes.Length)
+            {
+                for (int i = 0; i < Signature.Length; i++)
+                    if (bytes[pos + i] != Signature[i]) throw new FormatException("ImageCollectionStreamer: PNG image expected at byte " + pos + ".");
+                int end = pos + Signature.Length;
+                string type = "";
+                while (type != "IEND")
+                {
+                    if (end + 12 > bytes.Length) throw new FormatException("ImageCollectionStreamer: PNG image cut short.");
+                    int length = (bytes[end] << 24) | (bytes[end + 1] << 16) | (bytes[end + 2] << 8) | bytes[end + 3];
+                    type = System.Text.Encoding.ASCII.GetString(bytes, end + 4, 4);
+                    end += 12 + length;
+                }
+                using (var ms = new System.IO.MemoryStream(bytes, pos, end - pos))
+                using (var img = Image.FromStream(ms))
+                    result.Images.Add(new Bitmap(img));
+                pos = end;
+            }
+            return result;
+        }
     }
 
     /// <summary>The images of an ImageCollection, each with an optional key.</summary>

@@ -27,7 +27,7 @@ Public Class Project
             "Server=127.0.0.1," & Environment.GetEnvironmentVariable("CANCELANET_SQL_PORT"),
             "Username=" & Environment.GetEnvironmentVariable("CANCELANET_SQL_USER"),
             "Password=" & Environment.GetEnvironmentVariable("CANCELANET_SQL_PASSWORD"),
-            "DbSystem=" & ebook, "DbEstuder=" & ebook, "DbPass=" & pass, "ProjectName=DalneRa", "ProjectCode=1"})
+            "DbSystem=" & ebook, "DbEstuder=" & ebook, "DbPass=" & pass, "ProjectName=DalneRa", "ProjectCode=1", "LicenseCode=0"})
         [GLOBAL].CONFIG = New CLS_Config99("Lorvavex", Folder)
         [GLOBAL].CONFIG.Read()
         Execute(pass, "INSERT INTO dbUsuarios (LOGINPW, PASSPW, INICPW, NOMBREPW) VALUES ('dalnera', 'clave', 'PRU', 'Usuario de pruebas')")
@@ -46,7 +46,7 @@ Public Class Project
                 "FHA_ALTA datetime NULL, FHA_CAMBIO datetime NULL, USUARIO nvarchar(50) NULL, ULTIMOUSR nvarchar(50) NULL, ACTUALIZADO int NULL, " &
                 "NUMDOCPADRE int NULL, BLQPADRE int NULL, CONT_ENC int NULL, anio nvarchar(30) NULL, tipoinf nvarchar(30) NULL, cuenta nvarchar(30) NULL, " &
                 "depto nvarchar(30) NULL, sucursal nvarchar(30) NULL, cuentadepto nvarchar(30) NULL, nombremes nvarchar(20) NULL, " &
-                String.Join(", ", "sal00 t00 tmes tacu tmesant ene feb mar abr may jun jul ago sep oct nov dic".Split(" "c).Select(Function(c) c & " float NULL")) & ")")
+                String.Join(", ", "sal00 t00 tmes tacu tmesant ene feb mar abr may jun jul ago sep oct nov dic".Split(" "c).Concat(Enumerable.Range(1, 12).Select(Function(m) "TendMovtosMes" & m.ToString("00"))).Select(Function(c) c & " float NULL")) & ")")
         Execute(Sql, "INSERT INTO dbCONF_BLOQ (CVE_BLOQ, DES_BLOQ, FOL_ACT, FOL_INI, ESTATUS) VALUES (@p0, @p1, 1, 1, 'A')", id, name)
         Execute(Sql, "INSERT INTO dbMAESTRA (CVE_BLOQ, TAB_ENC, TAB_DET) VALUES (@p0, @p1, '')", id, table)
         For Each r In rows

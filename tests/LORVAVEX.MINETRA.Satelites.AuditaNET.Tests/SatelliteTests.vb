@@ -84,9 +84,12 @@ Public Class CertificateExpiryMailTests
     <Fact>
     Public Sub FielCloseToExpiryIsMailedToEveryAdministratorOnlyInsideTheWarningDays()
         Dim unused = TestDb.ConnectionString
-        TestDb.Execute("INSERT INTO dbCONFIG99 (ClientName, SmtpServer, SmtpPort, SmtpLogin, SmtpPass, SmtpSSL, AdministratorEmail) VALUES " &
-                       $"('Empresa de pruebas', '127.0.0.1', {Environment.GetEnvironmentVariable("CANCELANET_SMTP_PORT")}, 'avisos@empresa.test', '', 0, 'admin1@empresa.test;admin2@empresa.test')",
-                       TestDb.EstuderConnectionString)
+        Using conn As New SqlConnection(TestDb.EstuderConnectionString), cmd As New SqlCommand("INSERT INTO dbCONFIG99 (ClientName, SmtpServer, SmtpPort, SmtpLogin, SmtpPass, SmtpSSL, AdministratorEmail) VALUES " &
+                "('Empresa de pruebas', '127.0.0.1', @port, 'avisos@empresa.test', '', 0, 'admin1@empresa.test;admin2@empresa.test')", conn)
+            cmd.Parameters.AddWithValue("@port", CInt(Environment.GetEnvironmentVariable("CANCELANET_SMTP_PORT")))
+            conn.Open()
+            cmd.ExecuteNonQuery()
+        End Using
         TestDb.CreateBook(New CLS_BookStructure_FielTemporal_BAL().GetBookStructure("Tests"))
         Call New FielBAL().Save(New LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.EntityObjects.CLS_FielTemporalInfo With {
             .RFC = "XAXX010101000", .RutaCertificado = "fiel.cer", .RutaKey = "fiel.key", .ClavePrivada = "clave",

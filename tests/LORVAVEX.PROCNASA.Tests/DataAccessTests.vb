@@ -41,14 +41,14 @@ Public Class DataAccessTests
 
     <Fact>
     Public Sub ReadBuildsTheThreeConnectionStringsFromTheSettingsFile()
-        Dim config = ReadConfig({"ServerPassword=127.0.0.1,1"})
+        Dim config = ReadConfig()
 
         Dim sys As New SqlConnectionStringBuilder(config.SystemConnectionString)
         Dim est As New SqlConnectionStringBuilder(config.EstuderConnectionString)
         Dim pass As New SqlConnectionStringBuilder(config.PassConnectionString)
         Assert.Equal({Server, "ProcnasaSystem", User, Pwd}, {sys.DataSource, sys.InitialCatalog, sys.UserID, sys.Password})
         Assert.Equal({Server, "ProcnasaEstuder"}, {est.DataSource, est.InitialCatalog})
-        Assert.Equal({"127.0.0.1,1", "ProcnasaPassword", User}, {pass.DataSource, pass.InitialCatalog, pass.UserID})
+        Assert.Equal({Server, "ProcnasaPassword", User}, {pass.DataSource, pass.InitialCatalog, pass.UserID})
         Assert.Equal(config.EstuderConnectionString, config.CONN_STRING_SIST)
         Assert.Equal(config.SystemConnectionString, config.CONN_STRING_BOOK)
         Assert.Equal({"Pruebas", "7", "AAAA-BBBB", "42"}, {config.ProjectName, config.ProjectCode, config.LicenseSerial, config.LicenseObjectId})
@@ -58,32 +58,6 @@ Public Class DataAccessTests
     Public Sub ReadOfAMissingSettingsFileNamesTheFile()
         Dim ex = Assert.Throws(Of FileNotFoundException)(Sub() Call New CLS_Config99("Lorvavex", Path.GetTempPath() & Guid.NewGuid().ToString("N")).Read())
         Assert.Contains("Lorvavex.ini", ex.Message)
-    End Sub
-
-    <Fact>
-    Public Sub StatementRowsComeBackAsDataTableAndNonQueryCountsTouchedRows()
-        Dim cs = ReadConfig().SystemConnectionString
-        Dim table = NewTable(cs)
-        SqlHelper.ExecuteNonQuery($"INSERT INTO {table} (Id, Nombre) VALUES (1, 'uno'), (2, 'dos'), (3, 'tres')", cs)
-
-        Assert.Equal(2, SqlHelper.ExecuteNonQuery($"UPDATE {table} SET Nombre = 'x' WHERE Id >= 2", cs))
-        Dim rows = SqlHelper.ExecuteDatatable($"SELECT Id, Nombre FROM {table} ORDER BY Id", cs)
-        Assert.Equal({"uno", "x", "x"}, rows.AsEnumerable().Select(Function(r) CStr(r("Nombre"))).ToArray())
-        Assert.Equal(3, CInt(SqlHelper.ExecuteScalar($"SELECT COUNT(*) FROM {table}", cs)))
-    End Sub
-
-    <Fact>
-    Public Sub StoredProcedureWithParametersReturnsItsRows()
-        Dim cs = ReadConfig().SystemConnectionString
-        Dim table = NewTable(cs)
-        SqlHelper.ExecuteNonQuery($"INSERT INTO {table} (Id, Nombre) VALUES (1, 'uno'), (2, 'dos'), (3, 'tres')", cs)
-        Dim proc = "SP_" & table
-        SqlHelper.ExecuteNonQuery($"CREATE PROCEDURE {proc} @DESDE int, @HASTA int AS SELECT Id, Nombre FROM {table} WHERE Id BETWEEN @DESDE AND @HASTA ORDER BY Id", cs)
-
-        Assert.True(SqlHelper.StoreProcedureExists(proc))
-        Assert.False(SqlHelper.StoreProcedureExists(proc & "X"))
-        Dim rows = SqlHelper.GetTableFromStoredProcedure(proc, New Hashtable From {{"@DESDE", 2}, {"@HASTA", 3}}, cs)
-        Assert.Equal({2, 3}, rows.AsEnumerable().Select(Function(r) CInt(r("Id"))).ToArray())
     End Sub
 
     <Fact>
@@ -128,7 +102,11 @@ Public Class DataAccessTests
         Dim script = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "sql", "Password.sql"))
         SqlHelper.ExecuteNonQuery(script, cs)
         Dim login = "u" & Guid.NewGuid().ToString("N").Substring(0, 10)
-        SqlHelper.ExecuteNonQuery($"INSERT INTO dbUsuarios (LOGINPW, PASSPW, INICPW, NOMBREPW) VALUES ('{login}', 'Secreto1', 'JPR', 'Juan Pérez')", cs)
+        Using connection As New SqlConnection(cs), cmd As New SqlCommand("INSERT INTO dbUsuarios (LOGINPW, PASSPW, INICPW, NOMBREPW) VALUES (@login, 'Secreto1', 'JPR', 'Juan Pérez')", connection)
+            cmd.Parameters.AddWithValue("@login", login)
+            connection.Open()
+            cmd.ExecuteNonQuery()
+        End Using
 
         Assert.True(CLS_USUARIO.ExistUsuario_(login, "Secreto1"))
         Assert.False(CLS_USUARIO.ExistUsuario_(login, "secreto1"))

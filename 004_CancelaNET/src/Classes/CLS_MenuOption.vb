@@ -825,7 +825,7 @@ Public Class CLS_MenuOption
     Private Sub PerformOptionVerFormato()
         Try
             If Not Me.ParameterList Is Nothing AndAlso Me.ParameterList.Count >= 5 Then
-                Dim oProjectsList As New Dictionary(Of MOD_Funciones.eCFDModules, Integer)
+                Dim oProjectsList As New Dictionary(Of Facturak.MOD_Funciones.eCFDModules, Integer)
                 Dim itemSplit As String()
                 ' Parameter 0 holds "module,projectId" pairs separated by "|". For example,
                 ' "1,10|2,12" maps module 1 to 10 and module 2 to 12. Pairs with fewer than two
@@ -840,7 +840,7 @@ Public Class CLS_MenuOption
 
                 ' Parameters 1 to 4 are UUID, BookId, module and FindOnAllModules. The last
                 ' accepts "True"/"False" or a number, where any non-zero number means True.
-                MOD_Funciones.VerFormato(oProjectsList, Me.ParameterList(1), CInt(Me.ParameterList(2)), CType(Me.ParameterList(3), MOD_Funciones.eCFDModules), CType(Me.ParameterList(4), Boolean))
+                MOD_Funciones.VerFormato(oProjectsList, Me.ParameterList(1), CInt(Me.ParameterList(2)), CType(Me.ParameterList(3), Facturak.MOD_Funciones.eCFDModules), CType(Me.ParameterList(4), Boolean))
             Else
                 MessageBox.Show("No se cargaron los parámetros correctos. VERFORMATO [ProjectId] [UUID] [BookId] [Module] [FindOnAllModules]", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
@@ -859,7 +859,7 @@ Public Class CLS_MenuOption
     Private Sub PerformOptionVerXml()
         Try
             If Not Me.ParameterList Is Nothing AndAlso Me.ParameterList.Count >= 5 Then
-                Dim oProjectsList As New Dictionary(Of MOD_Funciones.eCFDModules, Integer)
+                Dim oProjectsList As New Dictionary(Of Facturak.MOD_Funciones.eCFDModules, Integer)
                 Dim itemSplit As String()
                 For Each projectModu As String In Me.ParameterList(0).Trim.Split(New String() {"|"}, StringSplitOptions.RemoveEmptyEntries)
                     itemSplit = projectModu.Split(New String() {","}, StringSplitOptions.RemoveEmptyEntries)
@@ -868,7 +868,7 @@ Public Class CLS_MenuOption
                     End If
                 Next
 
-                MOD_Funciones.VerXml(oProjectsList, Me.ParameterList(1), CInt(Me.ParameterList(2)), CType(Me.ParameterList(3), MOD_Funciones.eCFDModules), CType(Me.ParameterList(4), Boolean))
+                MOD_Funciones.VerXml(oProjectsList, Me.ParameterList(1), CInt(Me.ParameterList(2)), CType(Me.ParameterList(3), Facturak.MOD_Funciones.eCFDModules), CType(Me.ParameterList(4), Boolean))
             Else
                 MessageBox.Show("No se cargaron los parámetros correctos. VERFORMATO [ProjectId] [UUID] [BookId] [Module] [FindOnAllModules]", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
@@ -886,7 +886,7 @@ Public Class CLS_MenuOption
     Private Sub PerformOptionVerAcuse()
         Try
             If Not Me.ParameterList Is Nothing AndAlso Me.ParameterList.Count >= 5 Then
-                Dim oProjectsList As New Dictionary(Of MOD_Funciones.eCFDModules, Integer)
+                Dim oProjectsList As New Dictionary(Of Facturak.MOD_Funciones.eCFDModules, Integer)
                 Dim itemSplit As String()
                 For Each projectModu As String In Me.ParameterList(0).Trim.Split(New String() {"|"}, StringSplitOptions.RemoveEmptyEntries)
                     itemSplit = projectModu.Split(New String() {","}, StringSplitOptions.RemoveEmptyEntries)
@@ -895,7 +895,7 @@ Public Class CLS_MenuOption
                     End If
                 Next
 
-                MOD_Funciones.VerAcuseCancelado(oProjectsList, Me.ParameterList(1), CInt(Me.ParameterList(2)), CType(Me.ParameterList(3), MOD_Funciones.eCFDModules), CType(Me.ParameterList(4), Boolean))
+                MOD_Funciones.VerAcuseCancelado(oProjectsList, Me.ParameterList(1), CInt(Me.ParameterList(2)), CType(Me.ParameterList(3), Facturak.MOD_Funciones.eCFDModules), CType(Me.ParameterList(4), Boolean))
             Else
                 MessageBox.Show("No se cargaron los parámetros correctos. VERFORMATO [ProjectId] [UUID] [BookId] [Module] [FindOnAllModules]", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If

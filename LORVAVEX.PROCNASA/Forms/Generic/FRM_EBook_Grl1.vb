@@ -12,7 +12,7 @@ Namespace Forms.Generic
         Protected Friend WithEvents pnlPantalla As Panel
         Protected Friend WithEvents grpAreaTrabajo As GroupBox
         Protected Friend WithEvents grpBotones As GroupBox
-        Protected Friend WithEvents btnCancelar As Button
+        Public WithEvents btnCancelar As Button
         Protected Friend WithEvents stbEstatus As StatusBar
         Protected Friend WithEvents StbpnlEstatus As StatusBarPanel
         Protected Friend WithEvents StbpnlMensaje As StatusBarPanel

@@ -32,7 +32,7 @@ Public Class SatLoginForm
     Private SesionPage As Boolean = False
     '
     Dim CompanyInfo As New CoreFoundation.eBook.EntityObjects.DefaultBooks.CLS_CompanyInfo
-    Dim generalConfig As New Satelites.Facturak.EntityObjects.CLS_GeneralConfigInfo
+    Dim generalConfig As New CoreFoundation.eBook.EntityObjects.Facturak.CLS_GeneralConfigInfo
 
 #End Region
 
