@@ -28,6 +28,21 @@ Public Class CancellationJobTests
     End Function
 
     <Fact>
+    Public Sub GetCfdiStatusReturnsTheStoredStatusOrNotFound()
+        Dim uuid As String = Guid.NewGuid().ToString().ToUpperInvariant()
+        stands.AddCfdi(uuid, Proveedor, Receptor, 250.5, "Cancelable sin aceptación")
+
+        Dim known As CLS_CfdiStatusInfo = CLS_ComprobanteBAL.GetCfdiStatus(Proveedor, Receptor, 250.5, uuid)
+        Dim unknown As CLS_CfdiStatusInfo = CLS_ComprobanteBAL.GetCfdiStatus(Proveedor, Receptor, 250.5, Guid.NewGuid().ToString())
+
+        Assert.Equal("Vigente", known.Estado)
+        Assert.Equal(CLS_ComprobanteInfo.eEsCancelable.Cancelable_sin_aceptaci_n, CLS_CancelacionCFDI.GetEnumEsCancelable(known.EsCancelable))
+        Assert.StartsWith("S", known.CodigoEstatus)
+        Assert.Equal("No Encontrado", unknown.Estado)
+        Assert.StartsWith("N - 602", unknown.CodigoEstatus)
+    End Sub
+
+    <Fact>
     Public Sub AcceptingAPendingRequestMarksItAcceptedAtThePacAndInTheBook()
         Stands.NewProject(Receptor, True, 10)
         Dim uuid As String = SupplierRequest()

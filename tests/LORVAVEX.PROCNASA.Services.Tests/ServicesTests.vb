@@ -9,6 +9,74 @@ Imports Xunit
 
 Public Class ServicesTests
 
+    ' The mail job: a message sent the way the callers send it reaches the loopback SMTP sink
+    ' (aiosmtpd with a Maildir handler; port in CANCELANET_SMTP_PORT, folder in CANCELANET_SMTP_DIR).
+    <Fact>
+    Public Sub SendEmailMessageIsDeliveredToTheSmtpServer()
+        Dim port = CInt(Environment.GetEnvironmentVariable("CANCELANET_SMTP_PORT"))
+        Dim mailDir = Environment.GetEnvironmentVariable("CANCELANET_SMTP_DIR")
+        Assert.True(port > 0 AndAlso Directory.Exists(mailDir), "Start the SMTP sink and set CANCELANET_SMTP_PORT and CANCELANET_SMTP_DIR.")
+        Dim subject = "Cancelaciones " & Guid.NewGuid().ToString("N")
+        Dim attachment = Path.Combine(Path.GetTempPath(), subject.Replace(" ", "_") & ".txt")
+        File.WriteAllText(attachment, "adjunto")
+
+        CLS_Email.SendEmailMessage("127.0.0.1", port, "notificaciones@mail.example", "secreto",
+                                   "notificaciones@mail.example", "CancelaNET", New List(Of String) From {"admin@mail.example", "otro@mail.example"},
+                                   subject, "<p>Solicitud aceptada</p>", False, True, New List(Of String) From {attachment}, False)
+
+        Dim received As String = Nothing
+        For attempt = 1 To 50
+            received = Directory.GetFiles(Path.Combine(mailDir, "new")).Select(Function(f) File.ReadAllText(f)).FirstOrDefault(Function(t) t.Contains(subject))
+            If received IsNot Nothing Then Exit For
+            Thread.Sleep(100)
+        Next
+        Assert.NotNull(received)
+        Assert.Contains("admin@mail.example", received)
+        Assert.Contains("otro@mail.example", received)
+        Assert.Contains("text/html", received)
+        Assert.Contains(Convert.ToBase64String(Encoding.UTF8.GetBytes("<p>Solicitud aceptada</p>")), received)
+        Assert.Contains(Path.GetFileName(attachment), received)
+    End Sub
+
+    ' Settings keep the SMTP password encrypted and decrypt it before sending.
+    <Fact>
+    Public Sub EncryptThenDecryptGivesBackTheText()
+        Dim password = "Contraseña SMTP #1"
+        Dim stored = CLS_Encryption.Encrypt(password)
+
+        Assert.NotEqual(password, stored)
+        Assert.Equal(password, CLS_Encryption.Decrypt(stored))
+        Assert.Equal(password, CLS_Encryption.AES256_Decrypt(stored))
+        Assert.Equal(String.Empty, CLS_Encryption.Decrypt(String.Empty))
+    End Sub
+
+    ' The customer web service call as CLS_WELLARIO_BAL makes it: a full SOAP 1.1 envelope and
+    ' a quoted SOAPAction; the answer comes back with status 200.
+    <Fact>
+    Public Sub SoapCallReturnsTheServiceAnswer()
+        Dim answer = "<?xml version=""1.0""?><soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><ComprobarFacturasaCancelarResponse><estado>1</estado><mensaje>OK</mensaje></ComprobarFacturasaCancelarResponse></soap:Body></soap:Envelope>"
+        Dim seenAction As String = Nothing, seenBody As String = Nothing
+        Using server = LoopbackServer.Start(200, answer, Sub(action, body)
+                                                              seenAction = action
+                                                              seenBody = body
+                                                          End Sub)
+            Dim soap As New CLS_WebService.SOAP(server.Url, "http://ws.cliente.example", CLS_WebService.SOAP.eSoapVersion.Soap11)
+            Dim params As New Dictionary(Of String, String) From {{"UUID", "A1B2"}, {"emisor", "AT&T"}}
+            Dim request As New CLS_WebService.SOAP.WsRequestInfo With {.MethodName = "ComprobarFacturasaCancelar", .Params = params, .Encode = True, .SoapAction = """urn:ComprobarFacturasaCancelar"""}
+            request.CustomSoapRequestString = String.Format("<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/"" xmlns:wsn=""{0}""><soap:Body><wsn:{1}>{2}</wsn:{1}></soap:Body></soap:Envelope>",
+                                                            soap.Xmlns, request.MethodName, CLS_WebService.SOAP.GetParamsString(request.Params, request.Encode))
+
+            Dim response = soap.Invoke(request)
+
+            Assert.Equal(HttpStatusCode.OK, response.StatusCode)
+            Assert.Equal(answer, response.ResponseString)
+            Assert.Null(response.ResponseExceptionInfo)
+            Assert.Equal("""urn:ComprobarFacturasaCancelar""", seenAction)
+            Assert.Equal(request.CustomSoapRequestString, seenBody)
+            Assert.Contains("<emisor>AT&amp;T</emisor>", seenBody)
+        End Using
+    End Sub
+
     ' A service that answers with a SOAP fault: the status, the fault text and the body are
     ' reported, not thrown; a body-only request is sent inside an envelope.
     <Fact>
@@ -163,7 +231,7 @@ Public Class ServicesTests
                                                  seen(action, New String(buffer, 0, read))
                                                  Dim payload = Encoding.UTF8.GetBytes(body)
                                                  Dim head = Encoding.ASCII.GetBytes(String.Format("HTTP/1.1 {0} {1}" & vbCrLf & "Content-Type: text/xml; charset=utf-8" & vbCrLf & "Content-Length: {2}" & vbCrLf & "Connection: close" & vbCrLf & vbCrLf,
-                                                                                                 status, "Internal Server Error", payload.Length))
+                                                                                                 status, If(status = 200, "OK", "Internal Server Error"), payload.Length))
                                                  stream.Write(head, 0, head.Length)
                                                  stream.Write(payload, 0, payload.Length)
                                              End Using

@@ -61,6 +61,32 @@ Public Class DataAccessTests
     End Sub
 
     <Fact>
+    Public Sub StatementRowsComeBackAsDataTableAndNonQueryCountsTouchedRows()
+        Dim cs = ReadConfig().SystemConnectionString
+        Dim table = NewTable(cs)
+        SqlHelper.ExecuteNonQuery($"INSERT INTO {table} (Id, Nombre) VALUES (1, 'uno'), (2, 'dos'), (3, 'tres')", cs)
+
+        Assert.Equal(2, SqlHelper.ExecuteNonQuery($"UPDATE {table} SET Nombre = 'x' WHERE Id >= 2", cs))
+        Dim rows = SqlHelper.ExecuteDatatable($"SELECT Id, Nombre FROM {table} ORDER BY Id", cs)
+        Assert.Equal({"uno", "x", "x"}, rows.AsEnumerable().Select(Function(r) CStr(r("Nombre"))).ToArray())
+        Assert.Equal(3, CInt(SqlHelper.ExecuteScalar($"SELECT COUNT(*) FROM {table}", cs)))
+    End Sub
+
+    <Fact>
+    Public Sub StoredProcedureWithParametersReturnsItsRows()
+        Dim cs = ReadConfig().SystemConnectionString
+        Dim table = NewTable(cs)
+        SqlHelper.ExecuteNonQuery($"INSERT INTO {table} (Id, Nombre) VALUES (1, 'uno'), (2, 'dos'), (3, 'tres')", cs)
+        Dim proc = "SP_" & table
+        SqlHelper.ExecuteNonQuery($"CREATE PROCEDURE {proc} @DESDE int, @HASTA int AS SELECT Id, Nombre FROM {table} WHERE Id BETWEEN @DESDE AND @HASTA ORDER BY Id", cs)
+
+        Assert.True(SqlHelper.StoreProcedureExists(proc))
+        Assert.False(SqlHelper.StoreProcedureExists(proc & "X"))
+        Dim rows = SqlHelper.GetTableFromStoredProcedure(proc, New Hashtable From {{"@DESDE", 2}, {"@HASTA", 3}}, cs)
+        Assert.Equal({2, 3}, rows.AsEnumerable().Select(Function(r) CInt(r("Id"))).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub WorkInsideCHKConnectionsIsUndoneByRollBackAndKeptByCommit()
         Dim cs = ReadConfig().SystemConnectionString
         Dim table = NewTable(cs)
