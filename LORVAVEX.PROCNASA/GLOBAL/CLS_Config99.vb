@@ -2,7 +2,8 @@
 ''' Connection settings of the current project: one server login and three catalogs
 ''' (System/eBook, Estuder, Password), the project name and code and the licence values.
 ''' New CLS_Config99("Lorvavex", folder).Read() loads them from folder\Lorvavex.ini and builds
-''' the three connection strings (one server login for the three catalogs).
+''' the three connection strings. Estuder and Password catalogs may sit on their own server
+''' (ServerEstuder, UsernameEstuder, ...); when those keys are absent the main server login is used.
 ''' </summary>
 Public Class CLS_Config99
 
@@ -21,6 +22,12 @@ Public Class CLS_Config99
     Public Property Server As String = String.Empty
     Public Property Username As String = String.Empty
     Public Property Password As String = String.Empty
+    Public Property ServerEstuder As String = String.Empty
+    Public Property UsernameEstuder As String = String.Empty
+    Public Property PasswordEstuder As String = String.Empty
+    Public Property ServerPassword As String = String.Empty
+    Public Property UsernamePassword As String = String.Empty
+    Public Property PasswordPassword As String = String.Empty
     Public Property DbSystem As String = String.Empty
     Public Property DbEstuder As String = String.Empty
     Public Property DbPass As String = String.Empty
@@ -49,6 +56,12 @@ Public Class CLS_Config99
         Server = SettingsFile.GetValue(values, "Server")
         Username = SettingsFile.GetValue(values, "Username")
         Password = SettingsFile.GetValue(values, "Password")
+        ServerEstuder = SettingsFile.GetValue(values, "ServerEstuder", Server)
+        UsernameEstuder = SettingsFile.GetValue(values, "UsernameEstuder", Username)
+        PasswordEstuder = SettingsFile.GetValue(values, "PasswordEstuder", Password)
+        ServerPassword = SettingsFile.GetValue(values, "ServerPassword", Server)
+        UsernamePassword = SettingsFile.GetValue(values, "UsernamePassword", Username)
+        PasswordPassword = SettingsFile.GetValue(values, "PasswordPassword", Password)
         DbSystem = SettingsFile.GetValue(values, "DbSystem")
         DbEstuder = SettingsFile.GetValue(values, "DbEstuder")
         DbPass = SettingsFile.GetValue(values, "DbPass")
@@ -59,8 +72,8 @@ Public Class CLS_Config99
         LicenseCode = SettingsFile.GetValue(values, "LicenseCode")
 
         SystemConnectionString = DataAccess.SqlHelper.BuildSQLConnectionString(Server, Username, Password, DbSystem)
-        EstuderConnectionString = DataAccess.SqlHelper.BuildSQLConnectionString(Server, Username, Password, DbEstuder)
-        PassConnectionString = DataAccess.SqlHelper.BuildSQLConnectionString(Server, Username, Password, DbPass)
+        EstuderConnectionString = DataAccess.SqlHelper.BuildSQLConnectionString(ServerEstuder, UsernameEstuder, PasswordEstuder, DbEstuder)
+        PassConnectionString = DataAccess.SqlHelper.BuildSQLConnectionString(ServerPassword, UsernamePassword, PasswordPassword, DbPass)
         CONN_STRING_SIST = EstuderConnectionString
         CONN_STRING_PASS = PassConnectionString
         CONN_STRING_BOOK = SystemConnectionString

@@ -27,10 +27,10 @@ Friend Module SettingsFile
         Return values
     End Function
 
-    Friend Function GetValue(values As Dictionary(Of String, String), key As String) As String
+    Friend Function GetValue(values As Dictionary(Of String, String), key As String, Optional defaultValue As String = "") As String
         Dim value As String = Nothing
         If values.TryGetValue(key, value) AndAlso value.Length > 0 Then Return value
-        Return String.Empty
+        Return defaultValue
     End Function
 
 End Module

@@ -476,6 +476,8 @@ namespace DevExpress.XtraGrid.Views.Base
         public string DisplayText { get; set; }
     }
 
+    public delegate void CustomColumnDisplayTextEventHandler(object sender, CustomColumnDisplayTextEventArgs e);
+
     public delegate void CustomColumnDataEventHandler(object sender, CustomColumnDataEventArgs e);
 
     public delegate void RowCellCustomDrawEventHandler(object sender, RowCellCustomDrawEventArgs e);
@@ -678,6 +680,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         public event SelectionChangedEventHandler SelectionChanged;
         public event RowCellCustomDrawEventHandler CustomDrawCell;
         public event CustomColumnDataEventHandler CustomUnboundColumnData;
+        public event CustomColumnDisplayTextEventHandler CustomColumnDisplayText;
         public event MouseEventHandler MouseMove;
         public event EventHandler Click;
         public event EventHandler DoubleClick;
@@ -953,13 +956,23 @@ namespace DevExpress.XtraGrid.Views.Grid
         public string GetRowCellDisplayText(int rowHandle, GridColumn column)
         {
             if (column == null) return "";
-            return FormatValue(column, GetRowCellValue(rowHandle, column));
+            return DisplayText(column, GetRowCellValue(rowHandle, column));
         }
 
         public string GetRowCellDisplayText(int rowHandle, string fieldName)
         {
             var c = Columns.ColumnByFieldName(fieldName);
             return c != null ? GetRowCellDisplayText(rowHandle, c) : Convert.ToString(GetRowCellValue(rowHandle, fieldName), CultureInfo.CurrentCulture);
+        }
+
+        /// <summary>A cell's text: the formatted value, as CustomColumnDisplayText handlers change it.</summary>
+        private string DisplayText(GridColumn column, object value)
+        {
+            string text = FormatValue(column, value);
+            if (CustomColumnDisplayText == null) return text;
+            var e = new CustomColumnDisplayTextEventArgs(column, value, text);
+            CustomColumnDisplayText(this, e);
+            return e.DisplayText ?? "";
         }
 
         private static string FormatValue(GridColumn column, object value)
@@ -1338,12 +1351,12 @@ namespace DevExpress.XtraGrid.Views.Grid
             {
                 var c = shown[i];
                 object value = GetRowCellValue(handle, c);
-                string display = FormatValue(c, value);
+                string display = DisplayText(c, value);
                 if (CustomDrawCell != null)
                 {
                     var e = new RowCellCustomDrawEventArgs(handle, c, value, display);
                     CustomDrawCell(this, e);
-                    if (!Equals(e.CellValue, value)) display = FormatValue(c, e.CellValue);
+                    if (!Equals(e.CellValue, value)) display = DisplayText(c, e.CellValue);
                     else display = e.DisplayText;
                 }
                 row.Cells[offset + i].Value = c.ColumnEdit is RepositoryItemCheckEdit check ? (object)check.GetCheckState(value) : display;
@@ -1497,7 +1510,7 @@ namespace DevExpress.XtraGrid.Views.Grid
                         case bool b: cell.SetCellValue(b); break;
                         case sbyte _: case byte _: case short _: case ushort _: case int _: case uint _: case long _: case ulong _: case float _: case double _: case decimal _:
                             cell.SetCellValue(Convert.ToDouble(v, CultureInfo.InvariantCulture)); break;
-                        default: cell.SetCellValue(FormatValue(c, v)); break;
+                        default: cell.SetCellValue(DisplayText(c, v)); break;
                     }
                 }
             }

@@ -136,8 +136,30 @@ Public Class CancelaNetJobTests
     End Sub
 
     <Fact>
+    Public Sub ServerOptionCncsaNotifiesTheCancelledInvoicesWithoutAcuse()
+        Dim uuid As String = Guid.NewGuid().ToString().ToUpperInvariant()
+        Call New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_FacturasCancelacion_BAL().Save(New LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info With {
+            .UUID = uuid, .Tipo = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.RespuestaPendienteAProveedor,
+            .RFCEmisor = Proveedor, .RFCReceptor = Project.Rfc, .Estatus = "CANCELADO", .FechaEmision = Today, .FechaSolicitud = Now, .Total = 58})
+
+        Dim response = CType(New CLS_Execute() With {.ExecutionKey = "PRUEBA-CNCSA"}.ExecuteOption(Nothing, $"{Project.User} {Project.Password} CNCSA", project.Folder), CLS_ServerZeroClient.Response)
+
+        Assert.True(response.OK, response.Description)
+        Assert.True(String.IsNullOrEmpty(CLS_Execute.ErrorMessage), CLS_Execute.ErrorMessage)
+        Dim details = project.Query("SELECT d.Data9 FROM NotificacionesProcesoDet d INNER JOIN NotificacionesProceso p ON p.Id = d.IdProceso WHERE p.Clave = 'CNCSA' AND d.ExecutionKey = 'PRUEBA-CNCSA'")
+        Assert.Contains(uuid, details.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+    End Sub
+
+End Class
+
+''' <summary>The customer's cancellation check (WELLARIO SOAP service, its stand-in).</summary>
+Public Class CustomerServiceTests
+
+    Private Const Proveedor As String = "PRO010101BBB"
+
+    <Fact>
     Public Sub CustomerServiceVerdictComesFromTheService()
-        Dim data = Path.Combine(project.Folder, "wellario.json")
+        Dim data = Path.Combine(Path.GetTempPath(), $"wellario-{Guid.NewGuid():N}.json")
         File.WriteAllText(data, "{""AAAAAAAA-0000-0000-0000-000000000001"": {""estado"": 0, ""mensaje"": ""Cancelable""}}")
         Dim port = Project.FreePort()
         Using service = Project.StartStub("Wellario", "wellario.py", $"--port {port} --data ""{data}""")
@@ -156,21 +178,6 @@ Public Class CancelaNetJobTests
                 service.Kill()
             End Try
         End Using
-    End Sub
-
-    <Fact>
-    Public Sub ServerOptionCncsaNotifiesTheCancelledInvoicesWithoutAcuse()
-        Dim uuid As String = Guid.NewGuid().ToString().ToUpperInvariant()
-        Call New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_FacturasCancelacion_BAL().Save(New LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info With {
-            .UUID = uuid, .Tipo = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.RespuestaPendienteAProveedor,
-            .RFCEmisor = Proveedor, .RFCReceptor = Project.Rfc, .Estatus = "CANCELADO", .FechaEmision = Today, .FechaSolicitud = Now, .Total = 58})
-
-        Dim response = CType(New CLS_Execute() With {.ExecutionKey = "PRUEBA-CNCSA"}.ExecuteOption(Nothing, $"{Project.User} {Project.Password} CNCSA", project.Folder), CLS_ServerZeroClient.Response)
-
-        Assert.True(response.OK, response.Description)
-        Assert.True(String.IsNullOrEmpty(CLS_Execute.ErrorMessage), CLS_Execute.ErrorMessage)
-        Dim details = project.Query("SELECT d.Data9 FROM NotificacionesProcesoDet d INNER JOIN NotificacionesProceso p ON p.Id = d.IdProceso WHERE p.Clave = 'CNCSA' AND d.ExecutionKey = 'PRUEBA-CNCSA'")
-        Assert.Contains(uuid, details.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
     End Sub
 
 End Class

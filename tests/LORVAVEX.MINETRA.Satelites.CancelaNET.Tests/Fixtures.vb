@@ -27,6 +27,15 @@ Public Class BookedProject
     Inherits Project
 
     Public Sub New()
+        Try
+            CreateBooks()
+        Catch
+            Dispose()
+            Throw
+        End Try
+    End Sub
+
+    Private Sub CreateBooks()
         Dim books As New CLS_Book With {.ConnectionString = Book}
         For Each bookStructure In {New CLS_FacturasCancelacion_BAL().GetBookStructure("CancelaNet"), New CLS_ComprobantesACancelar_BAL().GetBookStructure("CancelaNet"),
                                New CLS_SerieBAL().GetSeriesBookStructure("CancelaNet"), New CLS_FoliosControlBAL().GetBookStructure("CancelaNet"),

@@ -37,6 +37,15 @@ Public Class Project
             satPacProcess = StartStub("SatPac", "satpac.py", $"--port {port} --data ""{Path.Combine(Folder, "satpac")}""")
         End If
         SatPac = "http://127.0.0.1:" & port
+        Try
+            Prepare()
+        Catch
+            Dispose()
+            Throw
+        End Try
+    End Sub
+
+    Private Sub Prepare()
         WaitFor(SatPac & "/admin/log")
 
         Dim suffix As String = Guid.NewGuid().ToString("N").Substring(0, 8)

@@ -41,14 +41,14 @@ Public Class DataAccessTests
 
     <Fact>
     Public Sub ReadBuildsTheThreeConnectionStringsFromTheSettingsFile()
-        Dim config = ReadConfig()
+        Dim config = ReadConfig({"ServerPassword=127.0.0.1,1"})
 
         Dim sys As New SqlConnectionStringBuilder(config.SystemConnectionString)
         Dim est As New SqlConnectionStringBuilder(config.EstuderConnectionString)
         Dim pass As New SqlConnectionStringBuilder(config.PassConnectionString)
         Assert.Equal({Server, "ProcnasaSystem", User, Pwd}, {sys.DataSource, sys.InitialCatalog, sys.UserID, sys.Password})
         Assert.Equal({Server, "ProcnasaEstuder"}, {est.DataSource, est.InitialCatalog})
-        Assert.Equal({Server, "ProcnasaPassword", User}, {pass.DataSource, pass.InitialCatalog, pass.UserID})
+        Assert.Equal({"127.0.0.1,1", "ProcnasaPassword", User}, {pass.DataSource, pass.InitialCatalog, pass.UserID})
         Assert.Equal(config.EstuderConnectionString, config.CONN_STRING_SIST)
         Assert.Equal(config.SystemConnectionString, config.CONN_STRING_BOOK)
         Assert.Equal({"Pruebas", "7", "AAAA-BBBB", "42"}, {config.ProjectName, config.ProjectCode, config.LicenseSerial, config.LicenseObjectId})

@@ -1319,7 +1319,7 @@ Public Class CLS_MenuOption
 
             Select Case source.ToUpper
                 Case "AUDITANET"
-                    XMLFile = CType(New AuditaNET.Core.BusinessLayer.CLS_gMaestraSAT_BAL, Guardata.Core.BusinessLayer.CLS_gMaestraBAL).GetXML(UUID)
+                    XMLFile = CType(New Satelites.AuditaNET.Core.BusinessLayer.CLS_gMaestraSAT_BAL, Guardata.Core.BusinessLayer.CLS_gMaestraBAL).GetXML(UUID)
                 Case "GUARDATA"
                     XMLFile = New Facturak.Business.CLS_gMaestraBAL().GetXML(UUID)
             End Select
@@ -1358,8 +1358,8 @@ Public Class CLS_MenuOption
                     Dim oGuardataInfo As Guardata.Core.EntityObjects.CLS_gMaestraInfo
                     ' The AuditaNET lookup passes Nothing as the connection string, while the
                     ' Guardata branch passes CONFIG.SystemConnectionString.
-                    oGuardataInfo = New AuditaNET.Core.BusinessLayer.CLS_gMaestraSAT_BAL() With {
-                        .gMaestraDAL = New AuditaNET.Core.DataLayer.CLS_gMaestraSAT_DAL()
+                    oGuardataInfo = New Satelites.AuditaNET.Core.BusinessLayer.CLS_gMaestraSAT_BAL() With {
+                        .gMaestraDAL = New Satelites.AuditaNET.Core.DataLayer.CLS_gMaestraSAT_DAL()
                     }.GetEntityObjectByUUID(UUID, Nothing)
 
                     If oGuardataInfo IsNot Nothing AndAlso Not String.IsNullOrEmpty(oGuardataInfo.XML) Then

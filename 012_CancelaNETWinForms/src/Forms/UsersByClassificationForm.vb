@@ -62,7 +62,7 @@ Public Class UsersByClassificationForm
                 MessageBox.Show("Primero seleccione una clasificación.", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Exit Sub
             End If
-            Dim dtUsuario As DataTable = Classes.CLS_USUARIO.GetAllUsuario_()
+            Dim dtUsuario As DataTable = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetAllUsuario_()
             Dim drUsuarioSeleccionado As DataRow = Funciones.ayudaF4x_(dtUsuario, String.Empty, "Ayuda de usuarios", "INICPW",
                                                                        "Iniciales", "NOMBREPW", "Nombre", "", "", "", "")
             If drUsuarioSeleccionado IsNot Nothing Then
@@ -205,7 +205,7 @@ Public Class UsersByClassificationForm
                 Dim clasificacionId As Integer = CInt(ClasificacionesButtonEdit.Tag)
                 Dim clasificacion As EntityObjects.CLS_ClasificacionUsuario_Info = cls_clasificacion_bus.GetEntityObject(clasificacionId)
                 If clasificacion IsNot Nothing AndAlso clasificacion.Usuarios IsNot Nothing AndAlso clasificacion.Usuarios.Count > 0 Then
-                    Dim dtAllUsuarios As DataTable = Classes.CLS_USUARIO.GetAllUsuario_()
+                    Dim dtAllUsuarios As DataTable = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetAllUsuario_()
                     For Each userDetail As EntityObjects.CLS_ClasificacionUsuario_Info.DetailsInfo In clasificacion.Usuarios
                         Dim nombreUsuario As String = String.Empty
                         If dtAllUsuarios IsNot Nothing AndAlso dtAllUsuarios.Rows.Count > 0 Then

@@ -5,7 +5,7 @@ Imports LORVAVEX.MINETRA.Satelites
 Namespace Forms
 Public Class xCNP100010
 
-    Private CancelacionConfigInfo As CancelaNET.EntityObjects.CLS_CancelacionConfig_Info
+    Private CancelacionConfigInfo As Satelites.CancelaNET.EntityObjects.CLS_CancelacionConfig_Info
     Private CancelacionBAL As Facturak.BusinessLayer.CLS_CancelacionCFDI
     Private ProcessTimer As Timer
     Private Processing As Boolean = False
@@ -484,8 +484,8 @@ Public Class xCNP100010
                 Throw New Exception("No se encuentra la configuración de la Empresa, primero debe configurar su RFC")
             End If
 
-            CancelacionConfigInfo = New CancelaNET.EntityObjects.CLS_CancelacionConfig_Info
-            CancelacionConfigInfo.ProjectsConfig.Add(New CancelaNET.EntityObjects.CancelacionConfigProjectsConfig With {.RFC = Compania.Rfc,
+            CancelacionConfigInfo = New Satelites.CancelaNET.EntityObjects.CLS_CancelacionConfig_Info
+            CancelacionConfigInfo.ProjectsConfig.Add(New Satelites.CancelaNET.EntityObjects.CancelacionConfigProjectsConfig With {.RFC = Compania.Rfc,
                                                                                                                        .ProjectId = PROCNASA.GLOBAL.CONFIG.ProjectCode})
             ' The object returned from the file replaces the seeded one. The file name includes
             ' ProjectId, so each project keeps its own settings.

@@ -28,11 +28,5 @@ Namespace My.Resources
                 Return CType(ResourceManager.GetObject("Ribbon_Save_32x32", resourceCulture), System.Drawing.Bitmap)
             End Get
         End Property
-
-        Friend ReadOnly Property _2() As System.Drawing.Bitmap
-            Get
-                Return CType(ResourceManager.GetObject("_2", resourceCulture), System.Drawing.Bitmap)
-            End Get
-        End Property
     End Module
 End Namespace
