@@ -93,10 +93,10 @@ Namespace BusinessLayer
         ''' <summary>When the requests were last checked, as text ("" when never).</summary>
         Public Function GetLastVerify() As String
             Dim detail As String = DetailTableName
-            If String.IsNullOrEmpty(detail) Then Return String.Empty
+            If String.IsNullOrEmpty(detail) Then Return Nothing
             Dim dt As DataTable = DataLayer.Sql.Table(ConnectionString, String.Format("SELECT MAX(FechaConsulta_) FROM [{0}]", detail))
-            If dt.Rows.Count = 0 OrElse IsDBNull(dt.Rows(0)(0)) Then Return String.Empty
-            Return CDate(dt.Rows(0)(0)).ToString("dd/MM/yyyy HH:mm:ss")
+            If dt.Rows.Count = 0 OrElse IsDBNull(dt.Rows(0)(0)) Then Return Nothing
+            Return CDate(dt.Rows(0)(0)).ToString()
         End Function
 
         ''' <summary>Stores a file (acknowledgement PDF/XML) in a file field of the request.</summary>
