@@ -30,6 +30,12 @@ Public Class CLS_CertificadoBAL
 
     Public Sub AlterTableCertificateTable()
         Structures().AlterTableCertificateTable()
+        ' CertificatesSAT's DAL also reads and writes the key and certificate files' bytes and passwords.
+        Dim table As String = New CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = ConnectionString}.GetHeaderTableName(GetCertificateBookStructure(String.Empty).BookInfo.Name)
+        For Each column In {"KeyFileBytes image", "CetificateFileBytes image", "Password nvarchar(250)", "PfxPassword nvarchar(250)"}
+            Dim name As String = column.Split(" "c)(0)
+            DataLayer.Sql.Execute(ConnectionString, Nothing, String.Format("IF NOT EXISTS (SELECT * FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = @t AND COLUMN_NAME = @c) ALTER TABLE [{0}] ADD {1}", table, column), "@t", table, "@c", name)
+        Next
     End Sub
 
     ''' <summary>The active certificate valid on the date, or Nothing.</summary>

@@ -24,6 +24,7 @@ Public Module Program
     ''' logged in (gUsuario set); then the main window opens.
     ''' </summary>
     Public Function Run(args As String()) As String
+        [GLOBAL].gUsuario = Nothing
         Dim execute As New CLS_Execute
         Dim result As String = CStr(execute.ExecuteOption(Nothing, String.Join(" ", args), AppDomain.CurrentDomain.BaseDirectory))
         If args.Length = 2 AndAlso [GLOBAL].gUsuario IsNot Nothing AndAlso String.Equals([GLOBAL].gUsuario.Login, args(0), StringComparison.OrdinalIgnoreCase) Then

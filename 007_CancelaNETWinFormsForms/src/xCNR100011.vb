@@ -77,7 +77,7 @@ Public Class xCNR100011
                     ' If the project cannot be resolved, the call returns False and CONFIG keeps
                     ' its previous connection, so this project's query runs against that one.
                     ChangeConfig99Connection(projectConfig.ProjectId)
-                    Dim BAL As New LORVAVEX.MINETRA.Satelites.CancelaNET.BusinessLayer.CLS_FacturasCancelacion_BAL
+                    Dim BAL As New LORVAVEX.MINETRA.Satelites.CancelaNET.DataLayer.CLS_FacturasCancelacion_DAL
                     Dim dt As New List(Of CLS_Facturas_Cancelacion_Info)
                     dt = BAL.GetComprobantesByRangeDate(initialDate, endDate, TipoComprobante)
 
@@ -107,7 +107,7 @@ Public Class xCNR100011
                 ChangeConfig99Connection(ProjectCode)
                 Return listComprobantes
             Else
-                Dim BAL As New LORVAVEX.MINETRA.Satelites.CancelaNET.BusinessLayer.CLS_FacturasCancelacion_BAL
+                Dim BAL As New LORVAVEX.MINETRA.Satelites.CancelaNET.DataLayer.CLS_FacturasCancelacion_DAL
                 Dim dt As New List(Of CLS_Facturas_Cancelacion_Info)
                 dt = BAL.GetComprobantesByRangeDate(initialDate, endDate, TipoComprobante)
                 If (dt IsNot Nothing AndAlso dt.Count > 0) Then

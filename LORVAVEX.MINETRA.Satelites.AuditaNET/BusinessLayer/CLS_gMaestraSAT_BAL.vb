@@ -59,17 +59,24 @@ Namespace Core.BusinessLayer
 
         ''' <summary>Runs "ALTER TABLE ADD" for each "Column type" the table lacks.</summary>
         Friend Shared Sub AddMissingColumns(ConnectionString As String, Table As String, ParamArray Columns As String())
-            Using conn As New SqlConnection(ConnectionString)
-                conn.Open()
+            ' Inside the table check the columns are added in its transaction, where the book was just created.
+            Dim chk = PROCNASA.DataAccess.SqlHelper.CHKConnections
+            Dim inCheck As Boolean = chk IsNot Nothing AndAlso chk.ConnectionEbook IsNot Nothing AndAlso ConnectionString = PROCNASA.GLOBAL.CONFIG.SystemConnectionString
+            Dim conn As SqlConnection = If(inCheck, chk.ConnectionEbook, New SqlConnection(ConnectionString))
+            Try
+                If Not inCheck Then conn.Open()
                 For Each definition As String In Columns
                     Dim column As String = definition.Split(" "c)(0)
-                    Dim found As DataTable = GDAL.ExecuteDatatable("select COLUMN_NAME from INFORMATION_SCHEMA.COLUMNS where TABLE_NAME = @t and COLUMN_NAME = @c",
-                                                                   {"@t", "@c"}, {Table, column}, conn)
-                    If found.Rows.Count = 0 Then
-                        GDAL.ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD {1}", Table, definition), Nothing, Nothing, conn)
-                    End If
+                    Using cmd As New SqlCommand("IF NOT EXISTS (select COLUMN_NAME from INFORMATION_SCHEMA.COLUMNS where TABLE_NAME = @t and COLUMN_NAME = @c) " &
+                                                String.Format("ALTER TABLE {0} ADD {1}", Table, definition), conn, If(inCheck, chk.TransactionEbook, Nothing))
+                        cmd.Parameters.AddWithValue("@t", Table)
+                        cmd.Parameters.AddWithValue("@c", column)
+                        cmd.ExecuteNonQuery()
+                    End Using
                 Next
-            End Using
+            Finally
+                If Not inCheck Then conn.Dispose()
+            End Try
         End Sub
 
 #End Region

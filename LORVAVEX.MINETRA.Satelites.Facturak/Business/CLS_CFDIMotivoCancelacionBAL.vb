@@ -2,10 +2,10 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 
 Namespace Business
 
-    ''' <summary>SAT's catalogue of cancellation reasons (c_MotivoCancelacion, 01-04) in the book eFact_CFDIMotivoCancelacion.</summary>
+    ''' <summary>SAT's catalogue of cancellation reasons (c_MotivoCancelacion, 01-04) in the book MotivoCancelacion (the catalog 005 CLS_Cancelacion_CHK reloads with SaveCatalog("MotivoCancelacion", GetData())).</summary>
     Public Class CLS_CFDIMotivoCancelacionBAL
 
-        Public Const BookName As String = "eFact_CFDIMotivoCancelacion"
+        Public Const BookName As String = "MotivoCancelacion"
 
         Public Property ConnectionString As String = [GLOBAL].CONFIG.SystemConnectionString
 

@@ -48,7 +48,7 @@ Namespace BusinessLayer
             For i As Integer = 0 To defaults.GetLength(0) - 1
                 If bal.GetEmailTemplate(defaults(i, 0)) Is Nothing Then
                     Functions.InsertinBook(BookName, New List(Of CLS_FieldValues) From {New CLS_FieldValues("Nombre", defaults(i, 0)),
-                        New CLS_FieldValues("DisplayName", "Cancelaciones CFDI"), New CLS_FieldValues("Subject", defaults(i, 1)),
+                        New CLS_FieldValues("EmailSender", "notificaciones@correo.example"), New CLS_FieldValues("DisplayName", "Cancelaciones CFDI"), New CLS_FieldValues("Subject", defaults(i, 1)),
                         New CLS_FieldValues("Body", defaults(i, 2))}, Nothing, bal.ConnectionString)
                 End If
             Next

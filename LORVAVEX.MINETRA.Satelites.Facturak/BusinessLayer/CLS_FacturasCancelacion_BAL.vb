@@ -17,6 +17,8 @@ Namespace BusinessLayer
                 "ComprobanteBookId:NUMERO", "ComprobanteId:NUMERO", "OperacionBookId:NUMERO", "OperacionId:NUMERO",
                 "EmisorRazonSocial:TEXTO:250", "ReceptorRazonSocial:TEXTO:250", "MotivoCancelacion:TEXTO:500", "Estatus:TEXTO:20", "UsuarioEstatus:TEXTO:50",
                 "MotivoSAT:TEXTO:2", "FolioSustitucion:TEXTO:40", "AcuseCancelacionSolicitud:ARCHIVO:500", "AcuseCancelacionFinal:ARCHIVO:500",
+                "ConteoSolicitud:NUMERO", "FolioCancelacionERP:TEXTO:40", "MotivoCancelacionERP:TEXTO:500", "MotivoCancelacionSAT:TEXTO:2", "UUIDSustitucionSAT:TEXTO:40",
+                "UsuarioContesto:TEXTO:50", "Respuesta:TEXTO:500",
                 "FechaConsulta_:FECHA::D", "Usuario_:TEXTO:50:D", "FolioNumber_:TEXTO:40:D", "FolioSerie_:TEXTO:25:D", "UUID_:TEXTO:40:D", "PSECFDI_:NUMERO::D")
         End Function
 

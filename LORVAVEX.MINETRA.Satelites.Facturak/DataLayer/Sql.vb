@@ -10,8 +10,11 @@ Namespace DataLayer
 
         Private Function Command(cs As String, tran As CLS_SqlCommandWithTransaction, text As String, args As Object()) As SqlCommand
             Dim cmd As SqlCommand
+            Dim chk = PROCNASA.DataAccess.SqlHelper.CHKConnections
             If tran IsNot Nothing Then
                 cmd = New SqlCommand(text, tran.Connection, tran.Transaction)
+            ElseIf chk IsNot Nothing AndAlso chk.ConnectionEbook IsNot Nothing AndAlso cs = PROCNASA.GLOBAL.CONFIG.SystemConnectionString Then
+                cmd = New SqlCommand(text, chk.ConnectionEbook, chk.TransactionEbook) ' inside the table check's transaction
             Else
                 cmd = New SqlCommand(text, New SqlConnection(cs))
                 cmd.Connection.Open()
@@ -23,7 +26,7 @@ Namespace DataLayer
         End Function
 
         Private Sub Close(cmd As SqlCommand, tran As CLS_SqlCommandWithTransaction)
-            If tran Is Nothing Then cmd.Connection.Dispose()
+            If tran Is Nothing AndAlso cmd.Transaction Is Nothing Then cmd.Connection.Dispose()
             cmd.Dispose()
         End Sub
 

@@ -26,16 +26,17 @@ Public Class TableCheckTests
         Assert.True(New CLS_Book With {.ConnectionString = project.Book}.ChkifBookExists("eFactCancelacion"))
         Assert.True(SqlHelper.StoreProcedureExists("SP_CancelaNet_CancelacionesPendientes"))
         Dim pending = project.Query("EXEC SP_CancelaNet_CancelacionesPendientes @p0, @p1", 1, 1)
-        Assert.Contains("UUID", pending.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
+        Assert.Contains("FechaAlta", pending.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
     End Sub
 
 End Class
 
-''' <summary>The jobs of the CancelaNET business layer, run against one checked project and the stand-ins.</summary>
+''' <summary>The jobs of the CancelaNET business layer, on one project with the books they use, against the stand-ins.</summary>
 Public Class CancelaNetJobTests
     Implements IClassFixture(Of BookedProject)
 
     Private Const Proveedor As String = "PRO010101BBB"
+    Private Const Cfdi40 As Integer = LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Facturak.CLS_GeneralConfigInfo.eCFDVersion.Version40
     Private ReadOnly project As BookedProject
 
     Public Sub New(project As BookedProject)
@@ -52,6 +53,10 @@ Public Class CancelaNetJobTests
         Return messages
     End Function
 
+    Private Shared Function Described(messages As List(Of CLS_BackgroundResponseInfo)) As String
+        Return String.Join(" | ", messages.Select(Function(m) $"{m.StepCustom}: {m.MssgGral} {m.MssgError} {m.StrValue}".Trim()))
+    End Function
+
     Private Function MassCancellationRow(uuid As String, motive As String) As DataRow
         Dim table As New DataTable()
         For Each column In {"UUID", "RFCEmisor", "RFCReceptor", "Total", "FechaEmision", "FechaTimbrado", "Serie", "Folio", "MotivoSAT", "FolioSustitucion", "IsValid"}
@@ -61,10 +66,10 @@ Public Class CancelaNetJobTests
     End Function
 
     Private Sub ReadyForCancellation(folios As Integer)
-        project.SetDocument("eFact_GeneralConfig", "CFDIEnProduccion", True, "CFDVersion", 2, "PSECFDI", 0)
+        project.SetDocument("eFact_GeneralConfig", "CFDIEnProduccion", True, "CFDVersion", Cfdi40, "PSECFDI", 0)
         LORVAVEX.MINETRA.Satelites.Facturak.MOD_General.gGeneralConfig = Nothing
         project.SetDocument("eFact_CompanyInfo", "Rfc", Project.Rfc, "RazonSocial", "Emisor de pruebas")
-        project.SetDocument("eFact_ConfiguracionPAC", "PAC", "Comercial", "Usuario", "cuenta", "Password", "secreto")
+        project.SetDocument("eFact_ConfiguracionPAC", "PAC", "Comercial", "UsuarioPAC", "cuenta", "PasswordPAC", "secreto")
         project.SetDocument("eFact_Certificates", "SerialNumber", "30001000000400002434", "ValidFrom", Now.AddYears(-1), "ValidTo", Now.AddYears(1), "Active", True, "PfxPassword", "pfx")
         project.SetDocument("eFact_FoliosControl", "FoliosComprados", folios, "FolioConsumidos", 0)
     End Sub
@@ -80,7 +85,7 @@ Public Class CancelaNetJobTests
         Dim stored = New CLS_ComprobantesACancelar_BAL().GetEntityObject(uuid)
         Assert.True(stored.Cancelado, stored.Observaciones)
         Assert.Contains(uuid, stored.Acuse)
-        Assert.Contains("FINISHED", messages.Select(Function(m) m.StepCustom))
+        Assert.True(messages.Any(Function(m) m.StepCustom = "FINISHED"), Described(messages))
     End Sub
 
     <Fact>
@@ -91,37 +96,44 @@ Public Class CancelaNetJobTests
 
         Dim messages = Run(Sub(callback) Call New CLS_ComprobantesACancelar_BAL().CancelacionMasiva(New List(Of DataRow) From {MassCancellationRow(uuid, "07")}, callback, "", ""))
 
-        Assert.Contains(messages, Function(m) m.StepCustom = "ROWMESSAGE" AndAlso m.StrValue.Contains("07"))
+        Assert.True(messages.Any(Function(m) m.StepCustom = "ROWMESSAGE" AndAlso m.StrValue.Contains("07")), Described(messages))
         Assert.DoesNotContain(uuid, project.PacLog())
     End Sub
 
+    ''' <summary>Supplier requests waiting for our answer, as the answer forms hand them over (with CorreoInterno).</summary>
     Private Function PendingRequests(count As Integer) As DataTable
         Dim bal As New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_FacturasCancelacion_BAL()
+        Dim uuids As New List(Of String)
         For i = 1 To count
+            uuids.Add(Guid.NewGuid().ToString().ToUpperInvariant())
             bal.Save(New LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info With {
-                .UUID = Guid.NewGuid().ToString().ToUpperInvariant(), .Tipo = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.RespuestaPendienteAProveedor,
+                .UUID = uuids.Last(), .Tipo = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.RespuestaPendienteAProveedor,
                 .RFCEmisor = Proveedor, .RFCReceptor = Project.Rfc, .EmailEmisor = "proveedor@correo.example", .FechaEmision = Today, .FechaSolicitud = Now,
                 .Total = 100 * i, .EstatusCancelacion = LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo.eEstatusCancelacion.EnProceso,
                 .MotivoCancelacion = "Operación aceptada"})
         Next
-        Dim rows = project.Query("SELECT * FROM eFactCancelacion WHERE NUM_DOC > 0 AND Tipo = 1 AND EstatusCancelacion = 6")
-        rows.Columns.Add("CorreoInterno").DefaultValue = "interno@correo.example"
+        Dim rows = project.Query("SELECT * FROM eFactCancelacion WHERE UUID IN (@p0, @p1)", uuids(0), uuids.Last())
+        rows.Columns.Add("CorreoInterno")
         For Each row As DataRow In rows.Rows
             row("CorreoInterno") = "interno@correo.example"
         Next
         Return rows
     End Function
 
+    Private Function StillPending(rows As DataTable) As Integer
+        Return project.Query("SELECT * FROM eFactCancelacion WHERE UUID IN (@p0, @p1) AND EstatusCancelacion = 6", rows.Rows(0)("UUID"), rows.Rows(rows.Rows.Count - 1)("UUID")).Rows.Count
+    End Function
+
     <Fact>
     Public Sub AnsweringRequestsRecordsTheAnswerOfEverySelectedRow()
         ReadyForCancellation(10)
-        project.SetDocument("eFact_GeneralConfig", "CFDIEnProduccion", False, "CFDVersion", 2, "PSECFDI", 0)
+        project.SetDocument("eFact_GeneralConfig", "CFDIEnProduccion", False, "CFDVersion", Cfdi40, "PSECFDI", 0)
         Dim rows = PendingRequests(2)
 
         Dim messages = Run(Sub(callback) Call New CLS_Cancelacion_BAL() With {.CurrentDirectory = project.Folder}.ReponderSolicitudesCancelacion(callback, rows, True))
 
-        Assert.Contains(messages, Function(m) m.StepCustom = "FINISHED")
-        Assert.Equal(0, project.Query("SELECT * FROM eFactCancelacion WHERE NUM_DOC > 0 AND Tipo = 1 AND EstatusCancelacion = 6").Rows.Count)
+        Assert.True(messages.Any(Function(m) m.StepCustom = "FINISHED"), Described(messages))
+        Assert.Equal(0, StillPending(rows))
     End Sub
 
     <Fact>
@@ -131,8 +143,8 @@ Public Class CancelaNetJobTests
 
         Dim messages = Run(Sub(callback) Call New CLS_Cancelacion_BAL() With {.CurrentDirectory = project.Folder}.ReponderSolicitudesCancelacion(callback, rows, True))
 
-        Assert.Contains(messages, Function(m) m.StepCustom = "ERROR" AndAlso m.MssgError.Contains("Quedan 1 Folios disponibles"))
-        Assert.Equal(rows.Rows.Count, project.Query("SELECT * FROM eFactCancelacion WHERE NUM_DOC > 0 AND Tipo = 1 AND EstatusCancelacion = 6").Rows.Count)
+        Assert.True(messages.Any(Function(m) m.StepCustom = "ERROR" AndAlso m.MssgError.Contains("Quedan 1 Folios disponibles")), Described(messages))
+        Assert.Equal(2, StillPending(rows))
     End Sub
 
     <Fact>

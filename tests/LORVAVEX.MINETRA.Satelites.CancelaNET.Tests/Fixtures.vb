@@ -44,7 +44,9 @@ Public Class BookedProject
                                New CLS_CompaniaBAL().GetCompanyInfoBookStructure("CancelaNet"), New CLS_CertificadoBAL().GetCertificateBookStructure("CancelaNet")}
             books.CreateBook(bookStructure)
         Next
+        Call New CLS_CertificadoBAL().AlterTableCertificateTable()
         CLS_CancelacionCFDI.VerifySeriesCancelacionRecibidas()
+        CLS_CancelacionCFDI.VerifyMailTemplate()
         Call New CLS_Notifications_BAL().verifyDefaultNotifications()
     End Sub
 End Class

@@ -61,10 +61,15 @@ Public Class Project
         Activate()
         Execute([GLOBAL].CONFIG.PassConnectionString, "INSERT INTO dbUsuarios (LOGINPW, PASSPW, INICPW, NOMBREPW) VALUES (@p0, @p1, 'PRU', 'Usuario de pruebas')", User, Password)
         [GLOBAL].gUsuario = LORVAVEX.PROCNASA.Classes.CLS_USUARIO.GetUsuaurioByLogin_(User)
+        ' Mail goes to the loopback SMTP sink (CANCELANET_SMTP_PORT).
+        Execute([GLOBAL].CONFIG.EstuderConnectionString, "INSERT INTO dbCONFIG99 (ClientName, SmtpServer, SmtpPort, SmtpLogin, SmtpPass, SmtpSSL, AdministratorEmail, LicenseSerial) " &
+                "VALUES ('Pruebas', '127.0.0.1', @p0, 'cancelanet', 'clave', 0, 'admin@correo.example', '')", CInt(Val(Environment.GetEnvironmentVariable("CANCELANET_SMTP_PORT"))))
     End Sub
 
-    ''' <summary>Makes this the current project: settings read as the program reads them, working folder, stand-in addresses.</summary>
+    ''' <summary>Makes this the current project: settings read as the program reads them, culture, working folder, stand-in addresses.</summary>
     Public Sub Activate()
+        ' The program runs with the Mexican culture (dates dd/MM/yyyy).
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
         [GLOBAL].CONFIG = New CLS_Config99("Lorvavex", Folder)
         [GLOBAL].CONFIG.Read()
         [GLOBAL].CONFIG.CLAVE_SISTEMA = "CancelaNET"

@@ -11,7 +11,7 @@ Partial Public Class CLS_FielTemporal
     ''' Both files must exist before the serial number is read.
     ''' </summary>
     Public Overrides Function CreateNew() As Integer
-        Dim CLS_Audit As New SecurityAuditing.BusinessLayer.CLS_Audit
+        Dim CLS_Audit As New CoreFoundation.SecurityAuditing.BusinessLayer.CLS_Audit
         Dim lint_Result As Integer
         Dim lobj_FielTemporal As New CLS_FielTemporalInfo
 

@@ -13,8 +13,14 @@ Namespace BusinessLayer
             Return New DataLayer.CLS_Fixes_DAL().RemoveMenuOptionByEntityObject(MenuInfo)
         End Function
 
+        ''' <summary>
+        ''' Brings the cancellation requests up to date: their short document-type codes, and the
+        ''' pending-requests procedure SP_CancelaNet_CancelacionesPendientes, (re)written from this
+        ''' layer's script with the columns the pending grids read.
+        ''' </summary>
         Public Sub FixCancellationRequests()
             Call New DataLayer.CLS_Fixes_DAL().FixCancellationRequests()
+            Call New DataLayer.CLS_Cancelacion_DAL().CreateStoredProcedureCancelacionesPendientes()
         End Sub
 
     End Class

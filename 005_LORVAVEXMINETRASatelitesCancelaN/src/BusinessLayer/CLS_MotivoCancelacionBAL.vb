@@ -20,13 +20,7 @@ Namespace BusinessLayer
 
         ''' <summary>Adds the four SAT reasons (01-04) the book lacks.</summary>
         Public Function InsertarRegistrosDefault() As Boolean
-            Dim reasons As New DataTable()
-            reasons.Columns.Add(CLS_MotivoCancelacionInfo.FieldName.Clave)
-            reasons.Columns.Add(CLS_MotivoCancelacionInfo.FieldName.Descripcion)
-            reasons.Rows.Add("01", "Comprobante emitido con errores con relación")
-            reasons.Rows.Add("02", "Comprobante emitido con errores sin relación")
-            reasons.Rows.Add("03", "No se llevó a cabo la operación")
-            reasons.Rows.Add("04", "Operación nominativa relacionada en una factura global")
+            Dim reasons As DataTable = New Facturak.Business.CLS_CFDIMotivoCancelacionBAL().GetData()
             Return New DataLayer.CLS_MotivoCancelacionDAL().VerifyData(reasons)
         End Function
 

@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports LORVAVEX.MINETRA.CoreFoundation
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET.EntityObjects
 
@@ -29,7 +28,7 @@ Namespace BusinessLayer
         Public Function FindBy(Example As CLS_SupportDocument_Info) As List(Of CLS_SupportDocument_Info)
             Dim sql = $"SELECT * FROM {HeaderTable()} WHERE NUM_DOC > 0"
             If Not String.IsNullOrEmpty(Example?.UUID) Then sql &= $" AND {CLS_SupportDocument_Info.FieldNames.UUID} = @uuid"
-            Dim table = Query(sql, "@uuid", If(Example?.UUID, String.Empty))
+            Dim table = DataLayer.SqlParams.Table(ConnectionString, sql, "@uuid", If(Example?.UUID, String.Empty))
             Return table.Rows.Cast(Of DataRow)().Select(Function(row) New CLS_SupportDocument_Info With {
                 .Id = CInt(row(CLS_SupportDocument_Info.FieldNames.Id)),
                 .UUID = If(IsDBNull(row(CLS_SupportDocument_Info.FieldNames.UUID)), String.Empty, CStr(row(CLS_SupportDocument_Info.FieldNames.UUID))),
@@ -39,9 +38,9 @@ Namespace BusinessLayer
 
         ''' <summary>Removes the document and its attached file.</summary>
         Public Function Delete(Id As Integer) As Integer
-            Query($"DELETE FROM dbFilesUploaded WHERE Cve_Bloq = @bloq AND Seccion = 'E' AND Enc_Det = @id AND Campo = '{CLS_SupportDocument_Info.FieldNames.Document}'",
+            DataLayer.SqlParams.Table(ConnectionString, $"DELETE FROM dbFilesUploaded WHERE Cve_Bloq = @bloq AND Seccion = 'E' AND Enc_Det = @id AND Campo = '{CLS_SupportDocument_Info.FieldNames.Document}'",
                   "@bloq", BookId(), "@id", Id)
-            Query($"DELETE FROM {HeaderTable()} WHERE NUM_DOC = @id", "@id", Id)
+            DataLayer.SqlParams.Table(ConnectionString, $"DELETE FROM {HeaderTable()} WHERE NUM_DOC = @id", "@id", Id)
             Return Id
         End Function
 
@@ -66,20 +65,6 @@ Namespace BusinessLayer
 
         Private Function BookId() As Integer
             Return New eBOOK.BusinessLayer.CLS_Book With {.ConnectionString = ConnectionString}.GetId(BookName)
-        End Function
-
-        Private Function Query(sql As String, ParamArray args As Object()) As DataTable
-            Using connection As New SqlConnection(ConnectionString), command As New SqlCommand(sql, connection)
-                For i = 0 To args.Length - 2 Step 2
-                    command.Parameters.AddWithValue(CStr(args(i)), args(i + 1))
-                Next
-                Dim table As New DataTable()
-                connection.Open()
-                Using reader = command.ExecuteReader()
-                    table.Load(reader)
-                End Using
-                Return table
-            End Using
         End Function
 
     End Class

@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.SecurityAuditing.EntityObjects
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET.EntityObjects
@@ -39,7 +38,7 @@ Namespace DAL
 
         Public Function Delete(Info As CLS_FielTemporalInfo) As Boolean
             Dim existed = RetrieveId(Info.Id) IsNot Nothing
-            Execute($"DELETE FROM {BookName} WHERE Num_Doc = @id", "@id", Info.Id)
+            DataLayer.SqlParams.Table(ConnectionString, $"DELETE FROM {BookName} WHERE Num_Doc = @id", "@id", Info.Id)
             Return existed
         End Function
 
@@ -94,7 +93,7 @@ Namespace DAL
         End Function
 
         Private Function Read(sql As String, ParamArray args As Object()) As List(Of CLS_FielTemporalInfo)
-            Return Execute(sql, args).Rows.Cast(Of DataRow)().Select(Function(row) New CLS_FielTemporalInfo With {
+            Return DataLayer.SqlParams.Table(ConnectionString, sql, args).Rows.Cast(Of DataRow)().Select(Function(row) New CLS_FielTemporalInfo With {
                 .Id = CInt(row(CLS_FielTemporalInfo.FieldNames.Id)),
                 .RFC = Text(row, CLS_FielTemporalInfo.FieldNames.RFC),
                 .RutaCertificado = Text(row, CLS_FielTemporalInfo.FieldNames.RutaCertificado),
@@ -105,20 +104,6 @@ Namespace DAL
 
         Private Shared Function Text(row As DataRow, column As String) As String
             Return If(row.Table.Columns.Contains(column) AndAlso Not IsDBNull(row(column)), CStr(row(column)), String.Empty)
-        End Function
-
-        Private Function Execute(sql As String, ParamArray args As Object()) As DataTable
-            Using connection As New SqlConnection(ConnectionString), command As New SqlCommand(sql, connection)
-                For i = 0 To args.Length - 2 Step 2
-                    command.Parameters.AddWithValue(CStr(args(i)), args(i + 1))
-                Next
-                connection.Open()
-                Dim table As New DataTable()
-                Using reader = command.ExecuteReader()
-                    table.Load(reader)
-                End Using
-                Return table
-            End Using
         End Function
 
     End Class

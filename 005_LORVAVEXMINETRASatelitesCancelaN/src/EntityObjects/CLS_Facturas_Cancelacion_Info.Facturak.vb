@@ -51,3 +51,12 @@ Namespace EntityObjects
     End Class
 
 End Namespace
+
+Namespace EntityObjects
+
+    Partial Public Class CLS_Facturas_Cancelacion_Info
+        ''' <summary>Who the request is shown on behalf of (the history form sets 1); not stored in the book.</summary>
+        Public Property RepresentadoPor As Integer
+    End Class
+
+End Namespace

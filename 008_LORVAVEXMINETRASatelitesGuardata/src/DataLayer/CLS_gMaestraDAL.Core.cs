@@ -138,15 +138,43 @@ namespace LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
 
         #region Commands
 
+        /// <summary>
+        /// Inside the table check (SqlHelper.CHKConnections open on this database) commands use its
+        /// connection and transaction, where the books were just created; otherwise a new connection.
+        /// </summary>
+        private SqlConnection OpenConnection()
+        {
+            var chk = LORVAVEX.PROCNASA.DataAccess.SqlHelper.CHKConnections;
+            if (chk != null && chk.ConnectionEbook != null && ConnectionString == LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                return chk.ConnectionEbook;
+            SqlConnection conn = new SqlConnection(ConnectionString);
+            conn.Open();
+            return conn;
+        }
+
+        private static void Release(SqlConnection conn)
+        {
+            if (TransactionOf(conn) == null) conn.Dispose();
+        }
+
+        private static SqlTransaction TransactionOf(SqlConnection conn)
+        {
+            var chk = LORVAVEX.PROCNASA.DataAccess.SqlHelper.CHKConnections;
+            return chk != null && ReferenceEquals(chk.ConnectionEbook, conn) ? chk.TransactionEbook : null;
+        }
+
         public object ExecuteScalar(string sql, string name, object value)
         {
-            using (SqlConnection conn = new SqlConnection(ConnectionString))
-            using (SqlCommand cmd = new SqlCommand(sql, conn))
+            SqlConnection conn = OpenConnection();
+            try
             {
-                cmd.Parameters.AddWithValue(name, value ?? DBNull.Value);
-                conn.Open();
-                return cmd.ExecuteScalar();
+                using (SqlCommand cmd = new SqlCommand(sql, conn, TransactionOf(conn)))
+                {
+                    cmd.Parameters.AddWithValue(name, value ?? DBNull.Value);
+                    return cmd.ExecuteScalar();
+                }
             }
+            finally { Release(conn); }
         }
 
         public DataTable ExecuteDatatable(string sql, string name, object value)
@@ -156,17 +184,15 @@ namespace LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
 
         public DataTable ExecuteDatatable(string sql, string[] names, object[] values)
         {
-            using (SqlConnection conn = new SqlConnection(ConnectionString))
-            {
-                conn.Open();
-                return ExecuteDatatable(sql, names, values, conn);
-            }
+            SqlConnection conn = OpenConnection();
+            try { return ExecuteDatatable(sql, names, values, conn); }
+            finally { Release(conn); }
         }
 
         /// <summary>Runs on an open connection, so temporary tables made earlier on it are seen.</summary>
         public static DataTable ExecuteDatatable(string sql, string[] names, object[] values, SqlConnection conn)
         {
-            using (SqlCommand cmd = new SqlCommand(sql, conn))
+            using (SqlCommand cmd = new SqlCommand(sql, conn, TransactionOf(conn)))
             {
                 AddParameters(cmd, names, values);
                 DataTable table = new DataTable();
@@ -180,17 +206,15 @@ namespace LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
 
         public int ExecuteNonQuery(string sql, string[] names, object[] values)
         {
-            using (SqlConnection conn = new SqlConnection(ConnectionString))
-            {
-                conn.Open();
-                return ExecuteNonQuery(sql, names, values, conn);
-            }
+            SqlConnection conn = OpenConnection();
+            try { return ExecuteNonQuery(sql, names, values, conn); }
+            finally { Release(conn); }
         }
 
         /// <summary>Runs on an open connection, so temporary tables made on it stay for later commands.</summary>
         public static int ExecuteNonQuery(string sql, string[] names, object[] values, SqlConnection conn)
         {
-            using (SqlCommand cmd = new SqlCommand(sql, conn))
+            using (SqlCommand cmd = new SqlCommand(sql, conn, TransactionOf(conn)))
             {
                 AddParameters(cmd, names, values);
                 return cmd.ExecuteNonQuery();

@@ -143,6 +143,7 @@ Partial Public Class CfdiCancellationForm
         AddHandler Me.SearchBarButtonItem.ItemClick, AddressOf SearchBarButtonItem_ItemClick
         AddHandler Me.ExportExcelBarButtonItem.ItemClick, AddressOf ExportExcelBarButtonItem_ItemClick
         AddHandler Me.ImportGrid1View.CustomUnboundColumnData, AddressOf ImportGrid1View_CustomUnboundColumnData
+        AddHandler Me.ImportGrid1View.CustomColumnDisplayText, AddressOf ImportGrid1View_CustomColumnDisplayText
         AddHandler Me.ImportGrid1View.RowStyle, AddressOf ImportGrid1View_RowStyle
         AddHandler Me.PagosGridView.RowStyle, AddressOf PagosGridView_RowStyle
         AddHandler Me.NotasDeCreditoGridView.RowStyle, AddressOf NotasDeCreditoGridView_RowStyle
