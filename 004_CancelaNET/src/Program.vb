@@ -10,6 +10,9 @@ Public Module Program
 
     <STAThread>
     Public Sub Main(args As String())
+        ' The code reads and writes dates in Mexico's format (dd/MM/yyyy, from ToShortDateString).
+        Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("es-MX")
+        Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.DefaultThreadCurrentCulture
         Application.EnableVisualStyles()
         Application.SetCompatibleTextRenderingDefault(False)
         Dim message As String = Run(args)

@@ -170,13 +170,13 @@ Public Class CoreFoundationTests
         Dim bal As New CLS_GeneralConfigBAL()
         Call New CLS_Book().CreateBook(bal.GetBookStructure("Pruebas"))
         Dim config = bal.LoadGeneralConfiguracion()
-        config.CFDVersion = CLS_GeneralConfigInfo.eCFDVersion.Version40
+        config.CFDVersion = CLS_GeneralConfigInfo.eCFDVersion.Cfdi_3_3
         config.PSECFDI = CLS_GeneralConfigInfo.ePSECFDI.Finkok
         config.CFDIEnProduccion = True
         bal.Save(config)
 
         Dim loaded = New CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
-        Assert.Equal({CInt(CLS_GeneralConfigInfo.eCFDVersion.Cfdi_4_0), CInt(CLS_GeneralConfigInfo.ePSECFDI.Finkok)}, {CInt(loaded.CFDVersion), CInt(loaded.PSECFDI)})
+        Assert.Equal({CInt(CLS_GeneralConfigInfo.eCFDVersion.Cfdi_3_3), CInt(CLS_GeneralConfigInfo.ePSECFDI.Finkok)}, {CInt(loaded.CFDVersion), CInt(loaded.PSECFDI)})
         Assert.True(loaded.CFDIEnProduccion)
     End Sub
 

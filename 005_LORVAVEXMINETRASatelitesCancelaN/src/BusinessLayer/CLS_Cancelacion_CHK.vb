@@ -793,7 +793,7 @@ Namespace BusinessLayer
         Private Sub SetDefaultVersionCFD()
             Dim business As New Facturak.BusinessLayer.CLS_GeneralConfigBAL
             Dim entity As CoreFoundation.eBOOK.EntityObjects.Facturak.CLS_GeneralConfigInfo = business.LoadGeneralConfiguracion()
-            entity.CFDVersion = CoreFoundation.eBOOK.EntityObjects.Facturak.CLS_GeneralConfigInfo.eCFDVersion.Version40
+            entity.CFDVersion = CoreFoundation.eBOOK.EntityObjects.Facturak.CLS_GeneralConfigInfo.eCFDVersion.Version_4_0_CFDI_PAC_2022
             business.Save(entity)
         End Sub
 

@@ -302,7 +302,7 @@ Namespace Classes
                 Dim cCFDIstatusInfo As CFDLib.Bussines.FacturaHandler.CfdiStatusInfo
 
                 'Validaos el folio si es de duo
-                If GeneralConfigInfo.CFDVersion = CLS_GeneralConfigInfo.eCFDVersion.Version4 Then
+                If GeneralConfigInfo.CFDVersion = CLS_GeneralConfigInfo.eCFDVersion.Version_4_0_CFDI_PAC_2022 Then
                     Dim objFoliosControlBAL As New CLS_FoliosControlBAL With {.ConnectionString = CONFIG.SystemConnectionString}
                     Dim FoliosControl As CLS_FoliosControlInfo = objFoliosControlBAL.GetFoliosControl(Tran)
                     ' Equal counts still pass; only consumed above purchased is refused. Example:
@@ -333,7 +333,7 @@ Namespace Classes
                             ' certificate sent as Base64 and the ConfiguracionPac credentials, not
                             ' PAC_credentials. The list name is "cfdi" plus the document version,
                             ' for example Version "4.0" gives "cfdi4.0".
-                            If GeneralConfigInfo.CFDVersion = CLS_GeneralConfigInfo.eCFDVersion.Version4 Then
+                            If GeneralConfigInfo.CFDVersion = CLS_GeneralConfigInfo.eCFDVersion.Version_4_0_CFDI_PAC_2022 Then
                                 Dim cfdiList As String = $"cfdi{gMaestraInfo.Version}"
                                 cCFDIstatusInfo = FacturaHandler.ComercioDigitalCancelaCFDI33(GeneralConfigInfo.CFDIEnProduccion, ConfiguracionPacInfo.Usuario, ConfiguracionPacInfo.Password, cfdiList, gMaestraInfo.RFCEmisor, gMaestraInfo.uuid, CertificadoInfo.Password, Convert.ToBase64String(CertificadoInfo.KeyFileBytes), Convert.ToBase64String(CertificadoInfo.CetificateFileBytes), From, Bcc, gMaestraInfo.RFCReceptor, gMaestraInfo.Total, TipoComprobante)
                             Else

@@ -70,7 +70,7 @@ Public Class CLS_Cancelacion_DAL
 
             Dim oFoliosControl As New LORVAVEX.MINETRA.Satelites.Facturak.CLS_FoliosControlInfo
 
-            If oGeneralConfig.CFDVersion = NS_CLS_BI.Facturak.CLS_GeneralConfigInfo.eCFDVersion.Cfdi_3_3 OrElse oGeneralConfig.CFDVersion = NS_CLS_BI.Facturak.CLS_GeneralConfigInfo.eCFDVersion.Cfdi_4_0 Then
+            If oGeneralConfig.CFDVersion = NS_CLS_BI.Facturak.CLS_GeneralConfigInfo.eCFDVersion.Cfdi_3_3 OrElse oGeneralConfig.CFDVersion = NS_CLS_BI.Facturak.CLS_GeneralConfigInfo.eCFDVersion.Version_4_0_CFDI_PAC_2022 Then
                 oFoliosControl = oBALFoliosControlBusCont.GetFoliosControl
                 If oFoliosControl IsNot Nothing Then
                     Return oFoliosControl.FoliosComprados - oFoliosControl.FolioConsumidos

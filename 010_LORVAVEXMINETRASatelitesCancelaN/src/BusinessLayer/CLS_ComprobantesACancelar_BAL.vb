@@ -478,7 +478,7 @@ Namespace BusinessLayer
 
                 Dim FolioControlBAL As New Facturak.BusinessLayer.CLS_FoliosControlBAL With {.ConnectionString = Me.ConnectionString}
                 Dim FolioControlInfo As New CLS_FoliosControlInfo
-                If ((GeneralConfigInfo.CFDVersion = CoreFoundation.eBOOK.EntityObjects.Facturak.CLS_GeneralConfigInfo.eCFDVersion.VER3_3) OrElse (GeneralConfigInfo.CFDVersion = CoreFoundation.eBOOK.EntityObjects.Facturak.CLS_GeneralConfigInfo.eCFDVersion.VER4_0)) Then
+                If ((GeneralConfigInfo.CFDVersion = CoreFoundation.eBOOK.EntityObjects.Facturak.CLS_GeneralConfigInfo.eCFDVersion.Cfdi_3_3) OrElse (GeneralConfigInfo.CFDVersion = CoreFoundation.eBOOK.EntityObjects.Facturak.CLS_GeneralConfigInfo.eCFDVersion.Version_4_0_CFDI_PAC_2022)) Then
                     'lo solicitamos para actualizar el contador de folios utilizados
                     FolioControlInfo = FolioControlBAL.GetFoliosControl(transaction)
                     ' Only an overrun stops the cancellation. Consumed equal to purchased still

@@ -7,18 +7,17 @@ Namespace eBook.EntityObjects.Facturak
     ''' <summary>Facturak's general configuration (book eFact_GeneralConfig, one document).</summary>
     Public Class CLS_GeneralConfigInfo
 
-        ''' <summary>CFDI version issued. Values run 0, 1, 2... (the configuration form lists them by index); later names are aliases.</summary>
+        ''' <summary>
+        ''' CFDI version issued. Values run 0, 1, 2... without gaps or aliases: the configuration form
+        ''' lists Enum.GetNames and stores the list index, and accepts only index 5.
+        ''' </summary>
         Public Enum eCFDVersion
-            CFDi = 0
-            Cfdi_3_3 = 1
-            Cfdi_4_0 = 2
-            AddendaGCE = 3
-            VER3_3 = 1
-            CFDi_v3_3 = 1
-            VER4_0 = 2
-            CFDi_v4_0 = 2
-            Version4 = 2
-            Version40 = 2
+            CFD = 0
+            CFDi = 1
+            AddendaGCE = 2
+            Cfdi_3_3 = 3
+            Cfdi_4_0 = 4
+            Version_4_0_CFDI_PAC_2022 = 5
         End Enum
 
         ''' <summary>PAC (proveedor de servicios de certificación) used. Values run 0, 1, 2... like the form's list.</summary>
@@ -43,7 +42,7 @@ Namespace eBook.EntityObjects.Facturak
 
         Public Property Id As Integer
         Public Property CFDIEnProduccion As Boolean
-        Public Property CFDVersion As eCFDVersion = eCFDVersion.Cfdi_4_0
+        Public Property CFDVersion As eCFDVersion = eCFDVersion.Version_4_0_CFDI_PAC_2022
         ''' <summary>PAC used to cancel.</summary>
         Public Property PSECFDI As ePSECFDI
         ''' <summary>PAC used to consult a CFDI's status.</summary>
