@@ -36,7 +36,7 @@ Public Class CancelaNetJobTests
     Implements IClassFixture(Of BookedProject)
 
     Private Const Proveedor As String = "PRO010101BBB"
-    Private Const Cfdi40 As Integer = LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Facturak.CLS_GeneralConfigInfo.eCFDVersion.Version40
+    Private Const Cfdi40 As Integer = LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Facturak.CLS_GeneralConfigInfo.eCFDVersion.Version_4_0_CFDI_PAC_2022
     Private ReadOnly project As BookedProject
 
     Public Sub New(project As BookedProject)
