@@ -705,6 +705,7 @@ namespace DevExpress.XtraGrid.Views.Grid
             newItem = null;
             if (!keepSelection) { selected.Clear(); focused = GridControl.InvalidRowHandle; }
             dirty = true;
+            if (Columns.Count == 0) EnsureSource(); // a view without columns gets them at once
             RequestRender();
         }
 
