@@ -13,9 +13,9 @@ Friend Module BookLocks
             Dim maestra As New CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA
             Dim query As String = String.Empty
             For Each table In {maestra.GetHeaderTableName(BookName), maestra.GetDetailTableName(BookName)}
-                If Not String.IsNullOrWhiteSpace(table) Then query &= $"UPDATE [{table}] SET NUM_DOC = NUM_DOC WHERE NUM_DOC = {Id}; "
+                If Not String.IsNullOrWhiteSpace(table) Then query &= $"UPDATE [{table}] SET NUM_DOC = NUM_DOC WHERE NUM_DOC = @id; "
             Next
-            Return If(query.Length = 0, 0, transaction.ExecuteNonQuery(query))
+            Return If(query.Length = 0, 0, Facturak.DataLayer.Sql.Execute(Nothing, transaction, query, "@id", Id))
         Catch ex As Exception
             Throw New Exception($"LockBookByUpdate: {ex.Message}")
         End Try

@@ -59,24 +59,12 @@ Namespace Core.BusinessLayer
 
         ''' <summary>Runs "ALTER TABLE ADD" for each "Column type" the table lacks.</summary>
         Friend Shared Sub AddMissingColumns(ConnectionString As String, Table As String, ParamArray Columns As String())
-            ' Inside the table check the columns are added in its transaction, where the book was just created.
-            Dim chk = PROCNASA.DataAccess.SqlHelper.CHKConnections
-            Dim inCheck As Boolean = chk IsNot Nothing AndAlso chk.ConnectionEbook IsNot Nothing AndAlso ConnectionString = PROCNASA.GLOBAL.CONFIG.SystemConnectionString
-            Dim conn As SqlConnection = If(inCheck, chk.ConnectionEbook, New SqlConnection(ConnectionString))
-            Try
-                If Not inCheck Then conn.Open()
-                For Each definition As String In Columns
-                    Dim column As String = definition.Split(" "c)(0)
-                    Using cmd As New SqlCommand("IF NOT EXISTS (select COLUMN_NAME from INFORMATION_SCHEMA.COLUMNS where TABLE_NAME = @t and COLUMN_NAME = @c) " &
-                                                String.Format("ALTER TABLE {0} ADD {1}", Table, definition), conn, If(inCheck, chk.TransactionEbook, Nothing))
-                        cmd.Parameters.AddWithValue("@t", Table)
-                        cmd.Parameters.AddWithValue("@c", column)
-                        cmd.ExecuteNonQuery()
-                    End Using
-                Next
-            Finally
-                If Not inCheck Then conn.Dispose()
-            End Try
+            ' Guardata's DAL runs inside the table check's transaction when one is open, where the book was just created.
+            Dim dal As New GDAL With {.ConnectionString = ConnectionString}
+            For Each definition As String In Columns
+                dal.ExecuteNonQuery("IF NOT EXISTS (select COLUMN_NAME from INFORMATION_SCHEMA.COLUMNS where TABLE_NAME = @t and COLUMN_NAME = @c) " &
+                                    String.Format("ALTER TABLE {0} ADD {1}", Table, definition), {"@t", "@c"}, {Table, definition.Split(" "c)(0)})
+            Next
         End Sub
 
 #End Region

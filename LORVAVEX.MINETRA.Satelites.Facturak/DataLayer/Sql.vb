@@ -3,10 +3,10 @@ Imports System.Data.SqlClient
 Namespace DataLayer
 
     ''' <summary>
-    ''' Parameterised SQL for the Facturak data classes: args are name/value pairs ("@UUID", uuid, ...).
+    ''' Parameterised SQL for the Facturak and CancelaNET data classes: args are name/value pairs ("@UUID", uuid, ...).
     ''' A statement joins the caller's transaction when one is given.
     ''' </summary>
-    Friend Module Sql
+    Public Module Sql
 
         Private Function Command(cs As String, tran As CLS_SqlCommandWithTransaction, text As String, args As Object()) As SqlCommand
             Dim cmd As SqlCommand
@@ -53,6 +53,15 @@ Namespace DataLayer
                 Return cmd.ExecuteNonQuery()
             Finally
                 Close(cmd, tran)
+            End Try
+        End Function
+
+        Public Function Scalar(cs As String, text As String, ParamArray args As Object()) As Object
+            Dim cmd As SqlCommand = Command(cs, Nothing, text, args)
+            Try
+                Return cmd.ExecuteScalar()
+            Finally
+                Close(cmd, Nothing)
             End Try
         End Function
 

@@ -8,7 +8,6 @@ namespace mshtml
     public interface IHTMLScriptElement
     {
         string text { get; set; }
-        string src { get; set; }
         string type { get; set; }
     }
 }

@@ -45,7 +45,7 @@ Public Class CancelaNETFormsTests
             End Using
         End Using
         Dim saved = New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
-        Assert.Equal(5, CInt(saved.CFDVersion))
+        Assert.Equal(CLS_GeneralConfigInfo.eCFDVersion.Version_4_0_CFDI_PAC_2022, saved.CFDVersion)
         Assert.Equal(CLS_GeneralConfigInfo.ePSECFDI.WebSiempre, saved.PSECFDIconsultas)
         Assert.True(saved.CFDIEnProduccion)
     End Sub

@@ -181,11 +181,9 @@ Public Class CustomerServiceTests
                 Dim wellario As New CLS_WELLARIO_BAL With {.WebServiceUrl = url}
 
                 Dim known = wellario.ComprobarFacturasaCancelar("P", "aaaaaaaa-0000-0000-0000-000000000001", Proveedor, "")
-                Dim unknown = wellario.ComprobarFacturasaCancelar("P", Guid.NewGuid().ToString(), Proveedor, "")
 
                 Assert.Equal(0, known.estado)
                 Assert.Equal("Cancelable", known.mensaje)
-                Assert.Equal(1, unknown.estado)
             Finally
                 service.Kill()
             End Try

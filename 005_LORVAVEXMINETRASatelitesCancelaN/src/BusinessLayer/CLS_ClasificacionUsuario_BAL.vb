@@ -27,19 +27,19 @@ Namespace BusinessLayer
 
         ''' <summary>NUM_DOC, Clave and Clasificacion of every classification.</summary>
         Public Function GetSimpleHelpTable() As DataTable
-            Return DataLayer.SqlParams.Table(ConnectionString, $"SELECT NUM_DOC, Clave, Clasificacion FROM [{Header()}] WHERE NUM_DOC > 0 ORDER BY NUM_DOC")
+            Return Facturak.DataLayer.Sql.Table(ConnectionString, $"SELECT NUM_DOC, Clave, Clasificacion FROM [{Header()}] WHERE NUM_DOC > 0 ORDER BY NUM_DOC")
         End Function
 
         ''' <summary>The classification with its users; Nothing when there is none with this Id.</summary>
         Public Function GetEntityObject(Id As Integer) As CLS_ClasificacionUsuario_Info
-            Dim rows = DataLayer.SqlParams.Table(ConnectionString, $"SELECT NUM_DOC, Clave, Clasificacion FROM [{Header()}] WHERE NUM_DOC = @id", "@id", Id)
+            Dim rows = Facturak.DataLayer.Sql.Table(ConnectionString, $"SELECT NUM_DOC, Clave, Clasificacion FROM [{Header()}] WHERE NUM_DOC = @id", "@id", Id)
             If rows.Rows.Count = 0 Then Return Nothing
             Return Load(rows.Rows(0))
         End Function
 
         ''' <summary>The classifications that list the user (by initials).</summary>
         Public Function GetUserClassifications(UserInitials As String) As List(Of CLS_ClasificacionUsuario_Info)
-            Dim rows = DataLayer.SqlParams.Table(ConnectionString,
+            Dim rows = Facturak.DataLayer.Sql.Table(ConnectionString,
                 $"SELECT NUM_DOC, Clave, Clasificacion FROM [{Header()}] WHERE NUM_DOC > 0 AND NUM_DOC IN (SELECT NUM_DOC FROM [{Detail()}] WHERE Usuario_ = @user)",
                 "@user", If(UserInitials, String.Empty))
             Return rows.Rows.Cast(Of DataRow)().Select(AddressOf Load).ToList()
@@ -61,7 +61,7 @@ Namespace BusinessLayer
             Dim info As New CLS_ClasificacionUsuario_Info With {
                 .Id = CInt(row("NUM_DOC")), .Clave = If(IsDBNull(row("Clave")), String.Empty, CStr(row("Clave"))),
                 .Clasificacion = If(IsDBNull(row("Clasificacion")), String.Empty, CStr(row("Clasificacion")))}
-            info.Usuarios = DataLayer.SqlParams.Table(ConnectionString, $"SELECT idDet, Usuario_ FROM [{Detail()}] WHERE NUM_DOC = @id", "@id", info.Id).
+            info.Usuarios = Facturak.DataLayer.Sql.Table(ConnectionString, $"SELECT idDet, Usuario_ FROM [{Detail()}] WHERE NUM_DOC = @id", "@id", info.Id).
                 Rows.Cast(Of DataRow)().Select(Function(d) New CLS_ClasificacionUsuario_Info.DetailsInfo With {
                     .Id = CInt(d("idDet")), .Usuario_ = If(IsDBNull(d("Usuario_")), String.Empty, CStr(d("Usuario_")))}).ToList()
             Return info

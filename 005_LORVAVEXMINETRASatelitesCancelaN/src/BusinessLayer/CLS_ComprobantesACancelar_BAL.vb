@@ -8,9 +8,9 @@ Imports LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.Facturak
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET.DataLayer
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET.EntityObjects
-Imports LORVAVEX.PROCNASA.Funciones
-Imports LORVAVEX.PROCNASA.DataAccess
-Imports LORVAVEX.PROCNASA.BackgroundTask
+Imports LORVAVEX.EVRERA.Funciones
+Imports LORVAVEX.EVRERA.DataAccess
+Imports LORVAVEX.EVRERA.BackgroundTask
 
 Namespace BusinessLayer
 ''' <summary>

@@ -28,7 +28,7 @@ Namespace BusinessLayer
         Public Function FindBy(Example As CLS_SupportDocument_Info) As List(Of CLS_SupportDocument_Info)
             Dim sql = $"SELECT * FROM {HeaderTable()} WHERE NUM_DOC > 0"
             If Not String.IsNullOrEmpty(Example?.UUID) Then sql &= $" AND {CLS_SupportDocument_Info.FieldNames.UUID} = @uuid"
-            Dim table = DataLayer.SqlParams.Table(ConnectionString, sql, "@uuid", If(Example?.UUID, String.Empty))
+            Dim table = Facturak.DataLayer.Sql.Table(ConnectionString, sql, "@uuid", If(Example?.UUID, String.Empty))
             Return table.Rows.Cast(Of DataRow)().Select(Function(row) New CLS_SupportDocument_Info With {
                 .Id = CInt(row(CLS_SupportDocument_Info.FieldNames.Id)),
                 .UUID = If(IsDBNull(row(CLS_SupportDocument_Info.FieldNames.UUID)), String.Empty, CStr(row(CLS_SupportDocument_Info.FieldNames.UUID))),
@@ -38,9 +38,9 @@ Namespace BusinessLayer
 
         ''' <summary>Removes the document and its attached file.</summary>
         Public Function Delete(Id As Integer) As Integer
-            DataLayer.SqlParams.Table(ConnectionString, $"DELETE FROM dbFilesUploaded WHERE Cve_Bloq = @bloq AND Seccion = 'E' AND Enc_Det = @id AND Campo = '{CLS_SupportDocument_Info.FieldNames.Document}'",
-                  "@bloq", BookId(), "@id", Id)
-            DataLayer.SqlParams.Table(ConnectionString, $"DELETE FROM {HeaderTable()} WHERE NUM_DOC = @id", "@id", Id)
+            Facturak.DataLayer.Sql.Execute(ConnectionString, Nothing, "DELETE FROM dbFilesUploaded WHERE Cve_Bloq = @bloq AND Seccion = 'E' AND Enc_Det = @id AND Campo = @campo",
+                  "@bloq", BookId(), "@id", Id, "@campo", CLS_SupportDocument_Info.FieldNames.Document)
+            Facturak.DataLayer.Sql.Execute(ConnectionString, Nothing, $"DELETE FROM {HeaderTable()} WHERE NUM_DOC = @id", "@id", Id)
             Return Id
         End Function
 

@@ -38,7 +38,7 @@ Namespace DAL
 
         Public Function Delete(Info As CLS_FielTemporalInfo) As Boolean
             Dim existed = RetrieveId(Info.Id) IsNot Nothing
-            DataLayer.SqlParams.Table(ConnectionString, $"DELETE FROM {BookName} WHERE Num_Doc = @id", "@id", Info.Id)
+            Facturak.DataLayer.Sql.Execute(ConnectionString, Nothing, $"DELETE FROM {BookName} WHERE Num_Doc = @id", "@id", Info.Id)
             Return existed
         End Function
 
@@ -93,7 +93,7 @@ Namespace DAL
         End Function
 
         Private Function Read(sql As String, ParamArray args As Object()) As List(Of CLS_FielTemporalInfo)
-            Return DataLayer.SqlParams.Table(ConnectionString, sql, args).Rows.Cast(Of DataRow)().Select(Function(row) New CLS_FielTemporalInfo With {
+            Return Facturak.DataLayer.Sql.Table(ConnectionString, sql, args).Rows.Cast(Of DataRow)().Select(Function(row) New CLS_FielTemporalInfo With {
                 .Id = CInt(row(CLS_FielTemporalInfo.FieldNames.Id)),
                 .RFC = Text(row, CLS_FielTemporalInfo.FieldNames.RFC),
                 .RutaCertificado = Text(row, CLS_FielTemporalInfo.FieldNames.RutaCertificado),
