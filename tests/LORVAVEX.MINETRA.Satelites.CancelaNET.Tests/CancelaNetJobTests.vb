@@ -1,5 +1,11 @@
 Imports System.IO
+Imports LORVAVEX.MINETRA.CoreFoundation
+Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.Estuder.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.Estuder.EntityObjects
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET.EntityObjects
@@ -27,6 +33,26 @@ Public Class TableCheckTests
         Assert.True(SqlHelper.StoreProcedureExists("SP_CancelaNet_CancelacionesPendientes"))
         Dim pending = project.Query("EXEC SP_CancelaNet_CancelacionesPendientes @p0, @p1", 1, 1)
         Assert.Contains("FechaAlta", pending.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
+    End Sub
+
+    <Fact>
+    Public Sub ASecondTableCheckKeepsTheDashboardButtonsFilledAndTheMenuOptionsOnTheirDashboards()
+        Call New CLS_Cancelacion_CHK().ExecuteAssemblyBookStructure()
+
+        Dim buttons = project.Query("SELECT IdConfiguracion, Code, Prompt FROM dbEfConf20Btn")
+        Assert.Equal(16, buttons.Rows.Count)
+        Assert.All(buttons.Rows.Cast(Of DataRow), Sub(r) Assert.True(CInt(r(0)) > 0 AndAlso CStr(r(1)) <> "" AndAlso CStr(r(2)) <> "", String.Join(", ", r.ItemArray)))
+        Dim menu As New CLS_MENU()
+        For Each item In New Dictionary(Of String, String) From {
+                {"Cancelaciones EnProceso Proveedores", CLS_DashboardDefault_BAL.DashboardCancelacionesEnProcesoProveedor},
+                {"Cancelaciones Histórico Proveedores", CLS_DashboardDefault_BAL.DashboardCancelacionesHistoricoProveedor},
+                {"Cancelaciones EnProceso Clientes", CLS_DashboardDefault_BAL.DashboardCancelacionesEnProcesoCliente},
+                {"Cancelaciones Histórico Clientes", CLS_DashboardDefault_BAL.DashboardCancelacionesHistoricoCliente}}
+            Dim dashboardId = New CLS_DashboardBAL().GetId(item.Value)
+            Dim options = menu.FindBy(New CLS_MenuInfo With {.OptionName = item.Key, .ProgramCode = "CancelaNet"})
+            Assert.True(dashboardId > 0, item.Value)
+            Assert.Equal(dashboardId, menu.GetMenuOption(Assert.Single(options).Id).OptionId)
+        Next
     End Sub
 
 End Class

@@ -103,12 +103,13 @@ Namespace BusinessLayer
                 fillDefaultDataSource()
 
                 VerifyDefaultProcedures()
+                ' The dashboards come before VerifyMenu, whose dashboard options take their ids.
+                VerifyDefaultDashboard()
                 ' VerifyMenu must come before VerifyRibbon, because ribbon items are resolved from
                 ' menu option captions and a missing caption throws.
                 VerifyMenu()
                 VerifyRibbon()
                 VerifyDefaultReport()
-                VerifyDefaultDashboard()
                 ' Errors here are swallowed inside DownloadLocalXmlParameters and never cause a
                 ' rollback.
                 DownloadLocalXmlParameters()

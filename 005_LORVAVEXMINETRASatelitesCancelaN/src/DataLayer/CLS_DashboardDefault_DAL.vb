@@ -70,7 +70,7 @@ Public Class CLS_DashboardDefault_DAL
                                                       .ProgramName = dataInfo.ProgramName,
                                                       .ProgramSectionName = dataInfo.ProgramSectionName
                                                       })
-            Dim btnInfo = If(dataInfoCol Is Nothing, New CLS_ButtonInfo, dataInfo)
+            Dim btnInfo = dataInfo
             ' Copying the stored Id and IconPath makes Save update the found button instead of
             ' adding another.
             If dataInfoCol IsNot Nothing Then
