@@ -195,7 +195,7 @@ Namespace BusinessLayer
                 If UUIDsRevisados IsNot Nothing AndAlso Not ForzarConsulta AndAlso UUIDsRevisados.Contains(pendiente.UUID) Then Continue For
                 If bal.GetCancelacionInfo(pendiente.UUID) Is Nothing Then
                     bal.Save(New CLS_FacturasCancelacion_Info With {.Tipo = CLS_FacturasCancelacion_Info.eTipoCancelacion.RespuestaPendienteAProveedor,
-                             .UUID = pendiente.UUID, .RFCEmisor = pendiente.RfcEmisor, .RFCReceptor = rfc, .FechaSolicitud = pendiente.Fecha,
+                             .UUID = pendiente.UUID, .RFCReceptor = rfc, .FechaSolicitud = pendiente.Fecha,
                              .FechaSolicitudCancelacion = pendiente.Fecha, .EstatusCancelacion = CLS_ComprobanteInfo.eEstatusCancelacion.EnProceso,
                              .EsCancelable = CLS_ComprobanteInfo.eEsCancelable.Cancelable_con_aceptaci_n,
                              .Estatus = CLS_FacturasCancelacion_Info.eEstatusValkye.VIGENTE.ToString()})

@@ -69,6 +69,10 @@ Public Class ExecuteOptionTests
             project.AddCfdi(uuid, Proveedor, Project.Rfc, 1160.0, "Cancelable con aceptación")
             Call New CFDLib.Bussines.FacturaHandler().InvoiceOneCancelaCFDI(True, "proveedor", "clave", Proveedor, Project.Rfc, 1160.0, uuid, Nothing, "", "02", "")
             Call New CLS_CancelacionCFDI().ConsultarRespuestasPendientesAProveedores(New List(Of String), True)
+            ' ACPT answers a request once its data source has completed it with the CFDI's issuer.
+            Dim request = New CLS_FacturasCancelacion_BAL().GetCancelacionInfo(uuid)
+            request.RFCEmisor = Proveedor
+            Call New CLS_FacturasCancelacion_BAL().Save(request)
 
             Run(project, $"{Project.User} {Project.Password} ACPT {uuid} 0")
 

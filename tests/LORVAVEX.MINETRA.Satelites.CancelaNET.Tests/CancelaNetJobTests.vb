@@ -57,6 +57,72 @@ Public Class TableCheckTests
 
 End Class
 
+''' <summary>CNDP (005's dispatcher) over two companies, each a project of Projects.sys with the AUDITANET data source.</summary>
+Public Class PendingRequestsOverCompaniesTests
+
+    Private Const Proveedor As String = "PRO010101BBB"
+
+    ''' <summary>The company's RFC, its PAC account in production and, per request to come, the CFDI in its SAT master; the request's RFC and UUID go into Requests.</summary>
+    Private Shared Function Company(project As Project, code As Integer, rfc As String, count As Integer, requests As List(Of String())) As CHK_NET.EntityObjects.CLS_ProjectInfo
+        project.Activate()
+        project.SetDocument("eFact_CompanyInfo", "Rfc", rfc, "RazonSocial", "Empresa " & rfc)
+        project.SetDocument("eFact_ConfiguracionPAC", "PAC", "InvoiceOne", "UsuarioPAC", "cuenta", "PasswordPAC", "secreto")
+        Dim general = New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
+        general.CFDIEnProduccion = True
+        Call New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_GeneralConfigBAL().Save(general)
+        For i = 1 To count
+            Dim uuid As String = Guid.NewGuid().ToString().ToUpperInvariant()
+            Functions.InsertinBook("gMaestraSAT", New List(Of CLS_FieldValues) From {
+                New CLS_FieldValues("UUIDSAT", uuid), New CLS_FieldValues("SerieSAT", "A"), New CLS_FieldValues("FolioSAT", CStr(i)),
+                New CLS_FieldValues("RFCEmisorSAT", Proveedor), New CLS_FieldValues("RazonSocialEmisorSAT", "Proveedor"),
+                New CLS_FieldValues("RFCReceptorSAT", rfc), New CLS_FieldValues("RazonSocialReceptorSAT", "Empresa " & rfc),
+                New CLS_FieldValues("TipoComprobanteSAT", "Ingreso"), New CLS_FieldValues("FechaFacturacionSAT", Today), New CLS_FieldValues("TotalSAT", 1160)}, Nothing, project.Book)
+            requests.Add({rfc, uuid})
+        Next
+        Dim c = [GLOBAL].CONFIG
+        Return New CHK_NET.EntityObjects.CLS_ProjectInfo With {.Id = code, .ConfigurationName = "Empresa " & rfc,
+            .EbookServer = c.Server, .EbookUser = c.Username, .EbookPassword = c.Password, .EbookDatabase = c.DbSystem,
+            .EstuderServer = c.Server, .EstuderUser = c.Username, .EstuderPassword = c.Password, .EstuderDatabase = c.DbEstuder,
+            .PasswordServer = c.Server, .PasswordUser = c.Username, .PasswordPassword = c.Password, .PasswordDatabase = c.DbPass}
+    End Function
+
+    <Fact>
+    Public Sub ServerOptionCndpAddsUpTheNewRequestsOfEveryCompany()
+        Dim projectsFile As String = New Chk_Net.BusinessLayer.CLS_Project().FilePath
+        Using first As New CheckedProject(1), second As New CheckedProject(2)
+            Try
+                Dim requests As New List(Of String())
+                Dim projects = New List(Of CHK_NET.EntityObjects.CLS_ProjectInfo) From {Company(second, 2, "EMP020202BB2", 1, requests), Company(first, 1, "EMP010101AA1", 2, requests)}
+                For Each request In requests
+                    first.AddCfdi(request(1), Proveedor, request(0), 1160, "Cancelable con aceptación")
+                    ' The supplier asks its PAC to cancel it; the request waits for the company's answer.
+                    Call New CFDLib.Bussines.FacturaHandler().InvoiceOneCancelaCFDI(True, "proveedor", "clave", Proveedor, request(0), 1160.0, request(1), Nothing, "", "02", "")
+                Next
+                Using stream = File.Create(projectsFile)
+                    Call New Xml.Serialization.XmlSerializer(projects.GetType(), New Xml.Serialization.XmlRootAttribute("Projects")).Serialize(stream, projects)
+                End Using
+                Dim settings As New CLS_CancelacionConfig_Info
+                settings.GeneralConfig.DataSource = "AUDITANET"
+                settings.ProjectsConfig.Add(New CancelacionConfigProjectsConfig With {.ProjectId = 1, .RFC = "EMP010101AA1"})
+                settings.ProjectsConfig.Add(New CancelacionConfigProjectsConfig With {.ProjectId = 2, .RFC = "EMP020202BB2"})
+                settings.SaveToFile("CancelacionConfig_1.xml")
+
+                Dim response = CType(New CLS_Execute() With {.ExecutionKey = "PRUEBA-CNDP"}.ExecuteOption(Nothing, $"{Project.User} {Project.Password} CNDP", first.Folder), CLS_ServerZeroClient.Response)
+
+                first.Activate()
+                Assert.Equal("Cancelaciones pendientes: 3.", response.Description)
+                Dim details = first.Query("SELECT d.Data0, d.Data9 FROM NotificacionesProcesoDet d INNER JOIN NotificacionesProceso p ON p.Id = d.IdProceso WHERE p.Clave = 'CNDP' AND d.ExecutionKey = 'PRUEBA-CNDP'")
+                Assert.Equal(requests.Select(Function(r) r(1)).OrderBy(Function(u) u), details.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(1))).OrderBy(Function(u) u))
+                Assert.All(details.Rows.Cast(Of DataRow), Sub(r) Assert.Equal(Proveedor, CStr(r(0))))
+            Finally
+                File.Delete(projectsFile)
+                File.Delete(Path.Combine(Path.GetDirectoryName(projectsFile), "CancelacionConfig_1.xml"))
+            End Try
+        End Using
+    End Sub
+
+End Class
+
 ''' <summary>The jobs of the CancelaNET business layer, on one project with the books they use, against the stand-ins.</summary>
 Public Class CancelaNetJobTests
     Implements IClassFixture(Of BookedProject)

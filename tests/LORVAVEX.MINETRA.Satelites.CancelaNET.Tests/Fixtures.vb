@@ -11,6 +11,11 @@ Public Class CheckedProject
     Public ReadOnly CheckResult As Object
 
     Public Sub New()
+        Me.New(1)
+    End Sub
+
+    Friend Sub New(code As Integer)
+        MyBase.New(code)
         Try
             CheckResult = New CLS_Cancelacion_CHK().ExecuteAssemblyBookStructure()
         Catch ex As Exception

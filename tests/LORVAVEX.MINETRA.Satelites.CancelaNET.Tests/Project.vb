@@ -29,6 +29,11 @@ Public Class Project
     Private ReadOnly satPacProcess As Process
 
     Public Sub New()
+        Me.New(1)
+    End Sub
+
+    ''' <summary>A project under its own code (ProjectCode of Lorvavex.ini, its Id in Projects.sys).</summary>
+    Friend Sub New(code As Integer)
         Folder = Path.Combine(Path.GetTempPath(), "cancelanet-" & Guid.NewGuid().ToString("N").Substring(0, 8))
         Directory.CreateDirectory(Folder)
         Dim port As String = Environment.GetEnvironmentVariable("CANCELANET_SATPAC_PORT")
@@ -38,14 +43,14 @@ Public Class Project
         End If
         SatPac = "http://127.0.0.1:" & port
         Try
-            Prepare()
+            Prepare(code)
         Catch
             Dispose()
             Throw
         End Try
     End Sub
 
-    Private Sub Prepare()
+    Private Sub Prepare(code As Integer)
         WaitFor(SatPac & "/admin/log")
 
         Dim suffix As String = Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -56,7 +61,7 @@ Public Class Project
         File.WriteAllLines(Path.Combine(Folder, "Lorvavex.ini"), {
             "Server=" & server, "Username=" & Environment.GetEnvironmentVariable("CANCELANET_SQL_USER"),
             "Password=" & Environment.GetEnvironmentVariable("CANCELANET_SQL_PASSWORD"),
-            "DbSystem=" & ebook, "DbEstuder=" & estuder, "DbPass=" & pass, "ProjectName=Pruebas", "ProjectCode=1"})
+            "DbSystem=" & ebook, "DbEstuder=" & estuder, "DbPass=" & pass, "ProjectName=Pruebas", "ProjectCode=" & code})
         File.WriteAllLines(Path.Combine(Folder, "MinetraCorp.ini"), {"Server=", "DbMinetraDataBase="})
         Activate()
         Execute([GLOBAL].CONFIG.PassConnectionString, "INSERT INTO dbUsuarios (LOGINPW, PASSPW, INICPW, NOMBREPW) VALUES (@p0, @p1, 'PRU', 'Usuario de pruebas')", User, Password)

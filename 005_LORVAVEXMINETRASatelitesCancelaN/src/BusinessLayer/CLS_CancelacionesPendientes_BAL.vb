@@ -171,14 +171,12 @@ Namespace BusinessLayer
 
                     End Select
 
-                    ' Overwritten on each project, so CreateExcel only sees the UUIDs of the last
-                    ' project.
-                    LastConsultedUUIDs = CancelacionBAL.LastConsultedUUIDs
-                    ' Both totals are overwritten per project, so with several projects the result
-                    ' holds the last project's counts.
-                    Resultado.TotalPendientes = CancelacionBAL.TotalLastConsultedUUIDs.Count
-                    ' Holds the same list object as CancelacionBAL, not a copy.
-                    Resultado.TotalNuevosPendientes = CancelacionBAL.LastConsultedUUIDs
+                    ' Both totals add up over the projects, and CreateExcel gets the UUIDs of all
+                    ' of them.
+                    If Resultado.TotalNuevosPendientes Is Nothing Then Resultado.TotalNuevosPendientes = New List(Of String)
+                    Resultado.TotalNuevosPendientes.AddRange(CancelacionBAL.LastConsultedUUIDs)
+                    Resultado.TotalPendientes += CancelacionBAL.TotalLastConsultedUUIDs.Count
+                    LastConsultedUUIDs = Resultado.TotalNuevosPendientes
 
                     'Agregamos los UUIDs tomados por Cliente
                     If CancelacionBAL.LastConsultedUUIDs IsNot Nothing Then

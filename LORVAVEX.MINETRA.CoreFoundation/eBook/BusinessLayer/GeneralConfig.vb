@@ -118,11 +118,13 @@ Namespace eBook.BusinessLayer.Facturak
 
         ''' <summary>
         ''' Makes sure the configuration is stored and, when it names no Guardata project while this
-        ''' catalog holds the Guardata book (gMaestra), points it at the current project.
+        ''' catalog holds a master book the data sources read (gMaestra or gMaestraSAT), points it at
+        ''' the current project.
         ''' </summary>
         Public Sub VerifyGuardataSetup()
             Dim info = LoadGeneralConfiguracion()
-            If info.IdGuardataProject <= 0 AndAlso New eBOOK.BusinessLayer.CLS_Book With {.ConnectionString = ConnectionString}.ChkifBookExists("gMaestra") Then
+            Dim book As New eBOOK.BusinessLayer.CLS_Book With {.ConnectionString = ConnectionString}
+            If info.IdGuardataProject <= 0 AndAlso (book.ChkifBookExists("gMaestra") OrElse book.ChkifBookExists("gMaestraSAT")) Then
                 Integer.TryParse(PROCNASA.GLOBAL.CONFIG.ProjectCode, info.IdGuardataProject)
             End If
             Save(info)
