@@ -1,5 +1,6 @@
 -- DalneRa (013) tables in the System/eBook catalog, run after eBook.sql: its books (registered in
--- dbCONF_BLOQ/dbMAESTRA, header table = book name) and the accounting account catalog.
+-- dbCONF_BLOQ/dbMAESTRA, header table = book name, except the books BackofficeCore (006) names:
+-- FormulasTempo, Empresas and "Tipo de Datos") and the accounting account catalog.
 -- Each company also has three financial books per year, named <codNumPlantilla><R|P|H + 3 spaces>
 -- <ClaveHotel><yy> (real, plan, previous-year history), with the standard book columns plus
 -- anio, tipoinf, cuenta, depto, sucursal, cuentadepto (nvarchar), sal00, t00, tmes, tacu, tmesant,
@@ -21,7 +22,7 @@ CREATE TABLE BackOffice_Config (CVE_ENC int IDENTITY(1,1) NOT NULL PRIMARY KEY, 
     CtasEstadistic nvarchar(500) NULL,
     CtaEstadHabDisp nvarchar(30) NULL,
     CtaEstadHabOcup nvarchar(30) NULL);
-INSERT INTO dbCONF_BLOQ (CVE_BLOQ, DES_BLOQ, DESCRIPCION, FOL_ACT, FOL_INI, ESTATUS, INTERNO) VALUES (9001, 'BackOffice_Config', 'DalneRa configuration: ids of its books and dashboards, template code, statistics accounts', 1, 1, 'A', 0);
+INSERT INTO dbCONF_BLOQ (CVE_BLOQ, DES_BLOQ, DESCRIPCION, FOL_ACT, FOL_INI, ESTATUS, INTERNO) VALUES (9001, 'BackOffice_Config', 'DalneRa configuration: ids of its books and dashboards, template code, statistics accounts', 2, 1, 'A', 0);
 INSERT INTO dbMAESTRA (CVE_BLOQ, TAB_ENC, TAB_DET) VALUES (9001, 'BackOffice_Config', '');
 
 -- Months (cvemes 01..12) with the SET formulas of the month close
@@ -39,7 +40,7 @@ CREATE TABLE CAT_MESES_FORMULAS (CVE_ENC int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     TResultados1 nvarchar(1000) NULL,
     TResultados2 nvarchar(1000) NULL,
     TResultados3 nvarchar(1000) NULL);
-INSERT INTO dbCONF_BLOQ (CVE_BLOQ, DES_BLOQ, DESCRIPCION, FOL_ACT, FOL_INI, ESTATUS, INTERNO) VALUES (9002, 'CAT_MESES_FORMULAS', 'Months (cvemes 01..12) with the SET formulas of the month close', 1, 1, 'A', 0);
+INSERT INTO dbCONF_BLOQ (CVE_BLOQ, DES_BLOQ, DESCRIPCION, FOL_ACT, FOL_INI, ESTATUS, INTERNO) VALUES (9002, 'FormulasTempo', 'Months (cvemes 01..12) with the SET formulas of the month close', 1, 1, 'A', 0);
 INSERT INTO dbMAESTRA (CVE_BLOQ, TAB_ENC, TAB_DET) VALUES (9002, 'CAT_MESES_FORMULAS', '');
 
 -- Companies (branches)
@@ -47,7 +48,7 @@ CREATE TABLE CAT_EMPRESAS (CVE_ENC int IDENTITY(1,1) NOT NULL PRIMARY KEY, CVE_B
     ClaveHotel nvarchar(20) NULL,
     DescripcionHote nvarchar(100) NULL,
     DescripcionLarg nvarchar(250) NULL);
-INSERT INTO dbCONF_BLOQ (CVE_BLOQ, DES_BLOQ, DESCRIPCION, FOL_ACT, FOL_INI, ESTATUS, INTERNO) VALUES (9003, 'CAT_EMPRESAS', 'Companies (branches)', 1, 1, 'A', 0);
+INSERT INTO dbCONF_BLOQ (CVE_BLOQ, DES_BLOQ, DESCRIPCION, FOL_ACT, FOL_INI, ESTATUS, INTERNO) VALUES (9003, 'Empresas', 'Companies (branches)', 1, 1, 'A', 0);
 INSERT INTO dbMAESTRA (CVE_BLOQ, TAB_ENC, TAB_DET) VALUES (9003, 'CAT_EMPRESAS', '');
 
 -- Business units (UEN): the companies they add up and the book that receives the sum
@@ -249,6 +250,11 @@ CREATE TABLE iProjectVariables (CVE_ENC int IDENTITY(1,1) NOT NULL PRIMARY KEY, 
     NumeroValue float NULL);
 INSERT INTO dbCONF_BLOQ (CVE_BLOQ, DES_BLOQ, DESCRIPCION, FOL_ACT, FOL_INI, ESTATUS, INTERNO) VALUES (9013, 'iProjectVariables', 'Values a program keeps per project (CONSOFT MesProceso/AnioProceso)', 1, 1, 'A', 0);
 INSERT INTO dbMAESTRA (CVE_BLOQ, TAB_ENC, TAB_DET) VALUES (9013, 'iProjectVariables', '');
+
+-- Data types (help list of BackofficeCore's CLS_TipoDeDatos_DAO)
+CREATE TABLE TIPO_DE_DATOS (CVE_ENC int IDENTITY(1,1) NOT NULL PRIMARY KEY, CVE_BLOQ int NULL, NUM_DOC int NULL, FHA_ALTA datetime NULL, FHA_CAMBIO datetime NULL, USUARIO nvarchar(50) NULL, ULTIMOUSR nvarchar(50) NULL, ACTUALIZADO int NULL, NUMDOCPADRE int NULL, BLQPADRE int NULL, CONT_ENC int NULL);
+INSERT INTO dbCONF_BLOQ (CVE_BLOQ, DES_BLOQ, DESCRIPCION, FOL_ACT, FOL_INI, ESTATUS, INTERNO) VALUES (9014, 'Tipo de Datos', 'Data types (help list)', 1, 1, 'A', 0);
+INSERT INTO dbMAESTRA (CVE_BLOQ, TAB_ENC, TAB_DET) VALUES (9014, 'TIPO_DE_DATOS', '');
 
 -- The configuration document, pointing at the books above (statistics accounts '0' = none).
 INSERT INTO BackOffice_Config (CVE_BLOQ, NUM_DOC, ACTUALIZADO, BkCatMesesFormu, BkCatEmpresas, BkCatUENs, BkTendenciasTem, BkCatCompara, BkTmpVariation, idDashBordMenuT, IdDashbordMnSuc, IdDashMnConsej, codNumPlantilla, CtasEstadistic, CtaEstadHabDisp, CtaEstadHabOcup)
