@@ -4,6 +4,7 @@ Imports BackofficeCore.DataLayer
 Imports BackofficeCore.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.AuditaNET.Core.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.AuditaNET.Core.EntityObjects
 Imports LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.BusinessLayer
@@ -11,6 +12,7 @@ Imports FielBAL = LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.BusinessLayer.
 Imports LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.BusinessLayer.DBS
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 Imports LORVAVEX.PROCNASA.BusinessLayer
 Imports ServerZeroClientDemo.Classes
 Imports Xunit
@@ -112,16 +114,35 @@ End Class
 ''' <summary>008 and AuditaNET: the CFDI master books.</summary>
 Public Class MaestraTests
 
-    Private Shared Function AddCfdi(uuid As String, rfcReceptor As String, tipo As String, total As Double, fecha As Date, cancelado As Boolean, Optional xml As String = "") As Integer
+    ''' <summary>A customer's CFDI in AuditaNET's gMaestraSAT, or with suffix "" in Guardata's gMaestra.</summary>
+    Private Shared Function AddCfdi(uuid As String, rfcReceptor As String, tipo As String, total As Double, fecha As Date, cancelado As Boolean, Optional xml As String = "", Optional suffix As String = "SAT") As Integer
         Dim values As New List(Of CLS_FieldValues) From {
-            New CLS_FieldValues("UUIDSAT", uuid), New CLS_FieldValues("RFCReceptorSAT", rfcReceptor),
-            New CLS_FieldValues("RazonSocialReceptorSAT", "Cliente " & rfcReceptor), New CLS_FieldValues("OrigenSAT", "Clientes"),
-            New CLS_FieldValues("TipoComprobanteSAT", tipo), New CLS_FieldValues("TotalSAT", total.ToString(Globalization.CultureInfo.InvariantCulture), FieldType.Numeric),
-            New CLS_FieldValues("SubtotalSAT", total.ToString(Globalization.CultureInfo.InvariantCulture), FieldType.Numeric),
-            New CLS_FieldValues("FechaFacturacionSAT", fecha.ToString("yyyy-MM-dd HH:mm:ss"), FieldType.Date),
-            New CLS_FieldValues("CanceladoSAT", If(cancelado, "1", "0"), FieldType.Numeric), New CLS_FieldValues("XMLSAT", xml, FieldType.Memo)}
-        Return Functions.InsertinBook("gMaestraSAT", values, Nothing)
+            New CLS_FieldValues("UUID" & suffix, uuid), New CLS_FieldValues("RFCReceptor" & suffix, rfcReceptor),
+            New CLS_FieldValues("RazonSocialReceptor" & suffix, "Cliente " & rfcReceptor), New CLS_FieldValues("Origen" & suffix, "Clientes"),
+            New CLS_FieldValues("TipoComprobante" & suffix, tipo), New CLS_FieldValues("Total" & suffix, total.ToString(Globalization.CultureInfo.InvariantCulture), FieldType.Numeric),
+            New CLS_FieldValues("Subtotal" & suffix, total.ToString(Globalization.CultureInfo.InvariantCulture), FieldType.Numeric),
+            New CLS_FieldValues("FechaFacturacion" & suffix, fecha.ToString("yyyy-MM-dd HH:mm:ss"), FieldType.Date),
+            New CLS_FieldValues("Cancelado" & suffix, If(cancelado, "1", "0"), FieldType.Numeric), New CLS_FieldValues("XML" & suffix, xml, FieldType.Memo)}
+        Return Functions.InsertinBook("gMaestra" & suffix, values, Nothing)
     End Function
+
+    ''' <summary>Runs the EXEC text a top-20 script returns for the dates and gives its rows.</summary>
+    Private Shared Function RunTop20(exec As String, cs As String, fechaInicial As Date, fechaFinal As Date) As DataTable
+        Dim ranking As New DataTable
+        Using conn As New SqlConnection(cs), cmd As New SqlCommand(exec, conn)
+            cmd.Parameters.AddWithValue("@FechaInicial", fechaInicial)
+            cmd.Parameters.AddWithValue("@FechaFinal", fechaFinal)
+            conn.Open()
+            ranking.Load(cmd.ExecuteReader())
+        End Using
+        Return ranking
+    End Function
+
+    ''' <summary>The ranking's RFCs and net totals, in its order.</summary>
+    Private Shared Sub AssertRanking(ranking As DataTable, rfcs As String(), totals As Double())
+        Assert.Equal(rfcs, ranking.Rows.Cast(Of DataRow).Select(Function(r) r("RFC").ToString()).ToArray())
+        Assert.Equal(totals, ranking.Rows.Cast(Of DataRow).Select(Function(r) Convert.ToDouble(r("Total"))).ToArray())
+    End Sub
 
     Private Shared Sub CreateMaestraSAT()
         Dim unused = TestDb.ConnectionString
@@ -141,33 +162,69 @@ Public Class MaestraTests
         Assert.Equal("", bal.GetXML(Guid.NewGuid().ToString()))
     End Sub
 
-    <Fact>
-    Public Sub Top20CustomerProcedureRanksCustomersByNetSalesBetweenTwoDates()
-        CreateMaestraSAT()
-        Dim clients = CLS_BookStructureBuilder.Build("Tests", "eClient", "Clientes", "1.0.0.1", "RFC|TEXTO|15", "Nombre|TEXTO|254")
-        TestDb.CreateBook(clients)
+    ''' <summary>
+    ''' A catalog made from sql/eBook.sql and sql/Guardata.sql (gMaestra, eClient); with suffix "SAT",
+    ''' AuditaNET's master and comprobante books added the way the table check makes them.
+    ''' </summary>
+    Private Shared Function GuardataCatalog(suffix As String) As String
+        Dim cs = TestDb.ShippedCatalog("eBook.sql", "Guardata.sql")
+        If suffix <> "" Then
+            Call New CLS_Book().CreateBook(New CLS_gMaestraSAT_BAL().GetBookStructure("Tests"))
+            Call New CLS_Book().CreateBook(New CLS_gComproanteSAT_BAL().GetBookStructure("Tests"))
+        Else
+            Call New CLS_Book().CreateBook(New CLS_gComprobanteBAL().GetBookStructure("Tests"))
+        End If
+        Return cs
+    End Function
+
+    <Theory>
+    <InlineData("")>
+    <InlineData("SAT")>
+    Public Sub Top20CustomerProcedureRanksCustomersByNetSalesBetweenTwoDates(suffix As String)
+        Dim cs = GuardataCatalog(suffix)
         For Each rfc In {"AAA010101AAA", "BBB010101BBB", "CCC010101CCC"}
-            Functions.InsertinBook("eClient", New List(Of CLS_FieldValues) From {New CLS_FieldValues("RFC", rfc), New CLS_FieldValues("Nombre", rfc)}, Nothing)
+            Functions.InsertinBook("eClient", New List(Of CLS_FieldValues) From {New CLS_FieldValues("RFC", rfc)}, Nothing)
         Next
         Dim day As New Date(2026, 3, 15, 17, 30, 0)
-        AddCfdi("V-1", "AAA010101AAA", "ingreso", 1000, day, False)
-        AddCfdi("V-2", "BBB010101BBB", "ingreso", 3000, day.AddDays(5), False)
-        AddCfdi("V-3", "BBB010101BBB", "egreso", 500, day.AddDays(6), False)
-        AddCfdi("V-4", "CCC010101CCC", "ingreso", 5000, day, True)
-        AddCfdi("V-5", "AAA010101AAA", "ingreso", 9000, day.AddMonths(2), False)
-        AddCfdi("V-6", "DDD010101DDD", "ingreso", 800, day, False)
+        AddCfdi("V-1", "AAA010101AAA", "ingreso", 1000, day, False, suffix:=suffix)
+        AddCfdi("V-2", "BBB010101BBB", "ingreso", 3000, day.AddDays(5), False, suffix:=suffix)
+        AddCfdi("V-3", "BBB010101BBB", "egreso", 500, day.AddDays(6), False, suffix:=suffix)
+        AddCfdi("V-4", "CCC010101CCC", "ingreso", 5000, day, True, suffix:=suffix)
+        AddCfdi("V-5", "AAA010101AAA", "ingreso", 9000, day.AddMonths(2), False, suffix:=suffix)
+        AddCfdi("V-6", "DDD010101DDD", "ingreso", 800, day, False, suffix:=suffix)
 
-        Dim exec = New CLS_gMaestraDAL() With {.ConnectionString = TestDb.ConnectionString}.GerReporteVentasClientes8020GenericScript(1, New CLS_gMaestraSATFieldNames())
-        Dim ranking As New DataTable
-        Using conn As New SqlConnection(TestDb.ConnectionString), cmd As New SqlCommand(exec, conn)
-            cmd.Parameters.AddWithValue("@FechaInicial", New Date(2026, 3, 1, 12, 0, 0))
-            cmd.Parameters.AddWithValue("@FechaFinal", New Date(2026, 3, 21))
-            conn.Open()
-            ranking.Load(cmd.ExecuteReader())
-        End Using
+        Dim fields = If(suffix = "", New CLS_gMaestraInfo.FieldNames(), New CLS_gMaestraSATFieldNames())
+        Dim exec = New CLS_gMaestraDAL().GerReporteVentasClientes8020GenericScript(If(suffix = "", 0, 1), fields)
+        Dim ranking = RunTop20(exec, cs, New Date(2026, 3, 1, 12, 0, 0), New Date(2026, 3, 21))
 
-        Assert.Equal({"BBB010101BBB", "AAA010101AAA"}, ranking.Rows.Cast(Of DataRow).Select(Function(r) r("RFC").ToString()).ToArray())
-        Assert.Equal({2500.0, 1000.0}, ranking.Rows.Cast(Of DataRow).Select(Function(r) Convert.ToDouble(r("Total"))).ToArray())
+        AssertRanking(ranking, {"BBB010101BBB", "AAA010101AAA"}, {2500.0, 1000.0})
+    End Sub
+
+    <Theory>
+    <InlineData("")>
+    <InlineData("SAT")>
+    Public Sub Top20SupplierProcedureRanksSuppliersByNetPurchasesOfTheMonth(suffix As String)
+        Dim cs = GuardataCatalog(suffix)
+        Dim add = Sub(rfc As String, tipo As String, tipoCambio As Double, total As Double, cancelado As Boolean)
+                      Dim id = Functions.InsertinBook("gMaestra" & suffix, New List(Of CLS_FieldValues) From {
+                          New CLS_FieldValues("RFCEmisor" & suffix, rfc), New CLS_FieldValues("RazonSocialEmisor" & suffix, "Proveedor " & rfc),
+                          New CLS_FieldValues("Origen" & suffix, "Proveedores"), New CLS_FieldValues("TipoComprobante" & suffix, tipo),
+                          New CLS_FieldValues("FechaFacturacion" & suffix, New Date(2026, 5, 20)), New CLS_FieldValues("TipoCambio" & suffix, tipoCambio),
+                          New CLS_FieldValues("Cancelado" & suffix, cancelado)}, Nothing)
+                      Functions.InsertinBook(If(suffix = "", "gComprobanteENC", "gComprobanteSATENC"), New List(Of CLS_FieldValues) From {
+                          New CLS_FieldValues("IdgMaestra" & suffix, id), New CLS_FieldValues("Subtotal" & suffix, total), New CLS_FieldValues("Total" & suffix, total)}, Nothing)
+                  End Sub
+        add("PPP010101PPP", "ingreso", 20, 50, False)
+        add("QQQ010101QQQ", "ingreso", 0, 3000, False)
+        add("QQQ010101QQQ", "egreso", 0, 200, False)
+        add("PPP010101PPP", "ingreso", 0, 9999, True)
+
+        Dim exec = New CLS_gMaestraDAL().GerReporteComprasProveedores8020GenericScript(If(suffix = "", 0, 1),
+            If(suffix = "", New CLS_gMaestraInfo.FieldNames(), New CLS_gMaestraSATFieldNames()),
+            If(suffix = "", New CLS_gComprobanteInfo.FieldNames(), New CLS_gComprobanteSATFieldNames()))
+        Dim ranking = RunTop20(exec, cs, New Date(2026, 5, 1), New Date(2026, 5, 31))
+
+        AssertRanking(ranking, {"QQQ010101QQQ", "PPP010101PPP"}, {2800.0, 1000.0})
     End Sub
 
 End Class
@@ -263,6 +320,32 @@ Public Class BackofficeTests
 
         Assert.Equal({id, 7, 8, 9}, {current.Id, current.PlantillaComun, current.BookEmpresas, current.TableroMenuConsejo})
         Assert.Equal("F-7", current.BookFormula)
+    End Sub
+
+    <Fact>
+    Public Sub ConfigurationInsertedOnTheShippedSchemaGetsItsOwnDocument()
+        TestDb.ShippedCatalog("eBook.sql", "DalneRa.sql")
+        Dim config = CLS_BackOfficeConfig_DAO.GetEntityObject()
+
+        config.TableroMenuConsejo = 5
+        config.Id = CLS_BackOfficeConfig_DAO.Insert(config)
+        config.TableroMenuConsejo = 6
+        CLS_BackOfficeConfig_DAO.Update(config)
+
+        Assert.Equal(2, config.Id)
+        Assert.Equal({0, 6}, CLS_BackOfficeConfig_DAO.FindBy(New CLS_BackOfficeConfigInfo()).Select(Function(c) c.TableroMenuConsejo).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub EmpresasBookOfTheShippedSchemaTakesFindsAndUpdatesACompany()
+        TestDb.ShippedCatalog("eBook.sql", "DalneRa.sql")
+
+        Dim id = Functions.InsertinBook(CLS_Empresas_DAO.BookName, New List(Of CLS_FieldValues) From {New CLS_FieldValues("ClaveHotel", "SUCA"), New CLS_FieldValues("DescripcionHote", "Sucursal A")}, Nothing)
+        Functions.UpdateinBook(CLS_Empresas_DAO.BookName, New List(Of CLS_FieldValues) From {New CLS_FieldValues("DescripcionHote", "Sucursal Centro")}, Nothing, id)
+
+        Dim company = CLS_Empresas_DAO.GetSimpleHelpTable().Rows.Cast(Of DataRow).Single()
+        Assert.Equal({CObj(id), "SUCA", "Sucursal Centro"}, {company("NUM_DOC"), company("ClaveHotel"), company("DescripcionHote")})
+        Assert.Equal(0, CLS_FormulasTempo_DAO.GetSimpleHelpTable().Rows.Count + CLS_TipoDeDatos_DAO.GetSimpleHelpTable().Rows.Count + CLS_Tendencias_DAO.GetSimpleHelpTable().Rows.Count)
     End Sub
 
 End Class

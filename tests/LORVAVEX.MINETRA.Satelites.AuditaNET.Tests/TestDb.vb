@@ -60,6 +60,18 @@ Public Module TestDb
         End Get
     End Property
 
+    ''' <summary>A fresh catalog made only from the given scripts of sql/, made GLOBAL.CONFIG's System connection.</summary>
+    Public Function ShippedCatalog(ParamArray scripts As String()) As String
+        Dim builder As New SqlConnectionStringBuilder(ConnectionString)
+        builder.InitialCatalog = "AuditaShipped" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        For Each script In scripts
+            Execute(File.ReadAllText(Path.Combine(RepositoryRoot(), "sql", script)), builder.ConnectionString)
+        Next
+        [GLOBAL].CONFIG.SystemConnectionString = builder.ConnectionString
+        [GLOBAL].CONFIG.CONN_STRING_BOOK = builder.ConnectionString
+        Return builder.ConnectionString
+    End Function
+
     Private Function RepositoryRoot() As String
         Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
         While dir IsNot Nothing AndAlso Not Directory.Exists(Path.Combine(dir.FullName, "sql"))
