@@ -146,6 +146,7 @@ public class Parser
             if (!StartKw.Contains(u)) continue;
             string prev = t[i - 1].U;
             if (kind == "ALTER" && (u == "ALTER" || u == "DROP") && i + 1 < t.Count && (t[i + 1].Is("COLUMN") || t[i + 1].Is("CONSTRAINT"))) continue;
+            if (kind == "DROP" && u == "IF" && i + 1 < t.Count && t[i + 1].Is("EXISTS")) continue; // DROP TABLE IF EXISTS x
             switch (u)
             {
                 case "SELECT":
