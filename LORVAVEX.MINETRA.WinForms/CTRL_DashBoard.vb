@@ -201,10 +201,13 @@ Public Class CTRL_DashBoard
         PopulatePrincipalDashBoard()
     End Sub
 
-    ''' <summary>Points the dashboard's workspace at another company and period and reloads it.</summary>
+    ''' <summary>
+    ''' Points the dashboard's tables at another company and period and reloads it; the workspace's
+    ''' session (branch, year, month) stays as the change dialog stored it.
+    ''' </summary>
     Public Sub ModifyTables(ByVal Company As String, ByVal Period As String)
         If Me.DashBoard Is Nothing Then Return
-        Estuder.CLS_EXEC_MENU_OPTIONS.performModifyWS(Me.DashBoard.WorkSpaceId, CStr(0), Company, Period)
+        Me.DashBoard.ModifyTables(Company, Period)
         RefreshWorkSpace()
     End Sub
 

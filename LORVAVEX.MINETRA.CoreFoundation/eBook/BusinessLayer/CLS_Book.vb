@@ -8,7 +8,7 @@ Namespace eBOOK.BusinessLayer
     Public Class CLS_Book
 
         ''' <summary>Columns every header / detail table has; a template field of the same name uses it.</summary>
-        Private Shared ReadOnly HeaderColumns As String() = {"CVE_ENC", "CVE_BLOQ", "NUM_DOC", "FHA_ALTA", "FHA_CAMBIO", "USUARIO", "ULTIMOUSR", "ACTUALIZADO", "NUMDOCPADRE", "BLQPADRE", "CONT_ENC"}
+        Friend Shared ReadOnly HeaderColumns As String() = {"CVE_ENC", "CVE_BLOQ", "NUM_DOC", "FHA_ALTA", "FHA_CAMBIO", "USUARIO", "ULTIMOUSR", "ACTUALIZADO", "NUMDOCPADRE", "BLQPADRE", "CONT_ENC"}
         Private Shared ReadOnly DetailColumns As String() = {"idDet", "NUM_DOC"}
 
         Public Property ConnectionString As String = PROCNASA.GLOBAL.CONFIG.SystemConnectionString

@@ -68,11 +68,38 @@ Namespace eBook.BusinessLayer
             End Get
         End Property
 
-        ''' <summary>The dashboard's lines.</summary>
+        ''' <summary>The dashboard's lines in the book's own columns, without the columns every book has.</summary>
         Public Function GetInitialPresentation() As DataTable
             If String.IsNullOrEmpty(ConfigurationTable) Then Return New DataTable()
-            Return Db.Table(Db.SystemCs(ConnectionString), "SELECT * FROM " & Db.Q(ConfigurationTable) & " WHERE NUM_DOC > 0 ORDER BY NUM_DOC")
+            Dim lines = Db.Table(Db.SystemCs(ConnectionString), "SELECT * FROM " & Db.Q(ConfigurationTable) & " WHERE NUM_DOC > 0 ORDER BY NUM_DOC")
+            For Each column In eBOOK.BusinessLayer.CLS_Book.HeaderColumns
+                If lines.Columns.Contains(column) Then lines.Columns.Remove(column)
+            Next
+            Return lines
         End Function
+
+        ''' <summary>
+        ''' Points the dashboard at the book named like its own with the company key and period that
+        ''' end the name put in their place ("1R   SUCA11" with SUCB and 11 gives "1R   SUCB11"), and
+        ''' stores it as the book of the dashboard and of its work space's report; it stays on its
+        ''' book when there is no such book.
+        ''' </summary>
+        Public Sub ModifyTables(Company As String, Period As String)
+            Dim suffix = (Company & Period).Trim()
+            If suffix = "" Then Return
+            Dim books = New eBOOK.BusinessLayer.CLS_Book With {.ConnectionString = ConnectionString}
+            Dim current = books.GetBook(BookId)
+            If current Is Nothing Then Return
+            Dim bookName = current.Name.Trim()
+            For length = bookName.Length - 1 To 1 Step -1
+                Dim book = books.GetBook(bookName.Substring(0, length) & suffix)
+                If book Is Nothing Then Continue For
+                BookId = book.Id
+                Db.NonQuery(Db.SystemCs(ConnectionString), "UPDATE dbEfConf20 SET cvebloq20 = @b WHERE id = @id", "@b", BookId, "@id", Id)
+                Db.NonQuery(Db.SystemCs(ConnectionString), "UPDATE dbConf_Reportes SET tablero = @b WHERE id = @ws", "@b", BookId, "@ws", WorkSpaceId)
+                Return
+            Next
+        End Sub
 
         ''' <summary>The numeric columns of the lines (the ones added up), as an empty table.</summary>
         Public ReadOnly Property Acumulator As DataTable
@@ -145,7 +172,7 @@ Namespace eBook.BusinessLayer
             ReportId = WorkSpaceId
         End Sub
 
-        ''' <summary>The signed-in user's session values for the report (new, unsaved, when none); Nothing without report.</summary>
+        ''' <summary>The signed-in user's session values for the report (new, unsaved, when none), kept as SessionWorkSpaceInfo; Nothing without report.</summary>
         Public Function GetSessionWorkSpaceInfo() As CLS_SessionWorkSpace
             If ReportId <= 0 Then Return Nothing
             Dim user = PROCNASA.GLOBAL.gUsuario
@@ -160,6 +187,7 @@ Namespace eBook.BusinessLayer
                 session.AditionalInfo3 = Db.ToStr(rows.Rows(0)("aditional_info3"))
             End If
             If SessionWorkSpaceInfo IsNot Nothing Then session.ActualPrompts = SessionWorkSpaceInfo.ActualPrompts
+            SessionWorkSpaceInfo = session
             Return session
         End Function
 
