@@ -71,6 +71,18 @@ Namespace Forms.Generic
             Me.ResumeLayout(False)
         End Sub
 
+        ''' <summary>
+        ''' A form that disposes itself while shown by ShowDialog is closed instead (Mono leaves its
+        ''' owner disabled otherwise); the caller's Dispose after ShowDialog releases it.
+        ''' </summary>
+        Protected Overrides Sub Dispose(disposing As Boolean)
+            If disposing AndAlso Me.Modal Then
+                Me.Close()
+                Return
+            End If
+            MyBase.Dispose(disposing)
+        End Sub
+
     End Class
 
 End Namespace
