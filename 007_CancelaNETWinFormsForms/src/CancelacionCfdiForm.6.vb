@@ -53,7 +53,7 @@ Partial Public Class CancelacionCfdiForm
                     ' Otherwise only the UUIDs loaded earlier under this project's RFC are
                     ' re-queried, and a project with none is skipped.
                     If Me.Owner.LoadedUuids Is Nothing OrElse Me.Owner.LoadedUuids.Count <= 0 Then
-                        dtTemp = bal.GetCancelacionesPendientes(CLS_FacturasCancelacion_Info.eTipoCancelacion.Cliente, Me.IncludePending)
+                        dtTemp = bal.GetCancelacionesPendientes(CLS_FacturasCancelacion_Info.eTipoCancelacion.Recibidas, Me.IncludePending)
                     Else
                         If Me.Owner.LoadedUuids.ContainsKey(item.RFC) AndAlso Me.Owner.LoadedUuids(item.RFC) IsNot Nothing AndAlso Me.Owner.LoadedUuids(item.RFC).Count > 0 Then
                             dtTemp = bal.GetCancelaciones(Me.Owner.LoadedUuids(item.RFC))
