@@ -121,6 +121,15 @@ Namespace BusinessLayer
             Return Responder(UUID, Motivo, False)
         End Function
 
+        ''' <summary>The same answers for the request given by its document number (NUM_DOC).</summary>
+        Public Function AceptarCancelacion(Id As Integer, Motivo As String) As Boolean
+            Return Responder(Cancelaciones().GetEntityObject(Id)?.UUID, Motivo, True)
+        End Function
+
+        Public Function RechazarCancelacion(Id As Integer, Motivo As String) As Boolean
+            Return Responder(Cancelaciones().GetEntityObject(Id)?.UUID, Motivo, False)
+        End Function
+
         ''' <summary>
         ''' Sends the answer to a supplier's pending request to the PAC and records it: a CONSREC
         ''' folio is used, the folio count must not pass the folios bought, and in test mode nothing
@@ -278,9 +287,10 @@ Namespace BusinessLayer
 
         ''' <summary>
         ''' Fills the requests to answer that lack the CFDI's data (issuer, folio, total...) from the
-        ''' received CFDIs book.
+        ''' received CFDIs book; without that book there is nothing to fill them from.
         ''' </summary>
         Public Sub AutoCompletarInformacionComprobantes()
+            If Not New CoreFoundation.eBook.BusinessLayer.CLS_Book With {.ConnectionString = ConnectionString}.ChkifBookExists(DataLayer.CLS_ComprobanteDAL.ReceivedBookName) Then Exit Sub
             Dim bal As CLS_FacturasCancelacion_BAL = Cancelaciones()
             Dim recibidos As New CLS_ReceivedComprobanteBAL With {.ConnectionString = ConnectionString}
             For Each info As CLS_FacturasCancelacion_Info In bal.GetList("Tipo = @Tipo AND (RFCEmisor IS NULL OR RFCEmisor = '' OR FolioNumber IS NULL OR FolioNumber = '' OR Total IS NULL OR Total = 0)",
