@@ -38,13 +38,13 @@ Namespace BusinessLayer
             Dim bal As New CLS_EmailTemplate
             Call New CLS_Book With {.ConnectionString = bal.ConnectionString}.CreateBook(GetBookStructure(String.Empty))
             Dim defaults As String(,) = {
-                {ConsultaCancelacionFacturas, "Cancelaciones pendientes de respuesta", "<p>[FECHA] [HORA]</p><p>Solicitudes de cancelación pendientes:</p><p>[MESSAGE]</p>"},
+                {ConsultaCancelacionFacturas, "Cancelaciones pendientes de respuesta", "<p>[FECHA]</p><p>Solicitudes de cancelación pendientes:</p><p>[MESSAGE]</p>"},
                 {SolicitudCancelacionFacturas, "Solicitud de cancelación del CFDI [UUID]", "<p>[EMISOR] solicita la cancelación del CFDI [SERIE]-[FOLIO] ([UUID]) por [TOTAL]. Motivo: [MOTIVO]</p>"},
                 {AceptarCancelacionDeProveedor, "Cancelación aceptada: [UUID]", "<p>[RECEPTOR] aceptó la cancelación del CFDI [SERIE]-[FOLIO] ([UUID]) el [FECHA]. [MOTIVO]</p>"},
                 {RechazarCancelacionDeProveedor, "Cancelación rechazada: [UUID]", "<p>[RECEPTOR] rechazó la cancelación del CFDI [SERIE]-[FOLIO] ([UUID]) el [FECHA]. Motivo: [MOTIVO]</p>"},
-                {PlantillaDeConsulta, "[TITLE]", "<h3>[TITLE]</h3><p>[EMISOR] - [RAZONSOCIAL]</p><p>[FECHA] [HORA]</p>[TABLA]<p>[LEGEND]</p>"},
-                {PlantillaDeAceptacion, "[TITLE]", "<h3>[TITLE]</h3><p>[EMISOR] - [RAZONSOCIAL]</p><p>[FECHA] [HORA]</p>[TABLA]<p>[COMENTARIOS]</p>"},
-                {PlantillaDeRechazo, "[TITLE]", "<h3>[TITLE]</h3><p>[EMISOR] - [RAZONSOCIAL]</p><p>[FECHA] [HORA]</p>[TABLA]<p>[COMENTARIOS]</p>"}}
+                {PlantillaDeConsulta, "INFOSAT: Consulta de solicitudes de cancelación.", "<h3>@NombreEmpresa</h3><p>@FechaCompleta @HoraCompleta</p><p>Estimado @AdmProv,</p><p>@MSJSolicitudesCancelacion</p>@Tabla"},
+                {PlantillaDeAceptacion, "INFOSAT: Solicitudes de cancelación aceptadas.", "<h3>@NombreEmpresa</h3><p>@FechaCompleta @HoraCompleta</p><p>Estimado @AdmProv,</p><p>Se aceptaron las solicitudes de cancelación siguientes:</p>@Tabla<p>@TextoComentario</p>"},
+                {PlantillaDeRechazo, "INFOSAT: Solicitudes de cancelación rechazadas.", "<h3>@NombreEmpresa</h3><p>@FechaCompleta @HoraCompleta</p><p>Estimado @AdmProv,</p><p>Se rechazaron las solicitudes de cancelación siguientes:</p>@Tabla<p>@TextoComentario</p>"}}
             For i As Integer = 0 To defaults.GetLength(0) - 1
                 If bal.GetEmailTemplate(defaults(i, 0)) Is Nothing Then
                     Functions.InsertinBook(BookName, New List(Of CLS_FieldValues) From {New CLS_FieldValues("Nombre", defaults(i, 0)),
