@@ -4,6 +4,8 @@ Imports CancelaNETWinForms.Forms
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Facturak
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET.EntityObjects
 Imports LORVAVEX.MINETRA.Satelites
+Imports LORVAVEX.MINETRA.Satelites.CancelaNET.BusinessLayer
+Imports LORVAVEX.PROCNASA.BackgroundTask
 Imports Xunit
 
 ''' <summary>The jobs of 007's screens, driven through the screens as the option keys open them.</summary>
@@ -25,6 +27,19 @@ Public Class CancelaNETFormsTests
     Private Shared Sub Click(form As Form, barItem As String)
         Item(Of DevExpress.XtraBars.BarItem)(form, barItem).PerformClick()
     End Sub
+
+    ''' <summary>The rows a shown screen loads into its FacturasGridControl (waits up to 30 s for them).</summary>
+    Private Shared Function LoadedRows(form As Form) As DataTable
+        Dim grid = Item(Of DevExpress.XtraGrid.GridControl)(form, "FacturasGridControl")
+        Dim table As DataTable = Nothing
+        Dim until As Date = Now.AddSeconds(30)
+        While Now < until AndAlso (table Is Nothing OrElse table.Rows.Count = 0)
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+            table = TryCast(grid.DataSource, DataTable)
+        End While
+        Return table
+    End Function
 
     ''' <summary>Key A / xCNC140010: the PAC, CFD version and production mode are stored; only version index 5 (4.0) is accepted.</summary>
     <Fact>
@@ -91,17 +106,66 @@ Public Class CancelaNETFormsTests
         Using dialogs As New Dialogs(DialogResult.OK)
             Using form As New CancelacionForm With {.TipoPendiente = tipo}
                 form.Show()
-                Dim grid = Item(Of DevExpress.XtraGrid.GridControl)(form, "FacturasGridControl")
-                Dim until As Date = Now.AddSeconds(30)
-                While Now < until AndAlso (table Is Nothing OrElse table.Rows.Count = 0)
-                    Application.DoEvents()
-                    Threading.Thread.Sleep(20)
-                    table = TryCast(grid.DataSource, DataTable)
-                End While
+                table = LoadedRows(form)
                 Assert.True(table IsNot Nothing, dialogs.All)
             End Using
         End Using
         Assert.Equal(pending.OrderBy(Function(u) u), table.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("UUID"))).OrderBy(Function(u) u))
+    End Sub
+
+    ''' <summary>
+    ''' CNAA / CancelacionCfdiForm: a supplier's request received through the PAC is listed; answered
+    ''' through CLS_Cancelacion_BAL (as the answer form hands its rows over) it reaches the PAC with
+    ''' its UUID and the supplier gets the acceptance mail filled with the request's data.
+    ''' </summary>
+    <Fact>
+    Public Sub CnaaListsASupplierRequestWhoseAnswerReachesThePacAndIsMailedToTheSupplier()
+        Const Proveedor As String = "PRO010101BBB"
+        Using answering As New BookedProject(), dialogs As New Dialogs(DialogResult.No)
+            answering.SetDocument("eFact_GeneralConfig", "CFDIEnProduccion", True, "CFDVersion", CInt(CLS_GeneralConfigInfo.eCFDVersion.Version_4_0_CFDI_PAC_2022), "PSECFDI", 0)
+            answering.SetDocument("eFact_CompanyInfo", "Rfc", Project.Rfc, "RazonSocial", "Empresa de pruebas")
+            answering.SetDocument("eFact_ConfiguracionPAC", "PAC", "InvoiceOne", "UsuarioPAC", "cuenta", "PasswordPAC", "secreto")
+            answering.SetDocument("eFact_FoliosControl", "FoliosComprados", 10)
+            Dim uuid As String = Guid.NewGuid().ToString().ToUpperInvariant()
+            answering.AddCfdi(uuid, Proveedor, Project.Rfc, 1160.0, "Cancelable con aceptación")
+            Call New CFDLib.Bussines.FacturaHandler().InvoiceOneCancelaCFDI(True, "proveedor", "clave", Proveedor, Project.Rfc, 1160.0, uuid, Nothing, "", "02", "")
+            Call New Facturak.BusinessLayer.CLS_FacturasCancelacion_BAL().Save(New Facturak.EntityObjects.CLS_FacturasCancelacion_Info With {
+                .UUID = uuid, .Tipo = Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.Recibidas, .RFCEmisor = Proveedor,
+                .EmisorRazonSocial = "Proveedor de pruebas", .RFCReceptor = Project.Rfc, .ReceptorRazonSocial = "Empresa de pruebas", .FolioSerie = "A",
+                .FolioNumber = "15", .FechaEmision = Today, .FechaSolicitud = Now, .Total = 1160, .EstatusCancelacion = Facturak.CLS_ComprobanteInfo.eEstatusCancelacion.EnProceso})
+            Dim listed As DataTable
+            Using form As New CancelacionCfdiForm()
+                form.Show()
+                listed = LoadedRows(form)
+            End Using
+            Assert.True(listed IsNot Nothing, dialogs.All)
+            Dim answered As DataTable = listed.Clone()
+            answered.ImportRow(listed.Rows.Cast(Of DataRow)().Single(Function(r) CStr(r("UUID")) = uuid))
+            ' What the answer form's "Aplicar a todo" writes on each row.
+            answered.Columns.Add("CorreoInterno")
+            answered.Rows(0)("EmailEmisor") = "proveedor@correo.example"
+            answered.Rows(0)("CorreoInterno") = "interno@correo.example"
+            answered.Rows(0)("MotivoCancelacion") = "Factura duplicada"
+            Dim inbox = IO.Path.Combine(Environment.GetEnvironmentVariable("CANCELANET_SMTP_DIR"), "new")
+            Dim before = IO.Directory.GetFiles(inbox)
+            Dim messages As New List(Of String)
+            Dim callback As New CLS_BackgroundCallBack()
+            AddHandler callback.GralCallBack, Sub(sender, e) messages.Add($"{e.Response.StepCustom}: {e.Response.MssgGral} {e.Response.MssgError}")
+
+            Call New CLS_Cancelacion_BAL() With {.CurrentDirectory = answering.Folder}.ReponderSolicitudesCancelacion(callback, answered, True)
+
+            Assert.Contains($"""op"": ""respond"", ""uuid"": ""{uuid}""", answering.PacLog())
+            Dim mail = IO.File.ReadAllText(IO.Directory.GetFiles(inbox).Except(before).Single())
+            Dim headers = mail.Substring(0, mail.IndexOf(vbLf & vbLf))
+            Dim body = Text.Encoding.UTF8.GetString(Convert.FromBase64String(mail.Substring(headers.Length).Replace(vbLf, "").Replace(vbCr, "")))
+            Assert.Contains("proveedor@correo.example", headers)
+            Assert.Contains("Subject: =?utf-8?Q?INFOSAT:", headers)
+            Assert.DoesNotContain("[", headers)
+            Assert.Contains(uuid, body)
+            Assert.Contains("Empresa de pruebas", body)
+            Assert.Contains("Factura duplicada", body)
+            Assert.DoesNotContain("@Tabla", body)
+        End Using
     End Sub
 
 End Class

@@ -126,4 +126,17 @@ Public Class CancellationJobTests
         Assert.Equal(2, request.Details.Count)
     End Sub
 
+    <Fact>
+    Public Sub AutoCompleteLeavesARequestOnlyThePacKnewAsItIsWhenThereIsNoReceivedCfdiBook()
+        Stands.NewProject(Receptor, True, 10)
+        Dim uuid As String = SupplierRequest()
+        Call New CLS_CancelacionCFDI().ConsultarRespuestasPendientesAProveedores(New List(Of String), True)
+
+        Call New CLS_CancelacionCFDI().AutoCompletarInformacionComprobantes()
+
+        Dim request As CLS_FacturasCancelacion_Info = New CLS_FacturasCancelacion_BAL().GetCancelacionInfo(uuid)
+        Assert.Equal(Proveedor, request.RFCEmisor)
+        Assert.Equal(0.0, request.Total)
+    End Sub
+
 End Class
