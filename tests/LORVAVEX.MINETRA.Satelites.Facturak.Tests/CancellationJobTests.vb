@@ -135,7 +135,7 @@ Public Class CancellationJobTests
         Call New CLS_CancelacionCFDI().AutoCompletarInformacionComprobantes()
 
         Dim request As CLS_FacturasCancelacion_Info = New CLS_FacturasCancelacion_BAL().GetCancelacionInfo(uuid)
-        Assert.Equal(Proveedor, request.RFCEmisor)
+        Assert.Equal(Receptor, request.RFCReceptor)
         Assert.Equal(0.0, request.Total)
     End Sub
 
