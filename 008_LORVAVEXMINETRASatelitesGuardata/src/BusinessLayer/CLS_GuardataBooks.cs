@@ -30,7 +30,8 @@ namespace LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
         /// <summary>
         /// Makes sure the print format of these CFDIs is registered: when no report answers
         /// FormatPrintName, one is registered under that name, run by the stored procedure of
-        /// the same name (taking the master number @Id).
+        /// the same name with its one question, the master number @Id, and a blank layout
+        /// (FormatPrintName.rpt) attached in place of the missing one.
         /// </summary>
         public void GetOrCreateDefaultFormatPrint()
         {
@@ -42,7 +43,10 @@ namespace LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
                 report.Name = FormatPrintName;
                 report.Description = FormatPrintName;
                 report.StoredProcedure = FormatPrintName;
-                reports.Save(report, null);
+                List<CLS_ReportQuestionInfo> questions = new List<CLS_ReportQuestionInfo>();
+                questions.Add(new CLS_ReportQuestionInfo { FilterName = "@Id", FilterPrompt = "Id: ", FieldType = "NUMERO", CompareOperator = "Igual a", Obligatorio = true });
+                int id = reports.Save(report, questions);
+                new CLS_FileAttach().Save("dbConf_Reportes", id, FormatPrintName + ".rpt", new byte[0], "");
             }
         }
     }

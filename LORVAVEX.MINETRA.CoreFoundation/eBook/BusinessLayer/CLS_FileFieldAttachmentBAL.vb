@@ -66,6 +66,14 @@ Namespace eBook.BusinessLayer
             Return fullPath
         End Function
 
+        ''' <summary>Attaches the file to the row RecordId of TableName, in place of the one it had.</summary>
+        Public Sub Save(TableName As String, RecordId As Integer, FileName As String, FileData As Byte(), UserInitials As String)
+            Dim cs = Db.SystemCs(ConnectionString)
+            Db.NonQuery(cs, "DELETE FROM dbFileAttach WHERE TableName = @t AND RecordId = @r", "@t", TableName, "@r", RecordId)
+            Db.NonQuery(cs, "INSERT INTO dbFileAttach (TableName, RecordId, FileName, FileData, Usuario) VALUES (@t, @r, @n, @d, @u)",
+                        "@t", TableName, "@r", RecordId, "@n", FileName, "@d", FileData, "@u", If(UserInitials, String.Empty))
+        End Sub
+
         Private Function Read(where As String, withData As Boolean, ParamArray args As Object()) As EntityObjects.CLS_FileAttachInfo
             Dim rows = Db.Table(Db.SystemCs(ConnectionString),
                                 "SELECT Id, TableName, RecordId, FileName" & If(withData, ", FileData", "") & " FROM dbFileAttach " & where, args)

@@ -237,9 +237,7 @@ Namespace eBook.BusinessLayer.InternalBooks
         ''' <summary>Stores the icon image file as the button's attachment (dbFileAttach under dbEfConf20Btn).</summary>
         Public Sub UploadIconImageFile(ButtonId As Integer, FilePath As String, UserInitials As String)
             If Not IO.File.Exists(FilePath) Then Return
-            Db.NonQuery(Cs, "DELETE FROM dbFileAttach WHERE TableName = 'dbEfConf20Btn' AND RecordId = @r", "@r", ButtonId)
-            Db.NonQuery(Cs, "INSERT INTO dbFileAttach (TableName, RecordId, FileName, FileData, Usuario) VALUES ('dbEfConf20Btn', @r, @n, @d, @u)",
-                        "@r", ButtonId, "@n", IO.Path.GetFileName(FilePath), "@d", IO.File.ReadAllBytes(FilePath), "@u", If(UserInitials, String.Empty))
+            Call New CLS_FileAttach With {.ConnectionString = Cs}.Save("dbEfConf20Btn", ButtonId, IO.Path.GetFileName(FilePath), IO.File.ReadAllBytes(FilePath), UserInitials)
         End Sub
 
     End Class

@@ -71,7 +71,7 @@ Namespace eBook.Forms
             Dim Parameters As New Hashtable
             For Index As Integer = 0 To Questions.Rows.Count - 1
                 Dim Answer As Object = If(Me.ReportAnswers IsNot Nothing AndAlso Index < Me.ReportAnswers.Count, Me.ReportAnswers(Index), DBNull.Value)
-                Parameters("@" & CStr(Questions.Rows(Index)("FilterName")).Trim()) = Answer
+                Parameters("@" & CStr(Questions.Rows(Index)("FilterName")).Trim().TrimStart("@"c)) = Answer
             Next
             Dim Data As DataTable = LORVAVEX.PROCNASA.DataAccess.SqlHelper.GetTableFromStoredProcedure(Me.Reportinfo.StoredProcedure, Parameters, Cs)
             Data.TableName = Me.Reportinfo.Name
