@@ -121,12 +121,13 @@ Namespace Core.BusinessLayer
 
         Private Const MaestraColumns As String = "ID, UUID, Serie, Folio, RFCEmisor, RazonSocialEmisor, RFCReceptor, RazonSocialReceptor, Origen, TipoComprobante, " &
             "FechaFacturacion, FechaTimbrado, FormaDePago, MetodoDePago, Moneda, TipoCambio, Subtotal, Iva, Total, Anio, Mes, FechaPago, ClaveNomina, " &
-            "TipoNomina, PeriodicidadPago, Version, AgrupacionId, Cancelado, Descuento, IdPDF, ISHImporte, ISHPorcentaje, IsValid, Fuente"
+            "TipoNomina, PeriodicidadPago, Version, AgrupacionId, Cancelado, Descuento, IdPDF, ISHImporte, ISHPorcentaje, IsValid, Fuente, EstatusCancelacion"
 
         ''' <summary>
         ''' Creates #Maestra on the connection with the month's CFDIs of gMaestraSAT (origin
         ''' "Clientes", "Proveedores", "Recibos de Nómina"; an empty origin takes all; cancelled
-        ''' ones only when asked).
+        ''' ones only when asked), each with the SAT's cancellation status (EstatusCancelacion, from
+        ''' EstatusSAT; Guardata's CFDIs have none).
         ''' </summary>
         Public Sub GetDTbyMesAñoCalculado2(Mes As String, Anio As Integer, ShowCancelled As Boolean, Origen As String, conn As SqlConnection)
             GDAL.ExecuteNonQuery("create table #Maestra (ID int, UUID nvarchar(50), Serie nvarchar(25), Folio nvarchar(40), RFCEmisor nvarchar(15), " &
@@ -134,7 +135,7 @@ Namespace Core.BusinessLayer
                 "FechaFacturacion datetime, FechaTimbrado datetime, FormaDePago nvarchar(50), MetodoDePago nvarchar(50), Moneda nvarchar(10), TipoCambio float, " &
                 "Subtotal float, Iva float, Total float, Anio int, Mes nvarchar(20), FechaPago datetime, ClaveNomina nvarchar(50), TipoNomina nvarchar(5), " &
                 "PeriodicidadPago nvarchar(5), Version nvarchar(10), AgrupacionId int, Cancelado int, Descuento float, IdPDF int, ISHImporte float, " &
-                "ISHPorcentaje float, IsValid int, Fuente nvarchar(20))", Nothing, Nothing, conn)
+                "ISHPorcentaje float, IsValid int, Fuente nvarchar(20), EstatusCancelacion nvarchar(50))", Nothing, Nothing, conn)
             InsertMaestra(gMaestraDAL.GetTableName(), Fields, TableOf(New CLS_ReciboSAT_BAL().BookName), "SAT", "AuditaNET", Mes, Anio, ShowCancelled, Origen, conn)
         End Sub
 
@@ -152,14 +153,15 @@ Namespace Core.BusinessLayer
             Dim sql As String = String.Format(
                 "insert into #Maestra ({0}) select GM.NUM_DOC, GM.{1}, GM.{2}, GM.{3}, GM.{4}, GM.{5}, GM.{6}, GM.{7}, GM.{8}, GM.{9}, GM.{10}, GM.{11}, " &
                 "GM.{12}, GM.{13}, GM.{14}, isnull(GM.{15}, 0), isnull(GM.{16}, 0), isnull(GM.{17}, 0), isnull(GM.{18}, 0), GM.{19}, GM.{20}, {21}, {22}, {23}, {24}, " &
-                "GM.{25}, isnull(GM.{26}, 0), isnull(GM.{27}, 0), isnull(GM.{28}, 0), isnull(GM.{29}, 0), isnull(GM.{30}, 0), isnull(GM.{31}, 0), isnull(GM.{32}, 0), @fuente " &
+                "GM.{25}, isnull(GM.{26}, 0), isnull(GM.{27}, 0), isnull(GM.{28}, 0), isnull(GM.{29}, 0), isnull(GM.{30}, 0), isnull(GM.{31}, 0), isnull(GM.{32}, 0), @fuente, {35} " &
                 "from {33} GM {34} where GM.NUM_DOC > 0 and GM.{20} = @mes and GM.{19} = @anio and (@origen = '' or GM.{8} = @origen) " &
                 "and (@cancelados = 1 or isnull(GM.{27}, 0) = 0) and GM.{1} not in (select UUID from #Maestra)",
                 MaestraColumns, f.UUID, f.Serie, f.Folio, f.RFCEmisor, f.RazonSocialEmisor, f.RFCReceptor, f.RazonSocialReceptor, f.Origen, f.TipoComprobante,
                 f.FechaFacturacion, f.FechaTimbrado, f.FormaDePago, f.MetodoDePago, f.Moneda, f.TipoDeCambio, f.Subtotal, f.Iva, f.Total, f.Anio, f.Mes,
                 r("FechaPago"), r("ClaveNomina"), r("TipoNomina"), r("PeriodicidadPago"),
                 f.Version, f.AgrupacionId, f.Cancelado, f.Descuento, f.IdPDF, f.ISHImporte, f.ISHPorcentaje, f.IsValid,
-                Table, If(recibo, String.Format("left join {0} R on R.IdgMaestra{1} = GM.NUM_DOC and R.NUM_DOC > 0", ReciboTable, Suffix), ""))
+                Table, If(recibo, String.Format("left join {0} R on R.IdgMaestra{1} = GM.NUM_DOC and R.NUM_DOC > 0", ReciboTable, Suffix), ""),
+                If(Suffix = "SAT", "GM.EstatusSAT", "NULL"))
             GDAL.ExecuteNonQuery(sql, {"@fuente", "@mes", "@anio", "@origen", "@cancelados"},
                                  {Fuente, If(Mes, ""), Anio, If(Origen, ""), If(ShowCancelled, 1, 0)}, conn)
         End Sub

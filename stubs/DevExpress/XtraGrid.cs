@@ -225,15 +225,22 @@ namespace DevExpress.XtraGrid
             return null;
         }
 
-        /// <summary>Shows the detail rows of the focused master row with the first level node's view.</summary>
+        /// <summary>
+        /// Shows the detail rows of the focused master row with the view of the first level node
+        /// whose relation gives it rows (else of the first level node).
+        /// </summary>
         internal void ShowDetail(GridView master)
         {
             GridLevelNode node = LevelTree.Nodes.Count > 0 ? LevelTree.Nodes[0] : null;
+            DataView children = null;
+            if (master.GetRow(master.FocusedRowHandle) is DataRowView drv)
+                foreach (GridLevelNode n in LevelTree.Nodes)
+                {
+                    if (!(n.LevelTemplate is GridView) || !drv.Row.Table.ChildRelations.Contains(n.RelationName)) continue;
+                    var rows = drv.CreateChildView(n.RelationName);
+                    if (children == null || (children.Count == 0 && rows.Count > 0)) { node = n; children = rows; }
+                }
             var view = node?.LevelTemplate as GridView;
-            object children = null;
-            if (view != null && master.GetRow(master.FocusedRowHandle) is DataRowView drv
-                && drv.Row.Table.ChildRelations.Contains(node.RelationName))
-                children = drv.CreateChildView(node.RelationName);
             detailView = children != null ? view : null;
             DetailGrid.Visible = children != null;
             if (view != null)
@@ -693,6 +700,8 @@ namespace DevExpress.XtraGrid.Views.Grid
 
         private bool IsMain => GridControl != null && GridControl.MainView == this;
         private DataGridView Grid => GridControl == null ? null : IsMain ? GridControl.MasterGrid : GridControl.DetailGrid;
+        private bool AllowsNewRows => OptionsBehavior.AllowAddRows == DefaultBoolean.True && OptionsView.NewItemRowPosition != NewItemRowPosition.None
+            && OptionsBehavior.Editable && !OptionsBehavior.ReadOnly;
         private bool CheckBoxMode => OptionsSelection.MultiSelect && OptionsSelection.MultiSelectMode == GridMultiSelectMode.CheckBoxRowSelect;
 
         // ---- data ------------------------------------------------------------------------------
@@ -1310,6 +1319,8 @@ namespace DevExpress.XtraGrid.Views.Grid
                     grid.Columns.Add(col);
                 }
                 grid.AutoSizeColumnsMode = OptionsView.ColumnAutoWidth ? DataGridViewAutoSizeColumnsMode.Fill : DataGridViewAutoSizeColumnsMode.None;
+                // The new item row: DataGridView's row for new entries (always last).
+                grid.AllowUserToAddRows = AllowsNewRows && grid.Columns.Count > 0;
                 if (grid.Columns.Count > 0)
                     foreach (int h in VisibleHandles()) grid.Rows.Add(BuildRow(grid, h, shown));
                 SyncGridFocus();
@@ -1398,7 +1409,7 @@ namespace DevExpress.XtraGrid.Views.Grid
             {
                 foreach (DataGridViewRow r in grid.Rows)
                 {
-                    int h = (int)r.Tag;
+                    if (!(r.Tag is int h)) continue;
                     if (h == focused && r.Cells.Count > 0)
                     {
                         int ci = 0;
@@ -1451,7 +1462,14 @@ namespace DevExpress.XtraGrid.Views.Grid
             };
             grid.CellValueChanged += (s, e) =>
             {
-                if (rendering || Grid != grid || e.RowIndex < 0 || e.ColumnIndex < 0 || !(grid.Rows[e.RowIndex].Tag is int h) || h < 0) return;
+                if (rendering || Grid != grid || e.RowIndex < 0 || e.ColumnIndex < 0) return;
+                if (grid.Rows[e.RowIndex].Tag == null && AllowsNewRows)
+                {
+                    // A value typed into the new item row adds a row to the source.
+                    AddNewRow();
+                    grid.Rows[e.RowIndex].Tag = GridControl.NewItemRowHandle;
+                }
+                if (!(grid.Rows[e.RowIndex].Tag is int h) || (h < 0 && h != GridControl.NewItemRowHandle)) return;
                 if (grid.Columns[e.ColumnIndex].Tag is GridColumn gc)
                 {
                     object v = grid.Rows[e.RowIndex].Cells[e.ColumnIndex].Value;

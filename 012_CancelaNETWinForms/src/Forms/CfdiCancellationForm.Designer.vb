@@ -71,7 +71,7 @@ Partial Public Class CfdiCancellationForm
         Me.ImportGrid1View = New DevExpress.XtraGrid.Views.Grid.GridView()
         Me.PagosGridView = New DevExpress.XtraGrid.Views.Grid.GridView()
         Me.NotasDeCreditoGridView = New DevExpress.XtraGrid.Views.Grid.GridView()
-        Me.IsCancelledGridColumn = New DevExpress.XtraGrid.Columns.GridColumn() With {.Caption = "Cancelado (SAT)", .FieldName = "IsCancelled", .Name = "IsCancelledGridColumn", .Visible = True}
+        Me.IsCancelledGridColumn = New DevExpress.XtraGrid.Columns.GridColumn() With {.Caption = "Cancelado (SAT)", .FieldName = "Cancelado", .Name = "IsCancelledGridColumn", .Visible = True}
         Me.EstatusCancelaciongridColumn = New DevExpress.XtraGrid.Columns.GridColumn() With {.Caption = "Estatus cancelación", .FieldName = "EstatusCancelacion", .Name = "EstatusCancelaciongridColumn", .Visible = True}
         Me.CanceladoPagoGridColumn = New DevExpress.XtraGrid.Columns.GridColumn() With {.Caption = "Cancelado", .FieldName = "Cancelado", .Name = "CanceladoPagoGridColumn", .Visible = True}
         Me.CanceladoNCGridColumn = New DevExpress.XtraGrid.Columns.GridColumn() With {.Caption = "Cancelado", .FieldName = "Cancelado", .Name = "CanceladoNCGridColumn", .Visible = True}
@@ -115,13 +115,20 @@ Partial Public Class CfdiCancellationForm
         Me.ImportGrid2Control1.ViewCollection.AddRange(New DevExpress.XtraGrid.Views.Base.BaseView() {Me.ImportGrid1View, Me.PagosGridView, Me.NotasDeCreditoGridView})
         Me.ImportGrid1View.GridControl = Me.ImportGrid2Control1
         Me.ImportGrid1View.Name = "ImportGrid1View"
+        ' The columns of the month's data (GetDtTotalesCalculado) and of its two relations.
+        Me.ImportGrid1View.Columns.AddRange(Columns("Serie", "Folio", "UUID", "RFCReceptor", "RazonSocialReceptor", "TipoComprobante", "FechaFacturacion", "Subtotal", "Iva", "Total", "Saldo"))
         Me.ImportGrid1View.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {Me.IsCancelledGridColumn, Me.EstatusCancelaciongridColumn})
         Me.PagosGridView.GridControl = Me.ImportGrid2Control1
         Me.PagosGridView.Name = "PagosGridView"
+        Me.PagosGridView.Columns.AddRange(Columns("UUIDPago", "FechaPago", "NumParcialidad", "ImpSaldoAnt", "ImpPagado", "ImpSaldoInsoluto"))
         Me.PagosGridView.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {Me.CanceladoPagoGridColumn})
         Me.NotasDeCreditoGridView.GridControl = Me.ImportGrid2Control1
         Me.NotasDeCreditoGridView.Name = "NotasDeCreditoGridView"
+        Me.NotasDeCreditoGridView.Columns.AddRange(Columns("UUID", "Serie", "Folio", "FechaFacturacion", "Total"))
         Me.NotasDeCreditoGridView.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {Me.CanceladoNCGridColumn})
+        Me.ImportGrid2Control1.LevelTree.Nodes.AddRange(New DevExpress.XtraGrid.GridLevelNode() {
+            New DevExpress.XtraGrid.GridLevelNode() With {.RelationName = "Pagos", .LevelTemplate = Me.PagosGridView},
+            New DevExpress.XtraGrid.GridLevelNode() With {.RelationName = "Notas de Crédito", .LevelTemplate = Me.NotasDeCreditoGridView}})
 
         Me.ClientPanel.Controls.Add(Me.ImportGrid2Control1)
         Me.ClientPanel.Controls.Add(Me.FilterPanel)
@@ -142,13 +149,19 @@ Partial Public Class CfdiCancellationForm
         AddHandler Me.FilterBarButtonItem.ItemClick, AddressOf FilterBarButtonItem_ItemClick
         AddHandler Me.SearchBarButtonItem.ItemClick, AddressOf SearchBarButtonItem_ItemClick
         AddHandler Me.ExportExcelBarButtonItem.ItemClick, AddressOf ExportExcelBarButtonItem_ItemClick
-        AddHandler Me.ImportGrid1View.CustomUnboundColumnData, AddressOf ImportGrid1View_CustomUnboundColumnData
+        ' ImportGrid1View_CustomUnboundColumnData stays unjoined: it fills tax columns named in
+        ' columnasNuevas from dtFacturasImpuestos, and no code creates those columns or fills either.
         AddHandler Me.ImportGrid1View.CustomColumnDisplayText, AddressOf ImportGrid1View_CustomColumnDisplayText
         AddHandler Me.ImportGrid1View.RowStyle, AddressOf ImportGrid1View_RowStyle
         AddHandler Me.PagosGridView.RowStyle, AddressOf PagosGridView_RowStyle
         AddHandler Me.NotasDeCreditoGridView.RowStyle, AddressOf NotasDeCreditoGridView_RowStyle
         Me.ResumeLayout(False)
     End Sub
+
+    ''' <summary>Shown columns bound to these fields, captioned with them.</summary>
+    Private Shared Function Columns(ParamArray fields As String()) As DevExpress.XtraGrid.Columns.GridColumn()
+        Return fields.Select(Function(field) New DevExpress.XtraGrid.Columns.GridColumn() With {.Caption = field, .FieldName = field, .Name = field & "GridColumn", .Visible = True}).ToArray()
+    End Function
 
     ''' <summary>Search defaults to the current year and month.</summary>
     Private Sub loadActualDate()
