@@ -1,7 +1,8 @@
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET.EntityObjects
 
-' The Load and "Guardar" handlers that CancelacionConfigForm declares (GuardarBarButtonItem) but the
-' first commit does not hold, written from FillControls / ReadControls / FormIsValid beside them.
+' The Load, "Guardar" and hour / company buttons' handlers that CancelacionConfigForm declares
+' (GuardarBarButtonItem, AgregarSimpleButton, QuitarHoraSimpleButton, RemoveProjectSimpleButton) but
+' the first commit does not hold, written from FillControls / ReadControls / FormIsValid beside them.
 Partial Public Class CancelacionConfigForm
 
     ''' <summary>The settings file of this project, as the monitors read it.</summary>
@@ -39,6 +40,44 @@ Partial Public Class CancelacionConfigForm
     ''' <summary>Opens the entry panel for a new RFC / project pair (OkSimpleButton adds it).</summary>
     Private Sub AddProjectSimpleButton_Click(sender As Object, e As EventArgs) Handles AddProjectSimpleButton.Click
         If bEnableEvents Then EnableControls()
+    End Sub
+
+    ''' <summary>Adds the hour of HoraDiariaTimeEdit to the daily hours at which the monitors query.</summary>
+    Private Sub AgregarSimpleButton_Click(sender As Object, e As EventArgs) Handles AgregarSimpleButton.Click
+        If Not bEnableEvents Then Exit Sub
+        Try
+            CancelacionConfigInfo.DailyHours.Add(New CancelacionConfigDailyHours With {.Hour = CDate(HoraDiariaTimeEdit.EditValue)})
+            HorasGridControl.RefreshDataSource()
+        Catch ex As Exception
+            MessageBox.Show(String.Format("AgregarSimpleButton_Click: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End Try
+    End Sub
+
+    ''' <summary>Removes the checked daily hours, or the focused one when none is checked.</summary>
+    Private Sub QuitarHoraSimpleButton_Click(sender As Object, e As EventArgs) Handles QuitarHoraSimpleButton.Click
+        If Not bEnableEvents Then Exit Sub
+        Try
+            Dim rowHandles As Integer() = GridView1.GetSelectedRows()
+            If rowHandles.Length = 0 Then rowHandles = {GridView1.FocusedRowHandle}
+            For Each dailyHour In rowHandles.Select(Function(rowHandle) TryCast(GridView1.GetRow(rowHandle), CancelacionConfigDailyHours)).ToList()
+                If dailyHour IsNot Nothing Then CancelacionConfigInfo.DailyHours.Remove(dailyHour)
+            Next
+            HorasGridControl.RefreshDataSource()
+        Catch ex As Exception
+            MessageBox.Show(String.Format("QuitarHoraSimpleButton_Click: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End Try
+    End Sub
+
+    ''' <summary>Removes the focused RFC / project pair.</summary>
+    Private Sub RemoveProjectSimpleButton_Click(sender As Object, e As EventArgs) Handles RemoveProjectSimpleButton.Click
+        If Not bEnableEvents Then Exit Sub
+        Try
+            Dim project = TryCast(ProjectsGridView.GetFocusedRow(), CancelacionConfigProjectsConfig)
+            If project IsNot Nothing Then CancelacionConfigInfo.ProjectsConfig.Remove(project)
+            ProjectsGridControl.RefreshDataSource()
+        Catch ex As Exception
+            MessageBox.Show(String.Format("RemoveProjectSimpleButton_Click: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End Try
     End Sub
 
     ''' <summary>
