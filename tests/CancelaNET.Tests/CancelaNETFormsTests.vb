@@ -18,13 +18,26 @@ Public Class CancelaNETFormsTests
     End Sub
 
     ''' <summary>A designer control or ribbon item of a form (they are Friend), by name.</summary>
-    Private Shared Function Item(Of T)(form As Form, name As String) As T
+    Friend Shared Function Item(Of T)(form As Form, name As String) As T
         Return CType(form.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(form), T)
     End Function
 
     Private Shared Sub Click(form As Form, barItem As String)
         Item(Of DevExpress.XtraBars.BarItem)(form, barItem).PerformClick()
     End Sub
+
+    ''' <summary>The table a background load binds to the grid, waited for up to 30 seconds while the form runs.</summary>
+    Friend Shared Function LoadedTable(grid As DevExpress.XtraGrid.GridControl, dialogs As Dialogs) As DataTable
+        Dim table As DataTable = Nothing
+        Dim until As Date = Now.AddSeconds(30)
+        While Now < until AndAlso (table Is Nothing OrElse table.Rows.Count = 0)
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+            table = TryCast(grid.DataSource, DataTable)
+        End While
+        Assert.True(table IsNot Nothing, dialogs.All)
+        Return table
+    End Function
 
     ''' <summary>Key A / xCNC140010: the PAC, CFD version and production mode are stored; only version index 5 (4.0) is accepted.</summary>
     <Fact>
@@ -91,14 +104,7 @@ Public Class CancelaNETFormsTests
         Using dialogs As New Dialogs(DialogResult.OK)
             Using form As New CancelacionForm With {.TipoPendiente = tipo}
                 form.Show()
-                Dim grid = Item(Of DevExpress.XtraGrid.GridControl)(form, "FacturasGridControl")
-                Dim until As Date = Now.AddSeconds(30)
-                While Now < until AndAlso (table Is Nothing OrElse table.Rows.Count = 0)
-                    Application.DoEvents()
-                    Threading.Thread.Sleep(20)
-                    table = TryCast(grid.DataSource, DataTable)
-                End While
-                Assert.True(table IsNot Nothing, dialogs.All)
+                table = LoadedTable(Item(Of DevExpress.XtraGrid.GridControl)(form, "FacturasGridControl"), dialogs)
             End Using
         End Using
         Assert.Equal(pending.OrderBy(Function(u) u), table.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("UUID"))).OrderBy(Function(u) u))

@@ -33,11 +33,11 @@ Public Class Dialogs
         Next
     End Sub
 
-    ''' <summary>A message box's text (Mono keeps it in a private field), else the dialog's name.</summary>
+    ''' <summary>A message box's text (Mono keeps it in a private field), else the dialog's name and the text of its text boxes.</summary>
     Private Shared Function Describe(form As Form) As String
         Dim field As FieldInfo = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
         If field IsNot Nothing Then Return CStr(field.GetValue(form))
-        Return form.Name
+        Return String.Join(Environment.NewLine, {form.Name}.Concat(form.Controls.OfType(Of TextBox)().Select(Function(box) box.Text)))
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
