@@ -82,7 +82,7 @@ Namespace eBook.Forms
             Using Dialog As New SaveFileDialog With {.Filter = "PDF (*.pdf)|*.pdf", .FileName = IO.Path.GetFileNameWithoutExtension(Me.RPTFilePath) & ".pdf"}
                 If Dialog.ShowDialog(Me) = DialogResult.OK Then
                     Me.Report.ExportToDisk(ExportFormatType.PortableDocFormat, Dialog.FileName)
-                    Process.Start(Dialog.FileName)
+                    LORVAVEX.PROCNASA.BusinessLayer.CLS_Excel.OpenExcelFile(Dialog.FileName)
                 End If
             End Using
         End Sub
