@@ -21,6 +21,7 @@ Namespace Common
                 .Name = "CheckMarkSelectionGridColumn",
                 .Caption = " ",
                 .UnboundType = DevExpress.Data.UnboundColumnType.Boolean,
+                .ColumnEdit = New DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit(),
                 .Width = 30,
                 .Visible = True,
                 .VisibleIndex = 0
