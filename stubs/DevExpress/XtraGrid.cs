@@ -1014,11 +1014,17 @@ namespace DevExpress.XtraGrid.Views.Grid
                 RequestRender();
                 return;
             }
+            if (Store(row, fieldName, value)) RequestRender();
+        }
+
+        /// <summary>Writes a value into a source row, converting it to the field's type; False when the field can't take it.</summary>
+        private bool Store(object row, string fieldName, object value)
+        {
             var p = props.Find(fieldName, false) ?? props.Find(fieldName, true) ?? TypeDescriptor.GetProperties(row).Find(fieldName, true);
-            if (p == null || p.IsReadOnly) return;
+            if (p == null || p.IsReadOnly) return false;
             p.SetValue(row, ConvertTo(value, p.PropertyType, row is DataRowView));
             (row as IEditableObject)?.EndEdit();
-            RequestRender();
+            return true;
         }
 
         public void SetRowCellValue(int rowHandle, GridColumn column, object value)
@@ -1460,16 +1466,31 @@ namespace DevExpress.XtraGrid.Views.Grid
                 if (Grid != grid || e.RowIndex < 0 || !(grid.Rows[e.RowIndex].Tag is int h) || h >= 0) return;
                 SetExpanded(h, !Group(h).Expanded);
             };
+            // A row typed into DataGridView's new row is added to the source (the new item row, its
+            // source row kept as the grid row's Tag until the next drawing) with the values of its
+            // cells as each edit ends and when the grid loses focus, without redrawing the row typed.
+            Action<DataGridViewRow> storeTyped = typed =>
+            {
+                if (rendering || Grid != grid || !AllowsNewRows || typed == null || typed.IsNewRow || typed.Tag is int) return;
+                updateDepth++;
+                try
+                {
+                    if (typed.Tag == null) { AddNewRow(); typed.Tag = newItem; }
+                    foreach (DataGridViewCell cell in typed.Cells)
+                        if (grid.Columns[cell.ColumnIndex].Tag is GridColumn gc) Store(typed.Tag, gc.FieldName, cell.Value);
+                }
+                finally { updateDepth--; }
+            };
+            grid.CellEndEdit += (s, e) => { if (e.RowIndex >= 0) storeTyped(grid.Rows[e.RowIndex]); };
+            grid.Leave += (s, e) =>
+            {
+                if (Grid != grid) return;
+                if (grid.IsCurrentCellInEditMode) grid.EndEdit();
+                storeTyped(grid.CurrentRow);
+            };
             grid.CellValueChanged += (s, e) =>
             {
-                if (rendering || Grid != grid || e.RowIndex < 0 || e.ColumnIndex < 0) return;
-                if (grid.Rows[e.RowIndex].Tag == null && AllowsNewRows)
-                {
-                    // A value typed into the new item row adds a row to the source.
-                    AddNewRow();
-                    grid.Rows[e.RowIndex].Tag = GridControl.NewItemRowHandle;
-                }
-                if (!(grid.Rows[e.RowIndex].Tag is int h) || (h < 0 && h != GridControl.NewItemRowHandle)) return;
+                if (rendering || Grid != grid || e.RowIndex < 0 || e.ColumnIndex < 0 || !(grid.Rows[e.RowIndex].Tag is int h) || h < 0) return;
                 if (grid.Columns[e.ColumnIndex].Tag is GridColumn gc)
                 {
                     object v = grid.Rows[e.RowIndex].Cells[e.ColumnIndex].Value;
