@@ -225,15 +225,22 @@ namespace DevExpress.XtraGrid
             return null;
         }
 
-        /// <summary>Shows the detail rows of the focused master row with the first level node's view.</summary>
+        /// <summary>
+        /// Shows the detail rows of the focused master row with the view of the first level node
+        /// whose relation gives it rows (else of the first level node).
+        /// </summary>
         internal void ShowDetail(GridView master)
         {
             GridLevelNode node = LevelTree.Nodes.Count > 0 ? LevelTree.Nodes[0] : null;
+            DataView children = null;
+            if (master.GetRow(master.FocusedRowHandle) is DataRowView drv)
+                foreach (GridLevelNode n in LevelTree.Nodes)
+                {
+                    if (!(n.LevelTemplate is GridView) || !drv.Row.Table.ChildRelations.Contains(n.RelationName)) continue;
+                    var rows = drv.CreateChildView(n.RelationName);
+                    if (children == null || (children.Count == 0 && rows.Count > 0)) { node = n; children = rows; }
+                }
             var view = node?.LevelTemplate as GridView;
-            object children = null;
-            if (view != null && master.GetRow(master.FocusedRowHandle) is DataRowView drv
-                && drv.Row.Table.ChildRelations.Contains(node.RelationName))
-                children = drv.CreateChildView(node.RelationName);
             detailView = children != null ? view : null;
             DetailGrid.Visible = children != null;
             if (view != null)
@@ -693,6 +700,8 @@ namespace DevExpress.XtraGrid.Views.Grid
 
         private bool IsMain => GridControl != null && GridControl.MainView == this;
         private DataGridView Grid => GridControl == null ? null : IsMain ? GridControl.MasterGrid : GridControl.DetailGrid;
+        private bool AllowsNewRows => OptionsBehavior.AllowAddRows == DefaultBoolean.True && OptionsView.NewItemRowPosition != NewItemRowPosition.None
+            && OptionsBehavior.Editable && !OptionsBehavior.ReadOnly;
         private bool CheckBoxMode => OptionsSelection.MultiSelect && OptionsSelection.MultiSelectMode == GridMultiSelectMode.CheckBoxRowSelect;
 
         // ---- data ------------------------------------------------------------------------------
@@ -1005,11 +1014,17 @@ namespace DevExpress.XtraGrid.Views.Grid
                 RequestRender();
                 return;
             }
+            if (Store(row, fieldName, value)) RequestRender();
+        }
+
+        /// <summary>Writes a value into a source row, converting it to the field's type; False when the field can't take it.</summary>
+        private bool Store(object row, string fieldName, object value)
+        {
             var p = props.Find(fieldName, false) ?? props.Find(fieldName, true) ?? TypeDescriptor.GetProperties(row).Find(fieldName, true);
-            if (p == null || p.IsReadOnly) return;
+            if (p == null || p.IsReadOnly) return false;
             p.SetValue(row, ConvertTo(value, p.PropertyType, row is DataRowView));
             (row as IEditableObject)?.EndEdit();
-            RequestRender();
+            return true;
         }
 
         public void SetRowCellValue(int rowHandle, GridColumn column, object value)
@@ -1310,6 +1325,8 @@ namespace DevExpress.XtraGrid.Views.Grid
                     grid.Columns.Add(col);
                 }
                 grid.AutoSizeColumnsMode = OptionsView.ColumnAutoWidth ? DataGridViewAutoSizeColumnsMode.Fill : DataGridViewAutoSizeColumnsMode.None;
+                // The new item row: DataGridView's row for new entries (always last).
+                grid.AllowUserToAddRows = AllowsNewRows && grid.Columns.Count > 0;
                 if (grid.Columns.Count > 0)
                     foreach (int h in VisibleHandles()) grid.Rows.Add(BuildRow(grid, h, shown));
                 SyncGridFocus();
@@ -1398,7 +1415,7 @@ namespace DevExpress.XtraGrid.Views.Grid
             {
                 foreach (DataGridViewRow r in grid.Rows)
                 {
-                    int h = (int)r.Tag;
+                    if (!(r.Tag is int h)) continue;
                     if (h == focused && r.Cells.Count > 0)
                     {
                         int ci = 0;
@@ -1448,6 +1465,28 @@ namespace DevExpress.XtraGrid.Views.Grid
             {
                 if (Grid != grid || e.RowIndex < 0 || !(grid.Rows[e.RowIndex].Tag is int h) || h >= 0) return;
                 SetExpanded(h, !Group(h).Expanded);
+            };
+            // A row typed into DataGridView's new row is added to the source (the new item row, its
+            // source row kept as the grid row's Tag until the next drawing) with the values of its
+            // cells as each edit ends and when the grid loses focus, without redrawing the row typed.
+            Action<DataGridViewRow> storeTyped = typed =>
+            {
+                if (rendering || Grid != grid || !AllowsNewRows || typed == null || typed.IsNewRow || typed.Tag is int) return;
+                updateDepth++;
+                try
+                {
+                    if (typed.Tag == null) { AddNewRow(); typed.Tag = newItem; }
+                    foreach (DataGridViewCell cell in typed.Cells)
+                        if (grid.Columns[cell.ColumnIndex].Tag is GridColumn gc) Store(typed.Tag, gc.FieldName, cell.Value);
+                }
+                finally { updateDepth--; }
+            };
+            grid.CellEndEdit += (s, e) => { if (e.RowIndex >= 0) storeTyped(grid.Rows[e.RowIndex]); };
+            grid.Leave += (s, e) =>
+            {
+                if (Grid != grid) return;
+                if (grid.IsCurrentCellInEditMode) grid.EndEdit();
+                storeTyped(grid.CurrentRow);
             };
             grid.CellValueChanged += (s, e) =>
             {

@@ -20,7 +20,7 @@ Public Class CancelaNETFormsTests
     End Sub
 
     ''' <summary>A designer control or ribbon item of a form (they are Friend), by name.</summary>
-    Private Shared Function Item(Of T)(form As Form, name As String) As T
+    Friend Shared Function Item(Of T)(form As Form, name As String) As T
         Return CType(form.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(form), T)
     End Function
 
@@ -28,9 +28,8 @@ Public Class CancelaNETFormsTests
         Item(Of DevExpress.XtraBars.BarItem)(form, barItem).PerformClick()
     End Sub
 
-    ''' <summary>The rows a shown screen loads into its FacturasGridControl (waits up to 30 s for them).</summary>
-    Private Shared Function LoadedRows(form As Form) As DataTable
-        Dim grid = Item(Of DevExpress.XtraGrid.GridControl)(form, "FacturasGridControl")
+    ''' <summary>The table a background load binds to the grid, waited for up to 30 seconds while the form runs.</summary>
+    Friend Shared Function LoadedTable(grid As DevExpress.XtraGrid.GridControl, dialogs As Dialogs) As DataTable
         Dim table As DataTable = Nothing
         Dim until As Date = Now.AddSeconds(30)
         While Now < until AndAlso (table Is Nothing OrElse table.Rows.Count = 0)
@@ -38,6 +37,7 @@ Public Class CancelaNETFormsTests
             Threading.Thread.Sleep(20)
             table = TryCast(grid.DataSource, DataTable)
         End While
+        Assert.True(table IsNot Nothing, dialogs.All)
         Return table
     End Function
 
@@ -106,8 +106,7 @@ Public Class CancelaNETFormsTests
         Using dialogs As New Dialogs(DialogResult.OK)
             Using form As New CancelacionForm With {.TipoPendiente = tipo}
                 form.Show()
-                table = LoadedRows(form)
-                Assert.True(table IsNot Nothing, dialogs.All)
+                table = LoadedTable(Item(Of DevExpress.XtraGrid.GridControl)(form, "FacturasGridControl"), dialogs)
             End Using
         End Using
         Assert.Equal(pending.OrderBy(Function(u) u), table.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("UUID"))).OrderBy(Function(u) u))
@@ -136,9 +135,8 @@ Public Class CancelaNETFormsTests
             Dim listed As DataTable
             Using form As New CancelacionCfdiForm()
                 form.Show()
-                listed = LoadedRows(form)
+                listed = LoadedTable(Item(Of DevExpress.XtraGrid.GridControl)(form, "FacturasGridControl"), dialogs)
             End Using
-            Assert.True(listed IsNot Nothing, dialogs.All)
             Dim answered As DataTable = listed.Clone()
             answered.ImportRow(listed.Rows.Cast(Of DataRow)().Single(Function(r) CStr(r("UUID")) = uuid))
             ' What the answer form's "Aplicar a todo" writes on each row.

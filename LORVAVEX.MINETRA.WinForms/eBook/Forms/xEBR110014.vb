@@ -71,7 +71,7 @@ Namespace eBook.Forms
             Dim Parameters As New Hashtable
             For Index As Integer = 0 To Questions.Rows.Count - 1
                 Dim Answer As Object = If(Me.ReportAnswers IsNot Nothing AndAlso Index < Me.ReportAnswers.Count, Me.ReportAnswers(Index), DBNull.Value)
-                Parameters("@" & CStr(Questions.Rows(Index)("FilterName")).Trim()) = Answer
+                Parameters("@" & CStr(Questions.Rows(Index)("FilterName")).Trim().TrimStart("@"c)) = Answer
             Next
             Dim Data As DataTable = LORVAVEX.PROCNASA.DataAccess.SqlHelper.GetTableFromStoredProcedure(Me.Reportinfo.StoredProcedure, Parameters, Cs)
             Data.TableName = Me.Reportinfo.Name
@@ -82,7 +82,7 @@ Namespace eBook.Forms
             Using Dialog As New SaveFileDialog With {.Filter = "PDF (*.pdf)|*.pdf", .FileName = IO.Path.GetFileNameWithoutExtension(Me.RPTFilePath) & ".pdf"}
                 If Dialog.ShowDialog(Me) = DialogResult.OK Then
                     Me.Report.ExportToDisk(ExportFormatType.PortableDocFormat, Dialog.FileName)
-                    Process.Start(Dialog.FileName)
+                    LORVAVEX.PROCNASA.BusinessLayer.CLS_Excel.OpenExcelFile(Dialog.FileName)
                 End If
             End Using
         End Sub
