@@ -48,7 +48,8 @@ Namespace eBOOK.DataLayer
 
         ''' <summary>
         ''' Updates the document NUM_DOC = Id. Detail rows, when given, replace the document's
-        ''' current ones. Returns Id, or 0 when no such document exists.
+        ''' current ones. A negative Id marks the document NUM_DOC = -Id deleted (its NUM_DOC becomes
+        ''' Id). Returns Id, or 0 when no such document exists.
         ''' </summary>
         Public Shared Function UpdateinBook(BookName As String, HeaderValues As List(Of CLS_FieldValues),
                                             DetailValues As List(Of List(Of CLS_FieldValues)), Id As Integer,
@@ -56,16 +57,17 @@ Namespace eBOOK.DataLayer
             Dim cs = Db.SystemCs(ConnectionString)
             Dim book = GetWritableBook(cs, BookName)
             Dim fields = Usable(cs, book.HeaderTableName, HeaderValues)
-            CheckUnique(cs, book.HeaderTableName, fields, Id)
+            CheckUnique(cs, book.HeaderTableName, fields, Math.Abs(Id))
 
             Dim sets As New List(Of String)
-            Dim args As New List(Of Object) From {"@id", Id}
+            Dim args As New List(Of Object) From {"@id", Id, "@doc", Math.Abs(Id)}
             fields.AddRange(Defaults(fields, {"FHA_CAMBIO", Now, "ULTIMOUSR", Db.CurrentUser()}))
             For Each f In fields
                 sets.Add(Db.Q(f.FieldName) & " = @p" & sets.Count)
                 args.AddRange({"@p" & (sets.Count - 1), Value(f)})
             Next
-            Dim rows = Db.NonQuery(cs, String.Format("UPDATE {0} SET {1} WHERE NUM_DOC = @id", Db.Q(book.HeaderTableName), String.Join(", ", sets)), args.ToArray())
+            If Id < 0 Then sets.Add("NUM_DOC = @id")
+            Dim rows = Db.NonQuery(cs, String.Format("UPDATE {0} SET {1} WHERE NUM_DOC = @doc", Db.Q(book.HeaderTableName), String.Join(", ", sets)), args.ToArray())
             If rows <= 0 Then Return 0
 
             If DetailValues IsNot Nothing AndAlso Not String.IsNullOrEmpty(book.DetailTableName) Then
@@ -115,7 +117,9 @@ Namespace eBOOK.DataLayer
                 If SystemColumns.Contains(f.FieldName.Trim(), StringComparer.OrdinalIgnoreCase) Then Continue For
                 If Not columns.Contains(f.FieldName.Trim()) Then Continue For
                 If result.Any(Function(r) String.Equals(r.FieldName, f.FieldName.Trim(), StringComparison.OrdinalIgnoreCase)) Then Continue For
-                result.Add(New CLS_FieldValues(columns(f.FieldName.Trim()).ColumnName, f.Value) With {.FieldType = f.FieldType, .HasFieldType = f.HasFieldType})
+                ' Text for a date column is read as a date in the current culture, whatever type the caller flagged.
+                Dim isDate = columns(f.FieldName.Trim()).DataType Is GetType(DateTime) AndAlso TypeOf f.Value Is String
+                result.Add(New CLS_FieldValues(columns(f.FieldName.Trim()).ColumnName, f.Value) With {.FieldType = If(isDate, FieldType.Fecha, f.FieldType), .HasFieldType = f.HasFieldType OrElse isDate})
             Next
             Return result
         End Function
