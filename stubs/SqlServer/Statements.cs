@@ -999,7 +999,7 @@ static class Functions
         c.CreateFunction<object, object, object, object>("like", (p, v, e) => Like(S(N(p)), S(N(v)), S(N(e))) ?? DBNull.Value, true);
         F(c, "__normdate", a =>
         {
-            if (a[0] is string x) { try { var d = Session.ToDate(x); return d == null ? x : Session.DateText(d.Value); } catch (SqlError) { return x; } }
+            if (a[0] is string x) { var d = Session.ToDate(x); return d == null ? x : Session.DateText(d.Value); } // text that is no date is refused, as SQL Server does
             if (a[0] is long || a[0] is double) return Session.DateText(Session.ToDate(a[0]).Value);
             return a[0];
         });

@@ -590,6 +590,12 @@ class TdsConnection : IOutput
     public void Result(List<Col> cols, List<object[]> rows, bool browse)
     {
         FlushDone(false, 0);
+        long start = outBuf.Len; // a value that can't be sent drops the whole result set, so the error after it stays readable
+        try { ResultTokens(cols, rows, browse); } catch (SqlError) { outBuf.Ms.SetLength(start); throw; }
+    }
+
+    void ResultTokens(List<Col> cols, List<object[]> rows, bool browse)
+    {
         var types = new OutType[cols.Count];
         for (int i = 0; i < cols.Count; i++) types[i] = Choose(cols[i], rows, i);
         var b = outBuf;
