@@ -1,4 +1,6 @@
 Imports System.Data.SqlClient
+Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 
@@ -6,7 +8,8 @@ Namespace eBook
 
     ''' <summary>
     ''' Captures one document of a book: the fields of its header record (document DocumentNumber
-    ''' of book BookId), edited and saved in place. Unless OnlyOneDocument is set, the buttons move
+    ''' of book BookId), edited and saved in place; a document that doesn't exist yet shows the
+    ''' book's fields empty and is inserted on save. Unless OnlyOneDocument is set, the buttons move
     ''' to the previous and next document of the book.
     ''' </summary>
     Public Class xEBC110014
@@ -68,10 +71,9 @@ Namespace eBook
             End Using
             Me.dgvFields.Rows.Clear()
             Me.tslDocument.Text = String.Format("Documento {0}", Me.DocumentNumber)
-            Me.tsbSave.Enabled = Me.Document.Rows.Count > 0
-            If Me.Document.Rows.Count = 0 Then Return
+            Me.tsbSave.Enabled = True
             For Each Column As DataColumn In Me.Document.Columns
-                Dim Index As Integer = Me.dgvFields.Rows.Add(Column.ColumnName, Convert.ToString(Me.Document.Rows(0)(Column)))
+                Dim Index As Integer = Me.dgvFields.Rows.Add(Column.ColumnName, If(Me.Document.Rows.Count = 0, String.Empty, Convert.ToString(Me.Document.Rows(0)(Column))))
                 Me.dgvFields.Rows(Index).ReadOnly = KeyFields.Contains(Column.ColumnName.ToUpper())
             Next
         End Sub
@@ -79,6 +81,7 @@ Namespace eBook
         Private Sub tsbSave_Click(sender As Object, e As EventArgs) Handles tsbSave.Click
             Try
                 Dim Sets As New List(Of String)
+                Dim Values As New List(Of CLS_FieldValues)
                 Using Conn = Connection(), Cmd As New SqlCommand()
                     For Each Row As DataGridViewRow In Me.dgvFields.Rows
                         Dim Field As String = CStr(Row.Cells("Campo").Value)
@@ -86,10 +89,16 @@ Namespace eBook
                         Dim Column As DataColumn = Me.Document.Columns(Field)
                         Dim Text As String = Convert.ToString(Row.Cells("Valor").Value)
                         Dim Value As Object = If(Text = String.Empty AndAlso Column.DataType IsNot GetType(String), DBNull.Value, Convert.ChangeType(Text, Column.DataType))
+                        If Text <> String.Empty Then Values.Add(New CLS_FieldValues(Field, Value))
                         Dim Name As String = "@p" & Sets.Count
                         Sets.Add(String.Format("{0} = {1}", Field, Name))
                         Cmd.Parameters.AddWithValue(Name, Value)
                     Next
+                    If Me.Document.Rows.Count = 0 Then
+                        Me.DocumentNumber = Functions.InsertinBook(Me.Book.Name, Values, Nothing)
+                        LoadDocument()
+                        Return
+                    End If
                     Cmd.Parameters.AddWithValue("@NumDoc", Me.DocumentNumber)
                     Cmd.CommandText = String.Format("UPDATE {0} SET {1} WHERE NUM_DOC = @NumDoc", Me.Book.HeaderTableName, String.Join(", ", Sets))
                     Cmd.Connection = Conn
