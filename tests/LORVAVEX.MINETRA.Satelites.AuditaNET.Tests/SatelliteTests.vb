@@ -44,7 +44,7 @@ Public Class CertificatesSATTests
         ' certificate structure has them).
         Dim table = New CLS_MAESTRA() With {.ConnectionString = cs}.GetHeaderTableName("eFact_Certificates")
         TestDb.Execute($"ALTER TABLE {table} ADD Password nvarchar(250), PfxPassword nvarchar(250), KeyFileBytes image, CetificateFileBytes image")
-        Dim files = TestDb.MakeCertificate("30001000000500003416", Today.AddDays(-10), Today.AddDays(20), "12345678a")
+        Dim files = TestCertificates.MakeCertificate("30001000000500003416", Today.AddDays(-10), Today.AddDays(20), "12345678a")
 
         Dim csd = New FielBAL().ProcessCertificatePrivateFile(files.Cer, files.Key, "12345678a")
         Dim id = New CLS_Certificate_BAL().Save(csd)
@@ -59,7 +59,7 @@ Public Class CertificatesSATTests
 
     <Fact>
     Public Sub FielCheckRefusesAPrivateKeyWithAWrongPassword()
-        Dim files = TestDb.MakeCertificate("00001000000700000001", Today.AddDays(-1), Today.AddYears(4), "clave-buena")
+        Dim files = TestCertificates.MakeCertificate("00001000000700000001", Today.AddDays(-1), Today.AddYears(4), "clave-buena")
 
         Dim ex = Assert.Throws(Of Exception)(Sub() Call New FielBAL().GetFIELInfoByTempFile(0, files.Cer, files.Key, "clave-mala"))
 
@@ -68,8 +68,8 @@ Public Class CertificatesSATTests
 
     <Fact>
     Public Sub FielCheckRefusesAKeyThatIsNotTheCertificates()
-        Dim first = TestDb.MakeCertificate("00001000000700000002", Today.AddDays(-1), Today.AddYears(4), "clave")
-        Dim second = TestDb.MakeCertificate("00001000000700000003", Today.AddDays(-1), Today.AddYears(4), "clave")
+        Dim first = TestCertificates.MakeCertificate("00001000000700000002", Today.AddDays(-1), Today.AddYears(4), "clave")
+        Dim second = TestCertificates.MakeCertificate("00001000000700000003", Today.AddDays(-1), Today.AddYears(4), "clave")
 
         Dim ex = Assert.Throws(Of Exception)(Sub() Call New FielBAL().GetFIELInfoByTempFile(0, first.Cer, second.Key, "clave"))
 
@@ -230,7 +230,7 @@ Public Class AuditaNETTests
 
     <Fact>
     Public Sub FielSignatureOfTheLoginStringVerifiesWithTheCertificate()
-        Dim files = TestDb.MakeCertificate("00001000000700000004", Today.AddDays(-1), Today.AddYears(4), "clave")
+        Dim files = TestCertificates.MakeCertificate("00001000000700000004", Today.AddDays(-1), Today.AddYears(4), "clave")
         Dim text = "token-uuid|XAXX010101000|00001000000700000004"
 
         Dim signature = New Global.AuditaNET.Classes.CLS_Opensslkey().SignString(files.Key, "clave", text)

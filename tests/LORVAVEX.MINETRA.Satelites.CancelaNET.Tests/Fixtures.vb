@@ -41,7 +41,8 @@ Public Class BookedProject
                                New CLS_SerieBAL().GetSeriesBookStructure("CancelaNet"), New CLS_FoliosControlBAL().GetBookStructure("CancelaNet"),
                                New CLS_FoliosConsumidos_BAL().GetBookStructure("CancelaNet"), CLS_ConfiguracionPacBAL.GetBookStructure("CancelaNet"),
                                New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_GeneralConfigBAL().GetBookStructure("CancelaNet"),
-                               New CLS_CompaniaBAL().GetCompanyInfoBookStructure("CancelaNet"), New CLS_CertificadoBAL().GetCertificateBookStructure("CancelaNet")}
+                               New CLS_CompaniaBAL().GetCompanyInfoBookStructure("CancelaNet"), New CLS_CertificadoBAL().GetCertificateBookStructure("CancelaNet"),
+                               New LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.BusinessLayer.DBS.CLS_BookStructure_FielTemporal_BAL().GetBookStructure("CancelaNet")}
             books.CreateBook(bookStructure)
         Next
         Call New CLS_CertificadoBAL().AlterTableCertificateTable()
