@@ -13,7 +13,7 @@ Public Class BookListForm
     Protected ReadOnly BookName As String
     Protected ReadOnly Filter As String
     Protected ReadOnly Columns As String
-    Public ReadOnly Grid As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .AutoGenerateColumns = True}
+    Public ReadOnly Grid As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .AutoGenerateColumns = True, .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells}
     ''' <summary>The screen's inputs and buttons, above the grid (AddInput, AddButton).</summary>
     Public ReadOnly Inputs As New Panel With {.Dock = DockStyle.Top, .Height = 0}
 
