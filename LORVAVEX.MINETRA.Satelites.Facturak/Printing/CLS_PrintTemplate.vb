@@ -1,4 +1,4 @@
-' Printing of issued CFDIs as 002's CLS_FacturaPreview asks for it (written for 002; H11).
+' Printing of issued CFDIs as 002's CLS_FacturaPreview asks for it (written for 002).
 
 ''' <summary>Where the printing pieces put their work files (facturaPDF.xml, the published RPT, PDFs).</summary>
 Public Class CLS_SystemConfigInfo

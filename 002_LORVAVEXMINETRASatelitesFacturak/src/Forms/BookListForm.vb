@@ -4,7 +4,7 @@ Imports LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.BusinessLayer
 
 ''' <summary>
 ''' Base of the eFacturas screens CancelaNET opens from its menu (certificates, folios, series, pre
-''' invoices): the documents of one book in a grid, read when the form loads. Written for 002 (H11):
+''' invoices): the documents of one book in a grid, read when the form loads. Written for 002:
 ''' the screens' own designers are not in the tree.
 ''' </summary>
 Public Class BookListForm

@@ -2,7 +2,7 @@ Namespace Forms
     ''' <summary>
     ''' Cancellation motive dialog (007 CancelacionComprobantesForm asks it once for every invoice
     ''' without its own motive): one of SAT's motives and, for motive 01 (issued with errors, with
-    ''' a relation), the UUID of the invoice that replaces it. Written for 002 (H11).
+    ''' a relation), the UUID of the invoice that replaces it. Written for 002.
     ''' </summary>
     Public Class xFEC830010
         Inherits DevExpress.XtraEditors.XtraForm

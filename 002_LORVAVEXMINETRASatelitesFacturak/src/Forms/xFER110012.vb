@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Crystal preview of one CFDI (002 CLS_FacturaPreview.ShowPreviewReport): loads the RPT at RPTPath
-''' with ReportSource as its data and shows that data. Written for 002 (H11).
+''' with ReportSource as its data and shows that data. Written for 002.
 ''' </summary>
 Public Class xFER110012
     Inherits DevExpress.XtraEditors.XtraForm

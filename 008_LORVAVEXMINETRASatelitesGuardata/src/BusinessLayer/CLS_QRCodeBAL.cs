@@ -1,4 +1,4 @@
-// QR codes of Guardata's CFDIs for printed reports (012 CfdiCancellationForm prints them); written by H11.
+// QR codes of Guardata's CFDIs for printed reports (012 CfdiCancellationForm prints them).
 using System;
 using System.Data.SqlClient;
 using System.Globalization;

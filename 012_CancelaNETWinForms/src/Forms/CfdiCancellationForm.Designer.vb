@@ -9,8 +9,8 @@ Imports LORVAVEX.PROCNASA.Controls
 Namespace Forms
 ''' <summary>
 ''' The controls and fields of CfdiCancellationForm (PCANC / code xCNP190010, "Facturas emitidas a
-''' clientes"), whose designer file is not in the tree: written from what its three code files name
-''' (H11). Its handlers carry no Handles clause, so they are wired here to the controls they name.
+''' clientes"), whose designer file is not in the tree: written from what its three code files name.
+''' Its handlers carry no Handles clause, so they are wired here to the controls they name.
 ''' </summary>
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class CfdiCancellationForm
