@@ -13,6 +13,8 @@ public class Server
     public bool Log = Environment.GetEnvironmentVariable("SQLSTANDIN_LOG") == "1";
     public int SpidCounter = 50;
     public long TranCounter;
+    /// <summary>Per catalog, the session whose open transaction has written to it and so holds SQLite's one write lock.</summary>
+    public readonly System.Collections.Concurrent.ConcurrentDictionary<string, Session> Writers = new(StringComparer.OrdinalIgnoreCase);
     readonly Dictionary<string, string> catalogs = new(StringComparer.OrdinalIgnoreCase);
 
     public string CatalogPath(string catalog)

@@ -39,9 +39,31 @@ public partial class Session : IDisposable
 
     public void Dispose()
     {
-        foreach (var c in conns.Values) try { c.Dispose(); } catch { }
-        conns.Clear();
+        lock (this)
+        {
+            EndWrites();
+            foreach (var c in conns.Values) try { c.Dispose(); } catch { }
+            conns.Clear();
+        }
     }
+
+    // SQLite lets one connection at a time write to a catalog; SQL Server locks rows, so there a
+    // session outside any transaction writes other rows while another session's transaction is
+    // open. To let it proceed, its requests run on the connection of the session whose open
+    // transaction writes to the catalog: it reads that transaction's uncommitted rows (where SQL
+    // Server would wait for them), and its writes are kept when that transaction commits.
+    Session host;
+
+    /// <summary>Picks the session whose connection the next request uses (this one or the writer it joins); the caller holds its lock while the request runs.</summary>
+    public Session Host()
+    {
+        host = TranCount == 0 && srv.Writers.TryGetValue(Catalog, out var w) && w != this ? w : null;
+        return host ?? this;
+    }
+
+    bool Writes(string catalog) => srv.Writers.TryGetValue(catalog, out var w) && w == this && conns.TryGetValue(catalog, out var c) && SQLitePCL.raw.sqlite3_get_autocommit(c.Handle) == 0;
+
+    void EndWrites() => srv.Writers.TryRemove(new KeyValuePair<string, Session>(Catalog, this));
 
     public volatile bool Cancelled;
 
@@ -61,6 +83,7 @@ public partial class Session : IDisposable
 
     public SqliteConnection Conn()
     {
+        if (host != null && TranCount == 0 && host.Writes(Catalog)) return host.conns[Catalog];
         if (conns.TryGetValue(Catalog, out var c)) return c;
         c = new SqliteConnection(new SqliteConnectionStringBuilder { DataSource = srv.CatalogPath(Catalog), Pooling = false, DefaultTimeout = 60 }.ToString());
         c.Open();
@@ -72,6 +95,11 @@ public partial class Session : IDisposable
         Raw(c, "CREATE TABLE IF NOT EXISTS __procedures(name TEXT PRIMARY KEY COLLATE NOCASE, definition TEXT, created TEXT);" +
                "CREATE TABLE IF NOT EXISTS __identity(tbl TEXT COLLATE NOCASE, col TEXT COLLATE NOCASE, seed INTEGER, incr INTEGER, cur INTEGER, PRIMARY KEY(tbl));");
         Raw(c, SystemViews(Catalog));
+        var cat = Catalog;
+        SQLitePCL.raw.sqlite3_update_hook(c.Handle, (SQLitePCL.strdelegate_update)((_, _, db, _, _) =>
+        {
+            if (db == "main" && TranCount > 0 && SQLitePCL.raw.sqlite3_get_autocommit(c.Handle) == 0) srv.Writers[cat] = this;
+        }), null);
         conns[Catalog] = c;
         return c;
     }
@@ -86,6 +114,7 @@ public partial class Session : IDisposable
         cmd.Parameters.AddWithValue("@n", cat);
         if (Convert.ToInt64(cmd.ExecuteScalar()) == 0)
         {
+            if (host != null && c != conns.GetValueOrDefault(Catalog)) { host = null; return Attach(cat); } // a transaction can't attach: go on on this session's own connection
             cmd.CommandText = $"ATTACH DATABASE @p AS \"{cat.Replace("\"", "")}\"";
             cmd.Parameters.AddWithValue("@p", srv.CatalogPath(cat));
             cmd.ExecuteNonQuery();
@@ -204,6 +233,7 @@ CREATE TEMP VIEW ""syscolumns"" AS SELECT object_id AS id, name, column_id AS co
 
     public void BeginTran()
     {
+        host = null;
         if (TranCount == 0 || !InSqliteTran) { if (!InSqliteTran) Raw(Conn(), "BEGIN"); TranCount = 0; }
         TranCount++;
     }
@@ -216,14 +246,15 @@ CREATE TEMP VIEW ""syscolumns"" AS SELECT object_id AS id, name, column_id AS co
             throw new SqlError(3902, "The COMMIT TRANSACTION request has no corresponding BEGIN TRANSACTION.");
         }
         TranCount--;
-        if (TranCount == 0 && InSqliteTran) Raw(Conn(), "COMMIT");
+        if (TranCount == 0 && InSqliteTran) { Raw(Conn(), "COMMIT"); EndWrites(); }
     }
 
     public void RollbackTran(bool fromClient = true)
     {
         if (TranCount == 0 && !fromClient) throw new SqlError(3903, "The ROLLBACK TRANSACTION request has no corresponding BEGIN TRANSACTION.");
-        TranCount = 0;
+        TranCount = 0; host = null;
         if (InSqliteTran) Raw(Conn(), "ROLLBACK");
+        EndWrites();
         tableInfo.Clear();
     }
 

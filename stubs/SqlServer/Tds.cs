@@ -170,14 +170,15 @@ class TdsConnection : IOutput
                 busy = true; session.Cancelled = false;
                 try
                 {
-                    switch (type)
-                    {
-                        case 0x01: Batch(data); break;
-                        case 0x03: Rpc(data); break;
-                        case 0x0E: TransMgr(data); break;
-                        case 0x07: session.BulkLoad(data, this); break;
-                        default: throw new SqlError(50000, $"Unsupported TDS message type {type}.");
-                    }
+                    lock (session.Host())
+                        switch (type)
+                        {
+                            case 0x01: Batch(data); break;
+                            case 0x03: Rpc(data); break;
+                            case 0x0E: TransMgr(data); break;
+                            case 0x07: session.BulkLoad(data, this); break;
+                            default: throw new SqlError(50000, $"Unsupported TDS message type {type}.");
+                        }
                 }
                 catch (Exception e) when (attention) { if (server.Log) Console.Error.WriteLine("[attention] " + e.Message); }
                 catch (SqlError e) { WriteError(e.Number, e.Class, e.Message); FlushDone(true, 0x02); }

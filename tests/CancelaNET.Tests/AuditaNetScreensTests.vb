@@ -2,6 +2,10 @@ Imports CancelaNETWinForms.Classes
 Imports CancelaNETWinForms.Forms
 Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Facturak
+Imports LORVAVEX.MINETRA.Satelites.AuditaNET.Core.BusinessLayer
+Imports LORVAVEX.MINETRA.Satelites.CancelaNET.Classes
+Imports LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer
 Imports Xunit
 
 ''' <summary>The jobs on AuditaNET's CFDIs (book gMaestraSAT), on a project where the table check (CHK) ran.</summary>
@@ -63,6 +67,23 @@ Public Class AuditaNetScreensTests
             End Using
         End Using
         Assert.Equal(march.OrderBy(Function(u) u), table.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("UUID"))).OrderBy(Function(u) u))
+    End Sub
+
+    ''' <summary>PCANC's cancel (CLS_Cancelaciones.CancelaCFDI): the PAC cancels the invoice, and the request is recorded with a CANC folio while the transaction holds the series.</summary>
+    <Fact>
+    Public Sub CancelaCfdiCancelsAtThePacAndRecordsTheCancellation()
+        Dim uuid As String = AddInvoice("Junio", 116)
+        project.AddCfdi(uuid, Project.Rfc, "XAXX010101000", 116, "Cancelable sin aceptación")
+        project.SetDocument("eFact_GeneralConfig", "CFDIEnProduccion", True, "PSECFDI", CInt(CLS_GeneralConfigInfo.ePSECFDI.InvoiceOne))
+        project.SetDocument("eFact_ConfiguracionPAC", "PAC", "InvoiceOne", "UsuarioPAC", "cuenta", "PasswordPAC", "secreto")
+        project.SetDocument("eFact_Certificates", "SerialNumber", "30001000000500003416", "ValidFrom", Today.AddDays(-10), "ValidTo", Today.AddDays(20), "Active", 1)
+        Dim cfdi = New CLS_gMaestraSAT_BAL().GetCFDIByUUID(uuid)
+
+        Assert.True(New CLS_Cancelaciones().CancelaCFDI(cfdi, "02", "", "F-1", "Error en el precio"))
+
+        Assert.Contains(uuid, project.PacLog())
+        Dim record = New CLS_FacturasCancelacion_BAL().GetCancelacionInfo(uuid)
+        Assert.Equal("CANC", record.Details.Single().FolioSerie_)
     End Sub
 
 End Class
