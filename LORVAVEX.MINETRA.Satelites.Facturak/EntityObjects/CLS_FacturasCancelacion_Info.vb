@@ -130,6 +130,10 @@ Namespace EntityObjects
         Public Property FolioSustitucion As String = String.Empty
         Public Property AcuseCancelacionSolicitud As String = String.Empty
         Public Property AcuseCancelacionFinal As String = String.Empty
+        Public Property MotivoCancelacionSAT As String = String.Empty
+        Public Property UUIDSustitucionSAT As String = String.Empty
+        Public Property FolioCancelacionERP As String = String.Empty
+        Public Property MotivoCancelacionERP As String = String.Empty
         Public Property Details As List(Of DetailsInfo)
 
     End Class

@@ -83,7 +83,7 @@ Public Class AuditaNetScreensTests
 
         Assert.Contains(uuid, project.PacLog())
         Dim record = New CLS_FacturasCancelacion_BAL().GetCancelacionInfo(uuid)
-        Assert.Equal("CANC", record.Details.Single().FolioSerie_)
+        Assert.Equal({"CANC", "F-1", "Error en el precio"}, {record.Details.Single().FolioSerie_, record.FolioCancelacionERP, record.MotivoCancelacionERP})
     End Sub
 
 End Class
