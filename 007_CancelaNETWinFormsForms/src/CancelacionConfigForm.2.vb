@@ -55,6 +55,7 @@ Partial Public Class CancelacionConfigForm
                         .RFC = RFCTextEdit.Text,
                         .ProjectId = CInt(IdProjectLookUpEdit.Text)
                     })
+                ProjectsGridControl.RefreshDataSource()
 
                 ' Clears both inputs and collapses the entry panel, so the next Add starts empty.
                 DisableControls()

@@ -88,6 +88,42 @@ Public Class CancelaNETFormsTests
         Assert.Equal(7, saved.Attemps)
     End Sub
 
+    ''' <summary>CFGA: each company added with Aceptar is listed at once, the selected one is the one removed, and Guardar keeps the other.</summary>
+    <Fact>
+    Public Sub CancelacionConfigFormListsTheAddedCompaniesAndRemovesTheSelectedOne()
+        Dim fileName As String = "CancelacionConfig_1.xml"
+        File.Delete(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, fileName))
+        ' The project lookup offers the projects of Projects.sys.
+        Dim projectsFile As String = New LORVAVEX.MINETRA.CoreFoundation.Chk_Net.BusinessLayer.CLS_Project().FilePath
+        Dim projects = {1, 2}.Select(Function(id) New LORVAVEX.MINETRA.CoreFoundation.CHK_NET.EntityObjects.CLS_ProjectInfo With {.Id = id, .ConfigurationName = "Empresa " & id}).ToList()
+        Using stream = File.Create(projectsFile)
+            Call New Xml.Serialization.XmlSerializer(projects.GetType(), New Xml.Serialization.XmlRootAttribute("Projects")).Serialize(stream, projects)
+        End Using
+        Try
+            Using dialogs As New Dialogs(DialogResult.OK)
+                Using form As New CancelacionConfigForm()
+                    form.Show()
+                    Item(Of DevExpress.XtraTab.XtraTabControl)(form, "XtraTabControl1").SelectedTabPage = Item(Of DevExpress.XtraTab.XtraTabPage)(form, "XtraTabPage2")
+                    Dim view = Item(Of DevExpress.XtraGrid.Views.Grid.GridView)(form, "ProjectsGridView")
+                    For Each company In {("AAA010101AAA", 1), ("BBB020202BBB", 2)}
+                        Item(Of Button)(form, "AddProjectSimpleButton").PerformClick()
+                        Item(Of DevExpress.XtraEditors.TextEdit)(form, "RFCTextEdit").Text = company.Item1
+                        Item(Of DevExpress.XtraEditors.LookUpEdit)(form, "IdProjectLookUpEdit").EditValue = company.Item2
+                        Item(Of Button)(form, "OkSimpleButton").PerformClick()
+                    Next
+                    Assert.Equal(2, view.RowCount)
+                    view.FocusedRowHandle = 1
+                    Item(Of Button)(form, "RemoveProjectSimpleButton").PerformClick()
+                    Item(Of DevExpress.XtraEditors.TextEdit)(form, "AdminEmailTextEdit").Text = "admin@correo.example"
+                    Click(form, "GuardarBarButtonItem")
+                End Using
+            End Using
+        Finally
+            File.Delete(projectsFile)
+        End Try
+        Assert.Equal({"AAA010101AAA"}, CLS_CancelacionConfig_Info.LoadFromFile(fileName).ProjectsConfig.Select(Function(p) p.RFC))
+    End Sub
+
     ''' <summary>PCAN 0 / CancelacionForm: the requests still in process of that type load into the grid; answered ones stay out.</summary>
     <Fact>
     Public Sub PendingListPcanLoadsThePendingRequestsIntoItsGrid()
