@@ -97,10 +97,10 @@ namespace LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
 
                 // RFC is limited to 30 characters and RazonSocial to 255. A longer source value
                 // makes the insert fail instead of being cut.
-                sb.AppendLine("create table ##Results (RFC nvarchar(30), RazonSocial nvarchar(255), Iva float,Subtotal float, Descuento float, Total float)");
+                sb.AppendLine("create table #Results (RFC nvarchar(30), RazonSocial nvarchar(255), Iva float,Subtotal float, Descuento float, Total float)");
                 sb.AppendLine("");
 
-                sb.AppendLine("insert into ##Results (RFC, RazonSocial, Iva, Subtotal, Descuento, Total)");
+                sb.AppendLine("insert into #Results (RFC, RazonSocial, Iva, Subtotal, Descuento, Total)");
                 // These columns are not prefixed with GM, so they must exist in only one of the
                 // two joined tables, or the query will not compile.
                 sb.AppendLine($"select {FieldMaestra.RFCReceptor} as RFC, {FieldMaestra.RazonSocialReceptor} as RazonSocial, ");
@@ -144,7 +144,7 @@ namespace LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
                 // This second pass takes the 'egreso' documents and negates every amount, so
                 // summing by RFC subtracts credit notes from sales. For example, 1000 invoiced and
                 // 200 credited gives a net Total of 800.
-                sb.AppendLine("insert into ##Results (RFC, RazonSocial, Iva, Subtotal, Descuento, Total)");
+                sb.AppendLine("insert into #Results (RFC, RazonSocial, Iva, Subtotal, Descuento, Total)");
                 sb.AppendLine($"select {FieldMaestra.RFCReceptor} as RFC, {FieldMaestra.RazonSocialReceptor} as RazonSocial, ");
 
                 sb.AppendLine("case ");
@@ -176,20 +176,20 @@ namespace LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
 
                 sb.AppendLine("-- Vamos a guardar en una variable el subtotal total de los ingresos...");
                 sb.AppendLine("declare @SubTotal float");
-                sb.AppendLine("select @SubTotal = sum(isnull(subtotal, 0)) from ##Results ");
+                sb.AppendLine("select @SubTotal = sum(isnull(subtotal, 0)) from #Results ");
                 // Rows are grouped by both RFC and RazonSocial. One RFC stored under two spellings
                 // of its name therefore appears as two separate rows, each competing for the top
                 // 20.
                 sb.AppendLine("select Top 20 RFC, RazonSocial,Sum(isnull(Subtotal, 0)) as Subtotal,Sum(isnull(Iva, 0)) as Iva, Sum(isnull(Descuento, 0)) as Descuento, Sum(isnull(Total, 0)) as Total");
 
-                sb.AppendLine("from ##Results");
+                sb.AppendLine("from #Results");
                 sb.AppendLine("group by RFC, RazonSocial");
                 // The ranking uses the net Total after credit notes, so a customer with more
                 // credits than sales sorts to the bottom with a negative Total. Ties at the
                 // twentieth place are cut in no fixed order.
                 sb.AppendLine("order by Total desc");
                 sb.AppendLine("");
-                sb.AppendLine("drop table ##Results");
+                sb.AppendLine("drop table #Results");
                 sb.AppendLine("End");
 
                 // The script is a single batch. CREATE or ALTER PROCEDURE must be the first
@@ -286,10 +286,10 @@ namespace LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
                 sb.AppendLine("");
 
                 sb.AppendLine("SET NOCOUNT ON;");
-                sb.AppendLine("create table ##Results (RFC nvarchar(30), RazonSocial nvarchar(255), Iva float, Subtotal float, Descuento float, Total float)");
+                sb.AppendLine("create table #Results (RFC nvarchar(30), RazonSocial nvarchar(255), Iva float, Subtotal float, Descuento float, Total float)");
                 sb.AppendLine("");
 
-                sb.AppendLine("insert into ##Results(RFC, RazonSocial, Iva, Subtotal, Descuento, Total)");
+                sb.AppendLine("insert into #Results(RFC, RazonSocial, Iva, Subtotal, Descuento, Total)");
                 // The RFC and name come from the emisor columns here, because a supplier is the
                 // issuer of the invoices that are received.
                 sb.AppendLine($"select GM.{FieldMaestra.RFCEmisor} as RFC, GM.{FieldMaestra.RazonSocialEmisor} as RazonSocial,");
@@ -332,7 +332,7 @@ namespace LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
 
                 // Credit notes from suppliers are negated in the same way, so net purchases equal
                 // invoices minus credit notes.
-                sb.AppendLine("insert into ##Results(RFC, RazonSocial, Iva, Subtotal, Descuento, Total)");
+                sb.AppendLine("insert into #Results(RFC, RazonSocial, Iva, Subtotal, Descuento, Total)");
                 sb.AppendLine($"select GM.{FieldMaestra.RFCEmisor} as RFC, GM.{FieldMaestra.RazonSocialEmisor} as RazonSocial,");
 
                 sb.AppendLine("case");
@@ -363,30 +363,30 @@ namespace LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
                 sb.AppendLine("");
 
                 sb.AppendLine("declare @Total float");
-                sb.AppendLine("select @Total = sum(isnull(Total, 0)) from ##Results where Total >0");
+                sb.AppendLine("select @Total = sum(isnull(Total, 0)) from #Results where Total >0");
                 sb.AppendLine("");
 
-                sb.AppendLine("create table ##Results2 (RFC nvarchar(30),RazonSocial nvarchar(255),Iva float,Subtotal float,Total float,Participacion float,ParticipaAcum float,Clasificacion nvarchar(1))");
+                sb.AppendLine("create table #Results2 (RFC nvarchar(30),RazonSocial nvarchar(255),Iva float,Subtotal float,Total float,Participacion float,ParticipaAcum float,Clasificacion nvarchar(1))");
                 sb.AppendLine("");
 
-                sb.AppendLine("insert into ##Results2(RFC, Iva, Subtotal, Total,Participacion)");
+                sb.AppendLine("insert into #Results2(RFC, Iva, Subtotal, Total,Participacion)");
                 sb.AppendLine("select RFC, Sum(isnull(Iva, 0))as Iva,  Sum(isnull(Subtotal, 0)) as Subtotal,Sum(isnull(Total, 0))as Total,");
                 sb.AppendLine("Sum(isnull(Total, 0)) / @Total *100 as Participacion");
 
-                sb.AppendLine("from ##Results");
+                sb.AppendLine("from #Results");
                 sb.AppendLine("where Total >0");
                 sb.AppendLine("group by RFC");
                 sb.AppendLine("order by Total desc");
                 sb.AppendLine("");
-                // The top 20 is taken from ##Results with every row, negative ones included,
+                // The top 20 is taken from #Results with every row, negative ones included,
                 // grouped by RFC and name and ordered by net Total.
                 sb.AppendLine("select Top 20 RFC, RazonSocial,Sum(isnull(Subtotal,0)) as Subtotal, Sum(isnull(Iva,0)) as Iva, Sum(isnull(Descuento, 0)) as Descuento, Sum(isnull(Total,0)) as Total");
-                sb.AppendLine("from ##Results");
+                sb.AppendLine("from #Results");
                 sb.AppendLine("group by RFC, RazonSocial");
                 sb.AppendLine("order by Total desc");
                 sb.AppendLine("");
-                sb.AppendLine("drop table ##Results");
-                sb.AppendLine("drop table ##Results2");
+                sb.AppendLine("drop table #Results");
+                sb.AppendLine("drop table #Results2");
                 sb.AppendLine("end");
 
                 LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery(sb.ToString(), ConnectionString);
