@@ -32,11 +32,12 @@ namespace LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.DataLayer
 
         /// <summary>
         /// Runs a command and returns the affected row count; if Open or the command throws, the
-        /// connection and command are not disposed here.
+        /// connection is still disposed but the command is not.
         /// </summary>
         public int ExecuteNonQuery(String CommandText, String[] ParamNames, object[] ParamValues)
         {
-            SqlConnection Conn = new SqlConnection(this.ConnectionString);
+            using (SqlConnection Conn = new SqlConnection(this.ConnectionString))
+            {
             Conn.Open();
             SqlCommand Comm = new SqlCommand(CommandText, Conn);
             Comm.CommandTimeout = 120; // Dar más tiempo
@@ -55,11 +56,13 @@ namespace LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.DataLayer
                 Comm.Dispose();
             }
             return iRet;
+            }
         }
 
         public object ExecuteScalar(String CommandText, String[] ParamNames, object[] ParamValues)
         {
-            SqlConnection Conn = new SqlConnection(this.ConnectionString);
+            using (SqlConnection Conn = new SqlConnection(this.ConnectionString))
+            {
             Conn.Open();
             SqlCommand Comm = new SqlCommand(CommandText, Conn);
             // Scalar returns null when there are no rows and DBNull when the first column is NULL.
@@ -79,6 +82,7 @@ namespace LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.DataLayer
                 Comm.Dispose();
             }
             return oRet;
+            }
         }
 
         public DataTable ExecuteDatatable(String CommandText, String[] ParamNames, object[] ParamValues)
@@ -88,7 +92,8 @@ namespace LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.DataLayer
             SqlDataAdapter Adapt;
             DataTable Tablita = new DataTable();
 
-            Conn = new SqlConnection(this.ConnectionString);
+            using (Conn = new SqlConnection(this.ConnectionString))
+            {
             Conn.Open();
             Comm = new SqlCommand(CommandText, Conn);
             // Table reads get a longer timeout, 480 seconds, against 120 for the other commands.
@@ -119,6 +124,7 @@ namespace LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.DataLayer
                 Adapt.Dispose();
             }
 
+            }
             return Tablita;
 
         }
