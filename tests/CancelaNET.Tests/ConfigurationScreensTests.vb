@@ -33,6 +33,9 @@ Public Class ConfigurationScreensTests
             form.SaveButton.PerformClick()
             Assert.Equal("30001000000500003417", form.Grid.Rows.Cast(Of DataGridViewRow).Single().Cells("SerialNumber").Value)
             Assert.Equal("30001000000500003417", New CLS_Certificate_BAL().GetCertificadoActivo(Today).SerialNumber)
+            ' The encrypted key is stored as the extraction wrote it, byte for byte.
+            Assert.Equal(IO.File.ReadAllBytes(IO.Path.Combine(IO.Path.GetTempPath(), "keyconf_30001000000500003417.fkey")),
+                         New LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.DataLayer.CLS_Certificate_DAL().GetCertificadoFileFromDb(New CLS_Certificate_BAL().GetCertificadoActivo(Today)))
 
             form.Grid.CurrentCell = form.Grid.Rows(0).Cells("SerialNumber")
             form.DeleteButton.PerformClick()

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 
 using System.Data;
+using System.Globalization;
 using LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.EntityObjects;
 using LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.DataLayer;
 using LORVAVEX.PROCNASA;
@@ -116,9 +117,8 @@ namespace LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.DataLayer
                 String sTablename = Maestra.GetHeaderTableName(m_BookNamePrefix);
 
                 System.IO.FileStream fs = new System.IO.FileStream(CertificadoInfo.ResultKeyFile, System.IO.FileMode.Open, System.IO.FileAccess.Read);
-                // The buffer is one byte longer than the file, so the stored value carries an
-                // extra trailing zero byte; readers of this column see length + 1.
-                Byte[] bytes = new Byte[fs.Length + 1];
+                // The buffer has the same length as the file.
+                Byte[] bytes = new Byte[fs.Length];
                 // The return value of Read is overwritten below by the update's row count.
                 iRet = fs.Read(bytes, 0, bytes.Length);
                 fs.Close();
@@ -206,9 +206,9 @@ namespace LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.DataLayer
                 Maestra.ConnectionString = this.ConnectionString;
 
                 String sTablename = Maestra.GetHeaderTableName(m_BookNamePrefix);
-                // The date is embedded as month/day/year text, so the comparison relies on the
-                // server reading it in that order.
-                DataTable dtCertificados = SqlHelper.ExecuteDatatable(String.Format("select top 1 * from {0} where (num_doc>0) and ValidFrom < '{1}' and ValidTo > '{1}';", sTablename, InvoiceDate.ToString("MM/dd/yyyy HH:mm:ss")), this.ConnectionString);
+                // The date is embedded as ISO 8601 text, which the server reads the same way
+                // regardless of its date settings.
+                DataTable dtCertificados = SqlHelper.ExecuteDatatable(String.Format("select top 1 * from {0} where (num_doc>0) and ValidFrom < '{1}' and ValidTo > '{1}';", sTablename, InvoiceDate.ToString("yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture)), this.ConnectionString);
                 if (dtCertificados != null && dtCertificados.Rows.Count > 0)
                 {
                     DataRow dRow = dtCertificados.Rows[0];
@@ -354,8 +354,8 @@ namespace LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.DataLayer
         }
 
         /// <summary>
-        /// Returns the stored KeyConfigFile bytes, including the extra trailing byte added on
-        /// insert, or null when the row is missing or the column is NULL.
+        /// Returns the stored KeyConfigFile bytes, or null when the row is missing or the column
+        /// is NULL.
         /// </summary>
         public byte[] GetCertificadoFileFromDb(CLS_CertificadoInfo CertificadoInfo)
         {
