@@ -58,7 +58,7 @@ namespace LORVAVEX.MINETRA.Satelites.CertificatesSAT.Core.DataLayer.DBS
                 sCommand.AppendLine("end");
 
                 //EJECUTAR LA INSTRUCCION
-                SQLDisconectedSchema.ExecuteNonQuery(sCommand.ToString(), CONFIG.SystemConnectionString);
+                SQLDisconectedSchema.ExecuteNonQuery(sCommand.ToString(), ConnectionString);
 
             }
             catch (Exception ex)
