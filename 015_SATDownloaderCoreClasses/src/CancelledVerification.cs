@@ -274,6 +274,7 @@ namespace SATDownloaderCore.Classes
 
         private void InsertMetadata(MetadataInfo metainfo)
         {
+            var attachCancellationDate = metainfo.FechaProcesoCancelacion != DateTime.MinValue;
             var sqlQuery = $@"DECLARE @cve_bloq NUMERIC;
 							DECLARE @folio NUMERIC;
 
@@ -281,11 +282,11 @@ namespace SATDownloaderCore.Classes
 
 							INSERT INTO {_metadataTableName} (CVE_BLOQ, NUM_DOC, FHA_ALTA, USUARIO, UUID,
 							RFCEmisor, NombreEmisor, RFCReceptor, NombreReceptor, EfectoComprobante, Estatus,
-							FechaCertificacionSat, FechaEmision, FechaCancelacion, Monto)
+							FechaCertificacionSat, FechaEmision, {(attachCancellationDate ? "FechaCancelacion, " : "")}Monto)
 							VALUES (@cve_bloq, @folio, GETDATE(), 'DEMO', '{SQLFormatText(metainfo.UUID)}', '{SQLFormatText(metainfo.RFCEmisor)}', '{SQLFormatText(metainfo.NombreEmisor)}',
 							'{SQLFormatText(metainfo.RFCReceptor)}', '{SQLFormatText(metainfo.NombreReceptor)}', '{SQLFormatText(metainfo.EfectoComprobante)}','{SQLFormatText(metainfo.EstadoComprobante)}',
 							'{metainfo.FechaCertificacion:yyyy-MM-dd HH:mm:ss}', '{metainfo.FechaEmision:yyyy-MM-dd HH:mm:ss}', 
-							'{metainfo.FechaProcesoCancelacion:yyyy-MM-dd HH:mm:ss}', {metainfo.Total});
+							{(attachCancellationDate ? $"'{metainfo.FechaProcesoCancelacion:yyyy-MM-dd HH:mm:ss}', " : "")}{metainfo.Total});
 
 							SET @folio = @folio + 1;
 							UPDATE dbCONF_BLOQ SET FOL_ACT = @folio WHERE CVE_BLOQ = @cve_bloq";
@@ -307,7 +308,7 @@ namespace SATDownloaderCore.Classes
         private void Update(List<int> ids, MetadataInfo metainfo)
         {
             var sqlQuery = "UPDATE gMaestraSAT SET " +
-                $"FechaCancelacionSAT='{metainfo.FechaProcesoCancelacion:yyyy-MM-dd HH:mm:ss}', " +
+                (metainfo.FechaProcesoCancelacion != DateTime.MinValue ? $"FechaCancelacionSAT='{metainfo.FechaProcesoCancelacion:yyyy-MM-dd HH:mm:ss}', " : "") +
                 $"FechaCambioEstatusSAT='{DateTime.Now:yyyy-MM-dd HH:mm:ss}', " +
                 $"CanceladoSAT=1, InformacionSAT='Cancelado', EstatusSAT='Cancelado', " +
                 $"FHA_CAMBIO=getdate(), ULTIMOUSR='DEMO' WHERE NUM_DOC in ({string.Join(",", ids)})";
@@ -318,7 +319,7 @@ namespace SATDownloaderCore.Classes
         private void UpdateByUUID(List<string> uuids, MetadataInfo metainfo)
         {
             var sqlQuery = "UPDATE gMaestraSAT SET " +
-                $"FechaCancelacionSAT='{metainfo.FechaProcesoCancelacion:yyyy-MM-dd HH:mm:ss}', " +
+                (metainfo.FechaProcesoCancelacion != DateTime.MinValue ? $"FechaCancelacionSAT='{metainfo.FechaProcesoCancelacion:yyyy-MM-dd HH:mm:ss}', " : "") +
                 $"FechaCambioEstatusSAT='{DateTime.Now:yyyy-MM-dd HH:mm:ss}', " +
                 $"CanceladoSAT=1, InformacionSAT='Cancelado', EstatusSAT='Cancelado', " +
                 $"FHA_CAMBIO=getdate(), ULTIMOUSR='DEMO' WHERE UUIDSAT IN ({string.Join(",", uuids)})";
@@ -329,7 +330,7 @@ namespace SATDownloaderCore.Classes
         private void UpdateMetadata(string uuid, MetadataInfo metainfo)
         {
             var sqlQuery = $"UPDATE {_metadataTableName} SET " +
-                $"FechaCancelacion='{metainfo.FechaProcesoCancelacion:yyyy-MM-dd HH:mm:ss}', Estatus=0, " +
+                (metainfo.FechaProcesoCancelacion != DateTime.MinValue ? $"FechaCancelacion='{metainfo.FechaProcesoCancelacion:yyyy-MM-dd HH:mm:ss}', " : "") + "Estatus=0, " +
                 $"FHA_CAMBIO=getdate(), ULTIMOUSR='DEMO' WHERE UUID = '{SQLFormatText(uuid)}'";
 
             _sqlFunctions.ExecuteNonQuery(sqlQuery);
