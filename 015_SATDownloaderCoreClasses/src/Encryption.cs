@@ -94,7 +94,12 @@ namespace SATDownloaderCore.Classes
             var plainTextBytes = new byte[0];
             Array.Resize(ref plainTextBytes, cipherTextBytes.Length);
 
-            int decryptedByteCount = cryptoStream.Read(plainTextBytes, 0, plainTextBytes.Length);
+            int decryptedByteCount = 0;
+            int bytesRead;
+            while ((bytesRead = cryptoStream.Read(plainTextBytes, decryptedByteCount, plainTextBytes.Length - decryptedByteCount)) > 0)
+            {
+                decryptedByteCount += bytesRead;
+            }
             memoryStream.Close();
             cryptoStream.Close();
 
