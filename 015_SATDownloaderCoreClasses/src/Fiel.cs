@@ -108,7 +108,7 @@ namespace SATDownloaderCore.Classes
         }
         private void DownloadCer(string path)
         {
-            string query = "DECLARE @num_doc as int; DECLARE @cve_bloq as int; select @cve_bloq = CVE_BLOQ, @num_doc = NUM_DOC from Aud_FielTemporal; select FileData from dbFilesUploaded where Cve_Bloq = @cve_bloq and Enc_Det = @num_doc and Campo = 'RutaCertificado'";
+            string query = "DECLARE @num_doc as int; DECLARE @cve_bloq as int; select TOP 1 @cve_bloq = CVE_BLOQ, @num_doc = NUM_DOC from Aud_FielTemporal WHERE NUM_DOC > 0 order by NUM_DOC desc; select FileData from dbFilesUploaded where Cve_Bloq = @cve_bloq and Enc_Det = @num_doc and Campo = 'RutaCertificado'";
             var data = (byte[])_sqlFunctions.ExecuteScalar(query);
 
             string finalPath = _concatenateProjectId ? string.Format("{0}\\FIEL-{1}.cer", path, _projectId) : path + "\\FIEL.cer";
@@ -123,7 +123,7 @@ namespace SATDownloaderCore.Classes
 
         private void DownloadKey(string path)
         {
-            string query = "DECLARE @num_doc as int; DECLARE @cve_bloq as int; select @cve_bloq = CVE_BLOQ, @num_doc = NUM_DOC from Aud_FielTemporal; select FileData from dbFilesUploaded where Cve_Bloq = @cve_bloq and Enc_Det = @num_doc and Campo = 'RutaKey'";
+            string query = "DECLARE @num_doc as int; DECLARE @cve_bloq as int; select TOP 1 @cve_bloq = CVE_BLOQ, @num_doc = NUM_DOC from Aud_FielTemporal WHERE NUM_DOC > 0 order by NUM_DOC desc; select FileData from dbFilesUploaded where Cve_Bloq = @cve_bloq and Enc_Det = @num_doc and Campo = 'RutaKey'";
             var data = (byte[])_sqlFunctions.ExecuteScalar(query);
             string finalPath = _concatenateProjectId ? path + "\\FIEL-" + _projectId + ".key" : path + "\\FIEL.key";
 
