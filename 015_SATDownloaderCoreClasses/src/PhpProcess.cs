@@ -49,16 +49,20 @@ namespace SATDownloaderCore.Classes
             process.StartInfo.WorkingDirectory = _overwritePath ? _executionPath : Environment.CurrentDirectory;
             process.StartInfo.CreateNoWindow = true;
             process.Start();
-            string result = process.StandardOutput.ReadToEnd(); // Read the output
+            var result = process.StandardOutput.ReadToEndAsync(); // Read the output
 
             if (timeInMinutes > 0)
             {
-                process.WaitForExit(timeInMinutes * 60000);
-                return result;
+                if (!process.WaitForExit(timeInMinutes * 60000))
+                {
+                    process.Kill();
+                    return result.IsCompleted ? result.Result : string.Empty;
+                }
+                return result.Result;
             }
 
             process.WaitForExit();
-            return result;
+            return result.Result;
         }
 
 
@@ -88,7 +92,7 @@ namespace SATDownloaderCore.Classes
                 throw new Exception("Se requiere definir la ruta donde se recuperaran los archivos de la FIEL.");
             }
 
-            string parameters = phpFileExecuter + " " + "\"" + scriptToRun + "\" " + "\"" + startDate + "\" " + "\"" + endDate + "\" " + String.Format("{0} {1} ", emitidos, recibidos) + "\"" + RemoveQuotes(output) + "\" ";
+            string parameters = "\"" + phpFileExecuter + "\" " + "\"" + scriptToRun + "\" " + "\"" + startDate + "\" " + "\"" + endDate + "\" " + String.Format("{0} {1} ", emitidos, recibidos) + "\"" + RemoveQuotes(output) + "\" ";
 
             if (isCiecAuth)
             {
@@ -122,7 +126,7 @@ namespace SATDownloaderCore.Classes
                 VerifyFolder(outputPath);
             }
 
-            return String.Format("{0} \"{1}\" \"{2}\" {3} \"{4}\" \"{5}\" \"{6}\"", phpFileExecuter, scriptToRun, RemoveQuotes(uuidFile), isEmited ? 1 : 0, RemoveQuotes(outputPath), RemoveQuotes(rfc), RemoveQuotes(ciec));
+            return String.Format("\"{0}\" \"{1}\" \"{2}\" {3} \"{4}\" \"{5}\" \"{6}\"", phpFileExecuter, scriptToRun, RemoveQuotes(uuidFile), isEmited ? 1 : 0, RemoveQuotes(outputPath), RemoveQuotes(rfc), RemoveQuotes(ciec));
         }
 
 
@@ -145,7 +149,7 @@ namespace SATDownloaderCore.Classes
                 throw new Exception("Se requiere definir la ruta donde se recuperaran los archivos de la FIEL.");
             }
 
-            return String.Format("{0} \"{1}\" \"{2}\" {3} \"{4}\" \"{5}\"", phpFileExecuter, scriptToRun, RemoveQuotes(uuidFile), isEmited ? 1 : 0, RemoveQuotes(outputPath), RemoveQuotes(cerPath));
+            return String.Format("\"{0}\" \"{1}\" \"{2}\" {3} \"{4}\" \"{5}\"", phpFileExecuter, scriptToRun, RemoveQuotes(uuidFile), isEmited ? 1 : 0, RemoveQuotes(outputPath), RemoveQuotes(cerPath));
         }
 
         private void VerifyFolder(string path)
