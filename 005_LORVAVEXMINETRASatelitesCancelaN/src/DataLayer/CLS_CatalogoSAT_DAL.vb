@@ -125,7 +125,7 @@ Public Class CLS_CatalogoSAT_DAL
             'Obtener el nombre de la tabla encabezado del libro
             Dim sTableName As String = dbMaestraDAL.GetHeaderTableName(BookName)
             'Definir el objeto de conexion a la base de donde leera
-            Dim cn02 As New SqlConnection
+            Using cn02 As New SqlConnection
             If PROCNASA.DataAccess.SqlHelper.CHKConnections Is Nothing OrElse PROCNASA.DataAccess.SqlHelper.CHKConnections.ConnectionEbook Is Nothing Then
                 cn02.ConnectionString = NS_PROCN.GLOBAL.CONFIG.SystemConnectionString
                 cn02.Open()
@@ -137,6 +137,7 @@ Public Class CLS_CatalogoSAT_DAL
                 Dim sqlcmdDelete02 As New SqlCommand("Truncate table " & sTableName, PROCNASA.DataAccess.SqlHelper.CHKConnections.ConnectionEbook, PROCNASA.DataAccess.SqlHelper.CHKConnections.TransactionEbook)
                 sqlcmdDelete02.ExecuteNonQuery()
             End If
+            End Using
         Catch ex As Exception
             Throw New Exception(String.Format("TruncateBookTable; {0}", ex.Message))
         End Try
@@ -181,12 +182,12 @@ Public Class CLS_CatalogoSAT_DAL
                                     " WHERE CVE_BLOQ = " & oBlock
             'Lanzar la sentencia en modo transaccional
             If PROCNASA.DataAccess.SqlHelper.CHKConnections Is Nothing OrElse PROCNASA.DataAccess.SqlHelper.CHKConnections.ConnectionEbook Is Nothing Then
-                Dim cn02 As New SqlConnection
+                Using cn02 As New SqlConnection
                 cn02.ConnectionString = NS_PROCN.GLOBAL.CONFIG.SystemConnectionString
                 cn02.Open()
                 Dim cmd02 As New SqlCommand(sUpdate, cn02)
                 cmd02.ExecuteNonQuery()
-                cn02.Close()
+                End Using
             Else
                 Dim cmd02 As New SqlCommand(sUpdate, PROCNASA.DataAccess.SqlHelper.CHKConnections.ConnectionEbook, PROCNASA.DataAccess.SqlHelper.CHKConnections.TransactionEbook)
                 cmd02.ExecuteNonQuery()
