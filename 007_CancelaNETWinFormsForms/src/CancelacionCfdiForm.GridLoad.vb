@@ -1,4 +1,5 @@
-' Members that the first commit's CancelacionCfdiForm files call but none declares.
+' Members of CancelacionCfdiForm that its other pieces call: CreateAndLoadInProcessGrid, which
+' loads the pending client cancellations of every configured project into the grid.
 Partial Public Class CancelacionCfdiForm
 
     ''' <summary>
