@@ -1,6 +1,7 @@
 Imports LORVAVEX.PROCNASA.BackgroundTask
 
-' Members that the first commit's CancelacionFacturasForm files call but none declares.
+' Members of CancelacionFacturasForm that its other pieces call: AssingRowsMssgs, which gives
+' the overdue requests still in process their row message.
 Partial Public Class CancelacionFacturasForm
 
     ''' <summary>
