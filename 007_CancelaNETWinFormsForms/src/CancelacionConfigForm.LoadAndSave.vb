@@ -1,8 +1,9 @@
 Imports LORVAVEX.MINETRA.Satelites.CancelaNET.EntityObjects
 
-' The Load, "Guardar" and hour / company buttons' handlers that CancelacionConfigForm declares
-' (GuardarBarButtonItem, AgregarSimpleButton, QuitarHoraSimpleButton, RemoveProjectSimpleButton) but
-' the first commit does not hold, written from FillControls / ReadControls / FormIsValid beside them.
+' Members of CancelacionConfigForm that load and save its settings: the settings file name, the
+' Load handler and the handlers of the "Guardar", hour and company buttons (GuardarBarButtonItem,
+' AgregarSimpleButton, QuitarHoraSimpleButton, AddProjectSimpleButton, RemoveProjectSimpleButton).
+' They use FillControls, ReadControls and FormIsValid from the form's other pieces.
 Partial Public Class CancelacionConfigForm
 
     ''' <summary>The settings file of this project, as the monitors read it.</summary>
