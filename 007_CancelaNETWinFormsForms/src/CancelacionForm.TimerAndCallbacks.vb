@@ -3,9 +3,10 @@ Imports System.Threading
 Imports LORVAVEX.PROCNASA.BackgroundTask
 Imports LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer
 
-' Members that the first commit's CancelacionForm files call but none declares (Me.Name
-' xCNP180013). They are taken from 011's CancellationConsultForm, the older copy of this screen
-' (same Me.Name) that is not built: its multi-selection dialog ProvidersInvoicesForm is 007's
+' CancelacionForm's (Me.Name xCNP180013) logging, grid refresh timer, request-age calculation,
+' cancellation data sync, background-task callbacks and multi-selection response check. They
+' are taken from 011's CancellationConsultForm, the older copy of this screen (same Me.Name) that
+' is not built: its multi-selection dialog ProvidersInvoicesForm is 007's
 ' CancellationResponseForm, and 005's CLS_Execute.RunProcess takes the argument list (Nothing).
 Partial Public Class CancelacionForm
 
