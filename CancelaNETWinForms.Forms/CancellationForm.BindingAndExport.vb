@@ -3,7 +3,8 @@ Imports LORVAVEX.MINETRA.Satelites.CancelaNET.EntityObjects
 Imports LORVAVEX.PROCNASA.[GLOBAL]
 Imports LORVAVEX.PROCNASA.DataAccess
 
-' Grid-binding helpers for TryReloadData and TryRefreshData, and the voucher download and PDF export that the export-voucher buttons use.
+' Grid-binding helpers for TryReloadData and TryRefreshData, and the voucher download and PDF
+' export that the export-voucher buttons use.
 Partial Public Class CancellationForm
 
     ''' <summary>Binds a reloaded voucher list on the grid's thread (TryReloadData).</summary>
