@@ -222,7 +222,7 @@ Public Class CLS_Cancelacion_BAL
 			' The legend depends only on whether LastConsultedUUIDs has entries: Nothing or empty
 			' means a scheduled send.
 			If Not (LastConsultedUUIDs Is Nothing) AndAlso LastConsultedUUIDs.Count > 0 Then
-				vstr_Mensage = "Este correo se esta enviado por solicitud del UUID: [UUID]"
+				vstr_Mensage = String.Format("Este correo se esta enviado por solicitud del UUID: {0}", String.Join(", ", LastConsultedUUIDs))
 			Else
 				vstr_Mensage = "Este correo se esta enviado debido a un envio automático programado por el sistema"
 			End If
@@ -287,16 +287,16 @@ Public Class CLS_Cancelacion_BAL
 
 
 			If Not (LastConsultedUUIDs Is Nothing) AndAlso LastConsultedUUIDs.Count > 0 Then
-				vstr_Mensage = "Este correo se esta enviado por solicitud del UUID: [UUID]"
+				vstr_Mensage = String.Format("Este correo se esta enviado por solicitud del UUID: {0}", String.Join(", ", LastConsultedUUIDs))
 			Else
 				vstr_Mensage = "Este correo se esta enviado debido a un envio automático programado por el sistema"
 			End If
 
+			' [RAZONSOCIAL] becomes "[EMISOR]" first, so the next line turns it into the
+			' company name.
+			Email.Body = Email.Body.Replace("[RAZONSOCIAL]", vstr_Emisor)
 			Email.Body = Email.Body.Replace("[EMISOR]", compania.GetCompaniaInfo.RazonSocial)
 			Email.Body = Email.Body.Replace("[FECHA]", FormatDateTime(Date.Now, DateFormat.LongDate))
-			' Same order dependency as the other summary: [RAZONSOCIAL] becomes the literal text
-			' "[EMISOR]" because [EMISOR] was substituted one line earlier.
-			Email.Body = Email.Body.Replace("[RAZONSOCIAL]", vstr_Emisor)
 			Email.Body = Email.Body.Replace("[HORA]", Date.Now.ToLongTimeString)
 			Email.Body = Email.Body.Replace("[LEGEND]", vstr_Mensage)
 			Email.Body = Email.Body.Replace("[TABLA]", GetPlantilla(dt))
@@ -499,7 +499,7 @@ Public Class CLS_Cancelacion_BAL
 			Dim fechaSolicitud As String
 			Dim fecha As Date = Nothing
 
-			html.AppendLine("<div style = ''>")
+			html.AppendLine("<div style = ''><style>")
 			html.AppendLine(".tg1{margin-left:3.4rex; margin-top:3.4rex;border-collapse:collapse;border-spacing:0;}")
 			html.AppendLine(".tg1 td{border-color:black;border-style:solid;border-width:1px;font-family:Garamond, Times, serif;font-size:13px;overflow:hidden;padding:5px 2px;word-break:normal;}")
 			html.AppendLine(".tg1 th{border-color:black;border-style:solid;border-width:1px;font-family:Garamond, Times, serif;font-size:13px;font-weight:bold;overflow:hidden;padding:5px 2px;word-break:normal;}")
@@ -573,12 +573,12 @@ Public Class CLS_Cancelacion_BAL
 	Public Function GetPlantillaCancelacion(CancelacionInfo As CLS_FacturasCancelacion_Info) As String
 		Try
 			Dim strFechaSolicitud As String
-			If (Date.MinValue = CDate(CancelacionInfo.FechaEmision) Or String.IsNullOrWhiteSpace(CancelacionInfo.FechaEmision)) Then
+			If (String.IsNullOrWhiteSpace(CancelacionInfo.FechaEmision) OrElse Date.MinValue = CDate(CancelacionInfo.FechaEmision)) Then
 				strFechaSolicitud = String.Empty
 			Else
 				strFechaSolicitud = CDate(CancelacionInfo.FechaEmision).ToShortDateString.ToString
 			End If
-			Dim html As New StringBuilder("<div style = ''>")
+			Dim html As New StringBuilder("<div style = ''><style>")
 
 			html.AppendLine()
 			html.AppendLine(".tg3{margin-left:3.4rex; margin-top:3.4rex;border-collapse:collapse;border-spacing:0;}")
@@ -626,7 +626,7 @@ Public Class CLS_Cancelacion_BAL
 
 			For Each cancelacionInfo As CLS_FacturasCancelacion_Info In CancelacionesInfo
 
-				If (Date.MinValue = CDate(cancelacionInfo.FechaEmision) Or String.IsNullOrWhiteSpace(cancelacionInfo.FechaEmision)) Then
+				If (String.IsNullOrWhiteSpace(cancelacionInfo.FechaEmision) OrElse Date.MinValue = CDate(cancelacionInfo.FechaEmision)) Then
 					strFechaSolicitud = String.Empty
 				Else
 					strFechaSolicitud = CDate(cancelacionInfo.FechaEmision).ToShortDateString.ToString
@@ -802,7 +802,7 @@ Public Class CLS_Cancelacion_BAL
 						CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = ConfigSatelite.CancelaCFDI.eStep.SEARCHCFDI, .MssgGral = IIf(String.IsNullOrWhiteSpace(Mensaje), ConfigSatelite.CancelaCFDI.eStep.SEARCHCFDI.GetDescription, Mensaje), .MssgDet = CancelacionIN.UUID, .StrValue = [Enum].GetName(GetType(CLS_ComprobanteInfo.eEstatusCancelacion), CancelacionIN.EstatusCancelacion), .IntValue = ind})
 
 					Catch ex As Exception
-						CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = ConfigSatelite.CancelaCFDI.eStep.SEARCHCFDI, .MssgGral = String.Format("Ocurrió un inconveniente al enviar la solicitud '{0}'", ex.Message), .MssgDet = If(dtnewrow("Estatus de Cancelacion") = [Enum].GetName(GetType(CLS_ComprobanteInfo.eEstatusCancelacion), dtnewrow("Estatus de Cancelacion")), True, False), .IntValue = ind})
+						CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = ConfigSatelite.CancelaCFDI.eStep.SEARCHCFDI, .MssgGral = String.Format("Ocurrió un inconveniente al enviar la solicitud '{0}'", ex.Message), .MssgDet = If([Enum].IsDefined(GetType(CLS_ComprobanteInfo.eEstatusCancelacion), Convert.ToString(dtnewrow("Estatus de Cancelacion"))), True, False), .IntValue = ind})
 					Finally
 						' ind advances in Finally, so every row gets a number even when it fails.
 						' The numbering follows the grouped processing order, which need not match
@@ -812,10 +812,8 @@ Public Class CLS_Cancelacion_BAL
 				Next
 
 				CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = ConfigSatelite.CancelaCFDI.eStep.NOTICE, .MssgGral = "Enviando resumen de proceso por correo", .MssgDet = String.Empty})
-				' If no row in the group was answered, LCancelaLista is empty and this call
-				' throws. That throw is outside the per-row Try, so it reaches the outer Catch and
-				' the remaining supplier groups are not processed.
-				cbal.NotificarRespuestaMultipleAProveedorPlantilla(LCancelaLista, AceptacionSolicitudes)
+				' The summary is sent only when at least one row in the group was answered.
+				If (LCancelaLista.Count > 0) Then cbal.NotificarRespuestaMultipleAProveedorPlantilla(LCancelaLista, AceptacionSolicitudes)
 				LCancelaLista = New List(Of CLS_FacturasCancelacion_Info)
 			Next
 
@@ -1041,7 +1039,8 @@ Public Class CLS_Cancelacion_BAL
 			For Each cancelacion As CLS_FacturasCancelacion_Info In solicitudes
 				Try
 					CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = ConfigSatelite.CancelaCFDI.eStep.NOTICE, .MssgGral = "Respondiendo a solicitudes de cancelación", .MssgDet = "3, 5 segundos"})
-					Dim t1 As Task(Of CLS_FacturasCancelacion_Info) = ResponderSolicitudAsync(CallBack, cancelacion, True, CLS_FacturasCancelacion_Info.eTipoCancelacion.ReceptorAProveedor, String.Empty)
+					If String.IsNullOrWhiteSpace(cancelacion.MotivoCancelacion) Then cancelacion.MotivoCancelacion = motivo
+					Dim t1 As Task(Of CLS_FacturasCancelacion_Info) = ResponderSolicitudAsync(CallBack, cancelacion, True, CLS_FacturasCancelacion_Info.eTipoCancelacion.ReceptorAProveedor, email)
 					tasks.Add(t1)
 				Catch ex As Exception
 					Console.WriteLine(ex.Message)
@@ -1159,9 +1158,11 @@ Public Class CLS_Cancelacion_BAL
 		' several projects are configured or only one.
 		Dim pconfig As CancelacionConfigProjectsConfig = Config.ProjectsConfig.Find(Function(p) p.RFC = RFC)
 		If Not (pconfig Is Nothing) Then
-			' The Boolean result is not read here, so a project that cannot be loaded leaves
-			' CONFIG as it was.
-			ChangeConfig99Connection(pconfig.ProjectId)
+			' A project other than the current one that cannot be loaded raises an error, so no
+			' request is answered against the previous project.
+			If Not ChangeConfig99Connection(pconfig.ProjectId) AndAlso pconfig.ProjectId <> CONFIG.ProjectCode Then
+				Throw New Exception(String.Format("No se pudo cargar el proyecto configurado para el rfc '{0}'.", RFC))
+			End If
 		Else
 			If (Config.ProjectsConfig.Count > 1) Then
 				Throw New Exception(String.Format("El rfc '{0}' no se encuentra registrado para el envió automático de CFDIs.", RFC))
