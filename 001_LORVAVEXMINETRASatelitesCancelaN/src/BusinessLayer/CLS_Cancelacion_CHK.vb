@@ -162,12 +162,12 @@ Public Class CLS_Cancelacion_CHK
 			Dim secondLevelProcess = CreateMenuItem(menuBAL, menus, firstLevelId, "Proceso de Cancelaciones", String.Empty, GetAssemblyName)
 
 			Dim thirdLevelId = CreateMenuItem(menuBAL, menus, secondLevelProcess, "Cancelación de CFDI", String.Empty, GetAssemblyName)
-			menuBAL.CreateMenuOption(thirdLevelId, "Facturas de Venta", String.Empty, StringTable.Lookup(-115033843), StringTable.Lookup(-115033853), StringTable.Lookup(-115033746), Nothing, String.Empty, GetAssemblyName)
-			menuBAL.CreateMenuOption(thirdLevelId, "Comprobantes Recibidos", String.Empty, StringTable.Lookup(-115033843), StringTable.Lookup(-115033784), StringTable.Lookup(-115033773), Nothing, StringTable.Lookup(-115046752), GetAssemblyName)
-			menuBAL.CreateMenuOption(thirdLevelId, "Recibos de Nómina", String.Empty, StringTable.Lookup(-115033843), StringTable.Lookup(-115033784), StringTable.Lookup(-115046878), Nothing, StringTable.Lookup(-115046897), GetAssemblyName)
-			menuBAL.CreateMenuOption(thirdLevelId, "Proveedor de Timbres", String.Empty, StringTable.Lookup(-115033843), StringTable.Lookup(-115033784), StringTable.Lookup(-115046515), Nothing, String.Empty, GetAssemblyName)
-			menuBAL.CreateMenuOption(thirdLevelId, "Servicios gratuitos", String.Empty, StringTable.Lookup(-115033843), StringTable.Lookup(-115033784), StringTable.Lookup(-115046407), Nothing, String.Empty, GetAssemblyName)
-			menuBAL.CreateMenuOption(thirdLevelId, "Comprobantes cancelados", String.Empty, StringTable.Lookup(-115033843), StringTable.Lookup(-115033784), StringTable.Lookup(-115046615), Nothing, String.Empty, GetAssemblyName)
+			CreateMenuOption(menuBAL, menus, thirdLevelId, "Facturas de Venta", String.Empty, StringTable.Lookup(-115033843), StringTable.Lookup(-115033853), StringTable.Lookup(-115033746), Nothing, String.Empty, GetAssemblyName)
+			CreateMenuOption(menuBAL, menus, thirdLevelId, "Comprobantes Recibidos", String.Empty, StringTable.Lookup(-115033843), StringTable.Lookup(-115033784), StringTable.Lookup(-115033773), Nothing, StringTable.Lookup(-115046752), GetAssemblyName)
+			CreateMenuOption(menuBAL, menus, thirdLevelId, "Recibos de Nómina", String.Empty, StringTable.Lookup(-115033843), StringTable.Lookup(-115033784), StringTable.Lookup(-115046878), Nothing, StringTable.Lookup(-115046897), GetAssemblyName)
+			CreateMenuOption(menuBAL, menus, thirdLevelId, "Proveedor de Timbres", String.Empty, StringTable.Lookup(-115033843), StringTable.Lookup(-115033784), StringTable.Lookup(-115046515), Nothing, String.Empty, GetAssemblyName)
+			CreateMenuOption(menuBAL, menus, thirdLevelId, "Servicios gratuitos", String.Empty, StringTable.Lookup(-115033843), StringTable.Lookup(-115033784), StringTable.Lookup(-115046407), Nothing, String.Empty, GetAssemblyName)
+			CreateMenuOption(menuBAL, menus, thirdLevelId, "Comprobantes cancelados", String.Empty, StringTable.Lookup(-115033843), StringTable.Lookup(-115033784), StringTable.Lookup(-115046615), Nothing, String.Empty, GetAssemblyName)
 
 			secondLevelId = CreateMenuItem(menuBAL, menus, firstLevelId, "Reportes", String.Empty, GetAssemblyName)
 			thirdLevelId = CreateMenuItem(menuBAL, menus, secondLevelId, "CFD o CBB", String.Empty, GetAssemblyName)
