@@ -61,7 +61,7 @@ Public Class CLS_CancelacionConfig_Info
             Serializer.Serialize(writer, Me)
             ' Rewind so the reader starts from the first byte written.
             stream.Seek(0, SeekOrigin.Begin)
-            xmlDocument = New StreamReader(stream)
+            xmlDocument = New StreamReader(stream, encoding)
             Return xmlDocument.ReadToEnd()
         Finally
             If (Not xmlDocument Is Nothing) Then
@@ -154,7 +154,7 @@ Public Class CLS_CancelacionConfig_Info
 
             Dim xmlString As String = Serialize(encoding)
             ' False overwrites any existing file rather than appending to it.
-            writer = New StreamWriter(My.Application.Info.DirectoryPath & "\" & fileName, False, System.Text.Encoding.UTF8)
+            writer = New StreamWriter(My.Application.Info.DirectoryPath & "\" & fileName, False, encoding)
             writer.WriteLine(xmlString)
             writer.Close()
 
