@@ -16,11 +16,12 @@ Module SqlLogger
                 Dim SqlStr As String = "INSERT INTO Log (Fecha, Aplicacion, Modulo, Only_Message, Mensaje, Longitud) VALUES (GETDATE(), 'CancelaNET'"
                 SqlStr += String.Format(",'{0}','{1}'", ModuleName.Replace("'", "''"), Message.Replace("'", "''"))
 
-                ' Up to 4000, the row is inserted with an empty Mensaje and then filled by the
+                ' Up to 4000, the row is inserted with a one-off placeholder Mensaje and then filled by the
                 ' UPDATE. Longer entries record Longitud 500 and keep Mensaje empty.
                 If Length <= 4000 Then
-                    SqlStr += String.Format(",'',{0});", Length)
-                    SqlStr += String.Format("UPDATE Log SET Mensaje = '{1}' WHERE Modulo = '{0}' AND Longitud = {2} AND Mensaje = '';", ModuleName.Replace("'", "''"), Message.Replace("'", "''"), Length)
+                    SqlStr = "DECLARE @Marker nvarchar(36) = CONVERT(nvarchar(36), NEWID());" & SqlStr
+                    SqlStr += String.Format(",@Marker,{0});", Length)
+                    SqlStr += String.Format("UPDATE Log SET Mensaje = '{1}' WHERE Modulo = '{0}' AND Longitud = {2} AND Mensaje = @Marker;", ModuleName.Replace("'", "''"), Message.Replace("'", "''"), Length)
                 Else
                     SqlStr += ",'',500);"
                     SqlStr += String.Format("UPDATE Log SET Mensaje = '' WHERE Modulo = '{0}' AND Only_Message = '{1}' AND Longitud = 500;", ModuleName.Replace("'", "''"), Message.Replace("'", "''"))
