@@ -158,6 +158,7 @@ Public Class CLS_FacturaPreview
                         Using s As New System.IO.StreamWriter(New System.IO.MemoryStream)
                             s.Write(tReportText)
                             s.Flush()
+                            s.BaseStream.Position = 0
                             tRepHtml = DevExpress.XtraReports.UI.XtraReport.FromStream(s.BaseStream, True)
                             ' An empty watermark text leaves non-cancelled invoices unmarked.
                             tRepHtml.Watermark.Text = CStr(IIf(ComprobanteInfo.IsCancelled, "CANCELADO", ""))
@@ -369,6 +370,7 @@ Public Class CLS_FacturaPreview
                         Dim cfgI As CoreFoundation.Estuder.EntityObjects.CLS_EstuderConfigurationInfo = cfg.GetConfig
                         Dim repS As String
                         Dim rDoc As New CrystalDecisions.CrystalReports.Engine.ReportDocument
+                        Try
 
                         Dim ads As Data.DataSet = Nothing
                         Dim df As String = ""
@@ -438,6 +440,10 @@ Public Class CLS_FacturaPreview
                         End If
 
 
+                        Finally
+                            rDoc.Close()
+                            rDoc.Dispose()
+                        End Try
                     End If
 
                     ' Nothing opens while no PDF name is stored for the chosen book and Id.
