@@ -67,20 +67,23 @@ Public Class xFEC750010
 
             ' A random name keeps concurrent viewers from overwriting each other's temporary file
             ' in the shared directory.
-            _fileName = Path.GetRandomFileName
+            _fileName = Path.ChangeExtension(Path.GetRandomFileName, ".xml")
             _fileName = Path.Combine(gSystemConfig.TempDirectory, _fileName)
             _xml.Save(_fileName)
             webXmlBrowse.Navigate(_fileName)
-            ' A failed delete is ignored so the form still opens after a successful render.
-            Try
-                File.Delete(_fileName)
-            Catch ex As Exception
-            End Try
 
         Catch ex As Exception
             ' Any fetch, parse or save error is only reported, leaving the form open with an empty
             ' browser.
             MessageBox.Show(String.Concat(ex.Message, ""))
+        End Try
+    End Sub
+
+    Private Sub xFEC750010_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+        ' A failed delete is ignored so the form still closes.
+        Try
+            File.Delete(_fileName)
+        Catch ex As Exception
         End Try
     End Sub
 
@@ -118,9 +121,8 @@ Public Class xFEC750010
     ' Implementación especial por modificación en v4.0.0.2
     Public Sub ViewXML(ByVal xmlString As String)
         Try
-            Me.InitializeComponent()
             _xml = New System.Xml.XmlDocument
-            _xml.LoadXml(m_ComprobanteInfo.CFDXML.Trim())
+            _xml.LoadXml(xmlString.Trim())
             _fileName = Path.GetRandomFileName
             ' This depends on Load having already set TempDirectory and created the directory.
             _fileName = Path.Combine(gSystemConfig.TempDirectory, _fileName)
@@ -141,12 +143,13 @@ Public Class xFEC750010
                 If .ShowDialog() = Windows.Forms.DialogResult.OK Then
                     ' Parsing first makes malformed XML throw before anything is written to the
                     ' chosen file.
+                    Dim _text As String = If(String.IsNullOrEmpty(m_ComprobanteInfo.CFDXML), _xml.OuterXml, m_ComprobanteInfo.CFDXML.Trim())
                     _xml = New System.Xml.XmlDocument
-                    _xml.LoadXml(m_ComprobanteInfo.CFDXML.Trim())
+                    _xml.LoadXml(_text)
 
-                    ' The trimmed CFDXML text is written as UTF-8; GetBytes adds no byte order
-                    ' mark.
-                    Call CLS_FileAccess.WriteFile(.FileName, New System.Text.UTF8Encoding().GetBytes(m_ComprobanteInfo.CFDXML.Trim()))
+                    ' The trimmed CFDXML text, or the displayed XML when it is empty, is written as
+                    ' UTF-8; GetBytes adds no byte order mark.
+                    Call CLS_FileAccess.WriteFile(.FileName, New System.Text.UTF8Encoding().GetBytes(_text))
                     Call MessageBox.Show("Archivo XML guardado correctamente.", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
             End With
