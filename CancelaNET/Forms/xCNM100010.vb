@@ -64,6 +64,7 @@ Public Class xCNM100010
                 MessageBox.Show(String.Format("MonitorCancelacionesBarButtonItem_ItemClick: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Finally
                 If splashScreenManager1.IsSplashFormVisible Then splashScreenManager1.CloseWaitForm()
+                splashScreenManager1.Dispose()
                 SetProgramMessage(String.Empty)
                 Me.Cursor = Cursors.Default
                 bEnableEvents = True
@@ -91,6 +92,7 @@ Public Class xCNM100010
                 MessageBox.Show(String.Format("PendientesClientesBarButtonItem_ItemClick: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Finally
                 If splashScreenManager1.IsSplashFormVisible Then splashScreenManager1.CloseWaitForm()
+                splashScreenManager1.Dispose()
                 SetProgramMessage(String.Empty)
                 Me.Cursor = Cursors.Default
                 bEnableEvents = True
@@ -123,6 +125,7 @@ Public Class xCNM100010
                 MessageBox.Show(String.Format("PendientesProveedorBarButtonItem_ItemClick: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Finally
                 If splashScreenManager1.IsSplashFormVisible Then splashScreenManager1.CloseWaitForm()
+                splashScreenManager1.Dispose()
                 SetProgramMessage(String.Empty)
                 Me.Cursor = Cursors.Default
                 bEnableEvents = True
@@ -183,6 +186,7 @@ Public Class xCNM100010
                 SetProgramMessage(String.Empty)
                 Me.Cursor = Cursors.Default
                 bEnableEvents = True
+                splashScreenManager1.Dispose()
             End Try
         End If
     End Sub
@@ -214,6 +218,7 @@ Public Class xCNM100010
                 SetProgramMessage(String.Empty)
                 Me.Cursor = Cursors.Default
                 bEnableEvents = True
+                splashScreenManager1.Dispose()
             End Try
         End If
     End Sub
@@ -244,6 +249,7 @@ Public Class xCNM100010
                 SetProgramMessage(String.Empty)
                 Me.Cursor = Cursors.Default
                 bEnableEvents = True
+                splashScreenManager1.Dispose()
             End Try
         End If
     End Sub
@@ -273,6 +279,7 @@ Public Class xCNM100010
                 MessageBox.Show(String.Format("ReporteCanceladosBarButtonItem_ItemClick: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Finally
                 If splashScreenManager1.IsSplashFormVisible Then splashScreenManager1.CloseWaitForm()
+                splashScreenManager1.Dispose()
                 SetProgramMessage(String.Empty)
                 Me.Cursor = Cursors.Default
                 bEnableEvents = True
