@@ -137,9 +137,9 @@ Public Module MOD_Funciones
                 Try
                     Select Case CurrentModule
                         Case eCFDModules.Guardata
-                            ' This switches the global CONFIG. After the loop, CONFIG stays on the
-                            ' project of the last module tried.
-                            ChangeConfig99Connection(If(ProjectsIds IsNot Nothing AndAlso ProjectsIds.ContainsKey(eCFDModules.Guardata), ProjectsIds(eCFDModules.Guardata), ProjectCode))
+                            ' This switches the global CONFIG. After the loop, CONFIG is set back
+                            ' to the caller's original project.
+                            If Not ChangeConfig99Connection(If(ProjectsIds IsNot Nothing AndAlso ProjectsIds.ContainsKey(eCFDModules.Guardata), ProjectsIds(eCFDModules.Guardata), ProjectCode)) Then Throw New Exception("No fue posible cambiar la conexión del proyecto.")
                             ' A module is only searched when GetSatelliteAlert returns Nothing for
                             ' it.
                             If LORVAVEX.MINETRA.Satelites.Facturak.MOD_Funciones.GetSatelliteAlert(LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString, "Guardata") Is Nothing Then
@@ -175,7 +175,7 @@ Public Module MOD_Funciones
                             End If
 
                         Case eCFDModules.AuditaNet
-                            ChangeConfig99Connection(If(ProjectsIds IsNot Nothing AndAlso ProjectsIds.ContainsKey(eCFDModules.AuditaNet), ProjectsIds(eCFDModules.AuditaNet), ProjectCode))
+                            If Not ChangeConfig99Connection(If(ProjectsIds IsNot Nothing AndAlso ProjectsIds.ContainsKey(eCFDModules.AuditaNet), ProjectsIds(eCFDModules.AuditaNet), ProjectCode)) Then Throw New Exception("No fue posible cambiar la conexión del proyecto.")
                             ' AuditaNet is searched if the gMaestraSAT book exists, even when a
                             ' satellite alert is present.
                             If New CLS_Book().ChkifBookExists("gMaestraSAT") OrElse LORVAVEX.MINETRA.Satelites.Facturak.MOD_Funciones.GetSatelliteAlert(LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString, "AuditaNet") Is Nothing Then
@@ -211,7 +211,7 @@ Public Module MOD_Funciones
                             End If
 
                         Case eCFDModules.ValidaNet
-                            ChangeConfig99Connection(If(ProjectsIds IsNot Nothing AndAlso ProjectsIds.ContainsKey(eCFDModules.ValidaNet), ProjectsIds(eCFDModules.ValidaNet), ProjectCode))
+                            If Not ChangeConfig99Connection(If(ProjectsIds IsNot Nothing AndAlso ProjectsIds.ContainsKey(eCFDModules.ValidaNet), ProjectsIds(eCFDModules.ValidaNet), ProjectCode)) Then Throw New Exception("No fue posible cambiar la conexión del proyecto.")
                             If LORVAVEX.MINETRA.Satelites.Facturak.MOD_Funciones.GetSatelliteAlert(LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString, "ValidaNet") Is Nothing Then
                                 Dim bal As New CLS_ComprobanteBAL
                                 Dim CfdiInfo As CLS_ComprobanteInfo = Nothing
@@ -249,7 +249,7 @@ Public Module MOD_Funciones
                             End If
 
                         Case eCFDModules.Facturak
-                            ChangeConfig99Connection(If(ProjectsIds IsNot Nothing AndAlso ProjectsIds.ContainsKey(eCFDModules.Facturak), ProjectsIds(eCFDModules.Facturak), ProjectCode))
+                            If Not ChangeConfig99Connection(If(ProjectsIds IsNot Nothing AndAlso ProjectsIds.ContainsKey(eCFDModules.Facturak), ProjectsIds(eCFDModules.Facturak), ProjectCode)) Then Throw New Exception("No fue posible cambiar la conexión del proyecto.")
                             If LORVAVEX.MINETRA.Satelites.Facturak.MOD_Funciones.GetSatelliteAlert(LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString, "Facturak") Is Nothing Then
                                 Dim bal As New CLS_ComprobanteBAL
                                 Dim CfdiInfo As CLS_ComprobanteInfo = Nothing
@@ -284,6 +284,7 @@ Public Module MOD_Funciones
                     errores &= $"{vbCrLf}{CurrentModule}: {ex.Message}"
                 End Try
             Next
+            ChangeConfig99Connection(ProjectCode)
 
             ' Collected errors are shown even if a later module succeeded; the "not found" message
             ' appears only when no module threw.
