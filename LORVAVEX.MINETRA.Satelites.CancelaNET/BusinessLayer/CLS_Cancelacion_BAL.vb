@@ -521,7 +521,7 @@ Namespace BusinessLayer
                     PlantillaHTML.AppendLine(String.Format("    <td style='font-size:16px; font-family:arial ' width='46'>{0}</td>", TotalMonto.ToString("C")))
                     PlantillaHTML.AppendLine(String.Format("    <td style='font-size:16px; font-family:arial ' width='192'><p>{0}</p></td>", FechaEmision))
 
-                    PlantillaHTML.AppendLine(String.Format("    <td style='font-size:16px; font-family:arial ' width='192'>Comentario: {0}</td>", GetEstatusCancelacion(row("EstatusCancelacion"))))
+                    PlantillaHTML.AppendLine(String.Format("    <td style='font-size:16px; font-family:arial ' width='192'>Comentario: {0}</td>", GetEstatusCancelacion(DirectCast([Enum].Parse(GetType(CLS_ComprobanteInfo.eEstatusCancelacion), row("EstatusCancelacion").ToString(), True), CLS_ComprobanteInfo.eEstatusCancelacion))))
                     PlantillaHTML.AppendLine("  </tr>")
                 Next
                 PlantillaHTML.AppendLine("</table>")
@@ -932,8 +932,8 @@ Namespace BusinessLayer
                 Not String.IsNullOrWhiteSpace(ProveedorInfo.Email) AndAlso
                 ProveedorInfo.Email.Replace(" ", "") <> Email.Replace(" ", "") Then
                     Dim chars As Char() = New Char() {",", ";", " "}
-                    Dim sa1 As String() = ProveedorInfo.Email.Split(chars)
-                    Dim sa2 As String() = Email.Split(chars)
+                    Dim sa1 As String() = ProveedorInfo.Email.Split(chars, StringSplitOptions.RemoveEmptyEntries)
+                    Dim sa2 As String() = Email.Split(chars, StringSplitOptions.RemoveEmptyEntries)
                     Dim Mensaje As String = String.Empty
                     ' Every incoming address ends up in the result: it is added either as an equal
                     ' stored address or as one that differs. Stored addresses missing from the
@@ -941,10 +941,10 @@ Namespace BusinessLayer
                     ' "b;c".
                     For Each correo1 As String In sa1
                         For Each correo2 As String In sa2
-                            If correo1 = correo2 AndAlso Not Mensaje.IndexOf(correo1) >= 0 Then
+                            If correo1 = correo2 AndAlso Not Array.IndexOf(Mensaje.Split(";"c), correo1) >= 0 Then
                                 If Not String.IsNullOrWhiteSpace(Mensaje) Then Mensaje += ";"
                                 Mensaje += correo1
-                            ElseIf correo1 <> correo2 AndAlso Not Mensaje.IndexOf(correo2) >= 0 Then
+                            ElseIf correo1 <> correo2 AndAlso Not Array.IndexOf(Mensaje.Split(";"c), correo2) >= 0 Then
                                 If Not String.IsNullOrWhiteSpace(Mensaje) Then Mensaje += ";"
                                 Mensaje += correo2
                             End If
@@ -1089,9 +1089,11 @@ Namespace BusinessLayer
             ' RFC lookup is an exact, case-sensitive match against the configured projects.
             Dim ProjectInfo As CancelacionConfigProjectsConfig = CancelacionConfigInfo.ProjectsConfig.Find(Function(x) x.RFC = RFC)
             If ProjectInfo IsNot Nothing Then
-                ' The switch result is not checked here. ChangeConfig99Connection reports failure
-                ' only through its return value.
-                ChangeConfig99Connection(ProjectInfo.ProjectId)
+                ' ChangeConfig99Connection reports failure only through its return value, so a
+                ' failed switch away from the current project is raised here.
+                If Not ChangeConfig99Connection(ProjectInfo.ProjectId) AndAlso ProjectInfo.ProjectId <> CONFIG.ProjectCode Then
+                    Throw New Exception(String.Format("No se pudo cambiar la conexión al proyecto {0} del RFC: {1}.", ProjectInfo.ProjectId, RFC))
+                End If
                 Exit Sub
             End If
             ' With several projects configured, an unknown RFC means a missing mapping. With a
@@ -1129,12 +1131,14 @@ Namespace BusinessLayer
             Try
                 Dim stopWatch As New Stopwatch()
                 stopWatch.Start()
+                Dim ExistenErrores As Boolean = False
                 Dim ListadoTareas As New List(Of Task(Of CLS_FacturasCancelacion_Info))
 
                 For Each solicitud In solicitudes
                     Try
                         CallBack.FireEvent(New CLS_BackgroundResponseInfo() With {.StepCustom = "SHOWLOADING", .MssgGral = "Por favor espere un momento", .MssgDet = "Respondiendo solicitudes..."})
-                        Dim tarea As Task(Of CLS_FacturasCancelacion_Info) = RespuestaCancelacion_Task(CallBack, solicitud, True, CLS_FacturasCancelacion_Info.eTipoCancelacion.Pendiente)
+                        If String.IsNullOrWhiteSpace(solicitud.MotivoCancelacion) Then solicitud.MotivoCancelacion = motivo
+                        Dim tarea As Task(Of CLS_FacturasCancelacion_Info) = RespuestaCancelacion_Task(CallBack, solicitud, True, CLS_FacturasCancelacion_Info.eTipoCancelacion.Pendiente, email)
                         ListadoTareas.Add(tarea)
                     Catch ex As Exception
                         Console.WriteLine(ex.Message)
@@ -1145,6 +1149,10 @@ Namespace BusinessLayer
 
 
                 For Each respuesta In ListadoRespuestasTareas
+                    If respuesta Is Nothing Then
+                        ExistenErrores = True
+                        Continue For
+                    End If
                     Dim solicitudActual = solicitudes.Find(Function(x) x.UUID = respuesta.UUID)
                     If solicitudActual IsNot Nothing Then
                         CallBack.FireEvent(New CLS_BackgroundResponseInfo() With {.StepCustom = "REFRESHDATASOURCE"})
@@ -1159,7 +1167,7 @@ Namespace BusinessLayer
                 Console.WriteLine(stopWatch.Elapsed.Seconds)
 
 
-                CallBack.FireEvent(New CLS_BackgroundResponseInfo() With {.StepCustom = "FINISHED", .MssgGral = "Proceso Finalizado Correctamente"})
+                CallBack.FireEvent(New CLS_BackgroundResponseInfo() With {.StepCustom = "FINISHED", .MssgGral = If(ExistenErrores, "Proceso Finalizado", "Proceso Finalizado Correctamente")})
 
             Catch ex As Exception
                 CallBack.FireEvent(New CLS_BackgroundResponseInfo() With {.StepCustom = "ERROR", .MssgError = $"ReponderSolicitud: {ex.Message}"})
@@ -1173,8 +1181,12 @@ Namespace BusinessLayer
             ' Nothing in this Async function is awaited, so it runs synchronously. Each
             ' RespuestaCancelacion call finishes before the next request starts, and the returned
             ' task is already complete. The same request object is returned, carrying the statuses
-            ' set during the response.
-            RespuestaCancelacion(CallBack, CancelacionInfo, AceptacionCancelacion, TipoPendiente, email, True)
+            ' set during the response, or Nothing when the response returned an error message.
+            Dim MensajeError As String = RespuestaCancelacion(CallBack, CancelacionInfo, AceptacionCancelacion, TipoPendiente, email, True)
+            If Not String.IsNullOrWhiteSpace(MensajeError) Then
+                CallBack.FireEvent(New CLS_BackgroundResponseInfo() With {.StepCustom = "ERROR", .MssgError = String.Format("{0}: {1}", CancelacionInfo.UUID, MensajeError)})
+                Return Nothing
+            End If
             Return CancelacionInfo
         End Function
 
