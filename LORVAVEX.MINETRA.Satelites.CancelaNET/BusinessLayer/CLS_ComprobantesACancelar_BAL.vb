@@ -606,7 +606,7 @@ Public Class CLS_ComprobantesACancelar_BAL
                     ' outside that set is treated as new.
                     Dim row() As DataRow = BookDsCancelaciones.HeaderTable.Select(String.Format("{0}='{1}'", "UUID", canApen("FolioFiscal").ToString))
                     If row IsNot Nothing AndAlso row.Count > 0 Then
-                        row(0)("Total") = Double.Parse(If(Not String.IsNullOrWhiteSpace(row(0)("Total").ToString), canApen("Total").ToString, "0"), Globalization.NumberStyles.Currency)
+                        row(0)("Total") = Double.Parse(If(Not String.IsNullOrWhiteSpace(canApen("Total").ToString), canApen("Total").ToString, "0"), Globalization.NumberStyles.Currency)
                         row(0)("FechaSolicitudCancelacion") = Convert.ToDateTime(canApen("FechaSolicitudAceptacionoRechazo").ToString).ToString("yyyy-MM-dd HH:mm:ss")
                         row(0)("FechaSolicitud") = Convert.ToDateTime(canApen("FechaSolicitudAceptacionoRechazo").ToString).ToString("yyyy-MM-dd HH:mm:ss")
                         row(0)("MotivoSAT") = canApen("MotivoCancelacion")
