@@ -50,11 +50,12 @@ Namespace BusinessLayer
         ''' </summary>
         Public Sub InstallRedist()
             Dim redist_path As String = Path.Combine(CurrentDirectory, PhpScraperFolderName, "redist.exe")
-            Dim redistProcess = New Process
-            redistProcess.StartInfo.FileName = redist_path
-            redistProcess.StartInfo.Verb = "runas" 'Run as admin
-            redistProcess.Start()
-            redistProcess.WaitForExit()
+            Using redistProcess = New Process
+                redistProcess.StartInfo.FileName = redist_path
+                redistProcess.StartInfo.Verb = "runas" 'Run as admin
+                redistProcess.Start()
+                redistProcess.WaitForExit()
+            End Using
         End Sub
         Public Function DownloadCancellationRequests() As List(Of MetadataCancellationRequestInfo)
             Dim downloader = New Downloader(New SATDownloaderCore.Classes.Global() With {.EbookConnectionString = LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString})
