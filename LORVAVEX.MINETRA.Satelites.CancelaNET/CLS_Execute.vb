@@ -98,6 +98,7 @@ Public Class CLS_Execute
                         String.Format("{0}|{1}|{2}|||||||", 1, True, $"Cancelaciones pendientes: {TotalPendientes}."))
                 Case "CNCSA"
                     NotificarComprobantesSinAcuse()
+                    If Not String.IsNullOrEmpty(ErrorMessage) Then Throw New Exception(ErrorMessage)
                     Return GetResponseFromString(String.Format("{0}|{1}|{2}|||||||", 1, True,
                         "Verificación de comprobantes sin acuse finalizado correctamente."))
                 Case "CNAA"
@@ -355,7 +356,7 @@ Public Class CLS_Execute
         Try
             Dim year As Integer
 
-            If ParameterList Is Nothing OrElse ParameterList.Count = 0 Then
+            If ParameterList Is Nothing OrElse ParameterList.Count < 2 Then
                 Throw New Exception("No se recuperaron los parámetros necesarios")
             Else
                 year = Convert.ToInt32(ParameterList(1))
@@ -661,7 +662,11 @@ Public Class CLS_Execute
         Catch ex As Exception
             ErrorMessage = $"SyncDownloadUUID: {ex.Message}"
         Finally
-            If ParameterList IsNot Nothing AndAlso ParameterList.Count >= 1 Then ImportData(sat.CurrentProcess, sat.DownloadPath, True)
+            Try
+                If ParameterList IsNot Nothing AndAlso ParameterList.Count >= 1 Then ImportData(sat.CurrentProcess, sat.DownloadPath, True)
+            Catch ex As Exception
+                ErrorMessage = $"SyncDownloadUUID: {ex.Message}"
+            End Try
         End Try
     End Sub
 
@@ -760,7 +765,11 @@ Public Class CLS_Execute
         Catch ex As Exception
             ErrorMessage = $"SyncConsultationCancellation: {ex.Message}"
         Finally
-            ImportData(sat.CurrentProcess, sat.DownloadPath, True)
+            Try
+                ImportData(sat.CurrentProcess, sat.DownloadPath, True)
+            Catch ex As Exception
+                ErrorMessage = $"SyncConsultationCancellation: {ex.Message}"
+            End Try
         End Try
         ' Reached even after a failure, because the Catch above does not rethrow.
         ExistNewData = sat.NewData
