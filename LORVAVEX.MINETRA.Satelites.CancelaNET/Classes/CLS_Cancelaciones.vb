@@ -354,6 +354,10 @@ Namespace Classes
                     Throw New Exception(GetErrorMessagePAC(ex.Message.Replace("InvoiceOneCancelaCFDI: InvoiceOneCancelaCFDI: ", "")))
                 End Try
 
+                If cCFDIstatusInfo Is Nothing Then
+                    Throw New Exception($"No se obtuvo respuesta de cancelación del proveedor configurado: {ePSECFDI}")
+                End If
+
                 'Guardamos el estatus actual del comprobante
                 Dim cfdiStatus As CLS_CfdiStatusInfo = ConsultaEstatusCFDI(gMaestraInfo)
 
