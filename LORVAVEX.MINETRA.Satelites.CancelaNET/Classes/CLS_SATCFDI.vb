@@ -257,7 +257,7 @@ Namespace Classes
                         AddLog($"_finishedLoginProcess: {_finishedLoginProcess}")
                         SaveLog(_logText.ToString)
                         If Not _finishedLoginProcess Then
-                            ProcessFinished()
+                            If String.IsNullOrEmpty(ErrorMessage) Then ProcessError("No se pudo iniciar sesión en el portal.") Else ProcessFinished()
                         End If
                     End If
                     ' A TimeOut of zero or less waits with no bound.
@@ -548,14 +548,14 @@ Namespace Classes
         ''' <summary>
         ''' Builds one full-day window (0 to 86399 seconds, which is 23:59:59) per day. A day is
         ''' included only while its start is before EndDate. For example, InitialDate 1 Jan 00:00
-        ''' and EndDate 3 Jan 00:00 give 1 Jan and 2 Jan. Item1 carries InitialDate's time of day,
+        ''' and EndDate 3 Jan 00:00 give 1 Jan and 2 Jan. Item1 is the start of each day (midnight),
         ''' and the seconds are added to it later.
         ''' </summary>
         Private Sub GetDateRange()
             Try
                 Dim initDate As Date
                 Dim lastDate As Date
-                initDate = InitialDate
+                initDate = InitialDate.Date
                 lastDate = EndDate
                 DateTupleList = New List(Of Tuple(Of DateTime, Integer, Integer))
                 While initDate < lastDate
@@ -585,11 +585,11 @@ Namespace Classes
                 End If
                 If Not Directory.Exists(DownloadPath) Then Directory.CreateDirectory(DownloadPath)
 
-                If CurrentProcess = Process.InvoicesIssued Then
+                If CurrentProcess = Process.InvoicesIssued AndAlso Not DownloadPath.EndsWith("\\FacturasEmitidas") Then
                     DownloadPath = $"{DownloadPath}\\FacturasEmitidas"
                 End If
 
-                If CurrentProcess = Process.InvoicesReceived OrElse CurrentProcess = Process.ConsultationCancellation Then
+                If (CurrentProcess = Process.InvoicesReceived OrElse CurrentProcess = Process.ConsultationCancellation) AndAlso Not DownloadPath.EndsWith("\\FacturasRecibidas") Then
                     DownloadPath = $"{DownloadPath}\\FacturasRecibidas"
                 End If
 
@@ -983,7 +983,7 @@ Namespace Classes
                     If tBody Is Nothing Then
                         tBody = HideWebBrowser.Document.GetElementById(Controls.FacturasEmitidas.ResultadosCFDITable)?.GetElementsByTagName("tbody")?.Item(0)
                     End If
-                    If tBody.Children.Count = 2 Then
+                    If tBody IsNot Nothing AndAlso tBody.Children.Count = 2 Then
                         DownloadInvoicesFiles()
                         UUIDS.RemoveAt(0)
                     Else
@@ -1039,7 +1039,7 @@ Namespace Classes
                     If tBody Is Nothing Then
                         tBody = HideWebBrowser.Document.GetElementById(Controls.FacturasRecibidas.ResultadosCFDITable)?.GetElementsByTagName("tbody")?.Item(0)
                     End If
-                    If tBody.Children.Count = 2 Then
+                    If tBody IsNot Nothing AndAlso tBody.Children.Count = 2 Then
                         DownloadInvoicesFiles()
                         UUIDS.RemoveAt(0)
                     Else
