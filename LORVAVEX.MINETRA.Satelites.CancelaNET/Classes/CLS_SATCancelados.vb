@@ -885,7 +885,7 @@ Public Class CLS_SATCancelados
                         End If
                         Cancelacion.Total = Convert.ToDecimal(Tbody.Children(i)?.Children(9)?.InnerText?.Replace("$", ""))
                     Else
-                        If Not String.IsNullOrEmpty(Cancelacion.MotivoSAT) Then
+                        If String.IsNullOrEmpty(Cancelacion.MotivoSAT) Then
                             If Tbody.Children(i)?.Children.Count > 15 Then
                                 Cancelacion.MotivoSAT = GetMotiveKeyFromDescription(Tbody.Children(i)?.Children(15)?.InnerText, CancellationMotives)
                             End If
@@ -1138,8 +1138,8 @@ Public Class CLS_SATCancelados
                 For i As Integer = 0 To CancellationMotives.Rows.Count - 1
                     ' Matching is trimmed and case-insensitive, and the first match wins. An empty
                     ' description, an empty table or no match returns an empty string.
-                    If CancellationMotives(i)("Descripcion").ToString.ToUpper.Trim = Description.ToUpper.Trim Then
-                        Motive = CancellationMotives(i)("Clave")
+                    If CancellationMotives.Rows(i)("Descripcion").ToString.ToUpper.Trim = Description.ToUpper.Trim Then
+                        Motive = CancellationMotives.Rows(i)("Clave")
                         Exit For
                     End If
                 Next
