@@ -133,15 +133,19 @@ Public MustInherit Class CLS_SatWebBase
 
             HideWebBrowser.Document.InvokeScript("FirmaGenerica")
 
+            ' Blocks the calling thread for 5 seconds, then pumps pending messages until the
+            ' submitted page has finished loading, for at most one minute.
+            Threading.Thread.Sleep(5000)
+            Application.DoEvents()
+            Dim finishDate As DateTime = DateTime.Now.AddMinutes(1)
+            Do While HideWebBrowser.ReadyState <> System.Windows.Forms.WebBrowserReadyState.Complete AndAlso DateTime.Now < finishDate
+                Application.DoEvents()
+            Loop
+
             Dim divError As HtmlElement = HideWebBrowser.Document.GetElementById("divError")
             If divError IsNot Nothing AndAlso divError.OuterHtml.Contains("E.FIRMA está revocada") Then
                 Throw New Exception("No se puede acceder al aplicativo porque su E.FIRMA está revocada.")
             End If
-
-            ' Blocks the calling thread for 5 seconds, then pumps pending messages once so the
-            ' submitted page can start processing.
-            Threading.Thread.Sleep(5000)
-            Application.DoEvents()
 
             Console.WriteLine("Sesión iniciada correctamente")
         Catch ex As Exception
