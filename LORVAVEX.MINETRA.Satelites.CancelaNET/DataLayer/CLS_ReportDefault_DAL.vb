@@ -38,7 +38,7 @@ Public Class CLS_ReportDefault_DAL
 
             Return rslt
         Catch ex As Exception
-            Throw New Exception(String.Format($"Error en {ex.TargetSite.Module}/{ex.TargetSite.Name}: {ex.Message}"))
+            Throw New Exception($"Error en {ex.TargetSite.Module}/{ex.TargetSite.Name}: {ex.Message}")
         End Try
     End Function
     Public Function GetQueryVersion(query As String) As String
