@@ -25,7 +25,7 @@ Module MOD_Funciones
                 ' Above 4000, nvarchar's fixed limit, use nvarchar(max), whose length reads -1.
                 If NewLength <= 4000 Then
                     ' A missing column leaves @length null, so nothing is altered.
-                    SqlStr &= String.Format("if @length < {0} ", NewLength)
+                    SqlStr &= String.Format("if @length <> -1 and @length < {0} ", NewLength)
                     SqlStr &= String.Format("alter table {0} alter column {1} nvarchar({2}) ", TableIdentifier, ColumnIdentifier, NewLength)
                 Else
                     SqlStr &= "if @length <> -1 "
