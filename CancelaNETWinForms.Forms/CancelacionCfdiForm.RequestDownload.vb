@@ -196,6 +196,7 @@ Partial Public Class CancelacionCfdiForm
 
 #Region "EVENTS"
   Private Async Sub CancelacionCfdiForm_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+    Dim loadClosed As Boolean = False
     Try
 
       ImageSplash.Show("Espere un momento", "Cargado configuración...")
@@ -242,14 +243,15 @@ Partial Public Class CancelacionCfdiForm
       ImageSplash.Hide()
       If ProcessAuto Then
         BitProcessAutomatic(ex.Message)
+        loadClosed = True
         Close()
       Else
         MessageBox.Show(String.Format("xCNP180014_Load: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
       End If
     Finally
       ImageSplash.Hide()
-      ' This runs from Finally, so the query is also triggered after the load fails.
-      If ProcessAuto OrElse LongTimeSinceLastConsult() Then
+      ' This runs from Finally, so the query is also triggered after the load fails, unless the form was closed.
+      If Not loadClosed AndAlso (ProcessAuto OrElse LongTimeSinceLastConsult()) Then
         ConsultarPendientesBarButtonItem.PerformClick()
       End If
       EnableButtons(True)
