@@ -79,6 +79,7 @@ Public Class CancelacionComprobantesForm
                     If Not dtDataSource.Columns.Contains("EstatusCancelacion") Then dtDataSource.Columns.Add("EstatusCancelacion")
                     If Not dtDataSource.Columns.Contains("Observaciones") Then dtDataSource.Columns.Add("Observaciones")
                     If Not dtDataSource.Columns.Contains("IsValid") Then dtDataSource.Columns.Add("IsValid", GetType(Boolean))
+                    If Not dtDataSource.Columns.Contains("FolioSustitucion") Then dtDataSource.Columns.Add("FolioSustitucion")
 
                     'Validaciones
                     DataGridControl.DataSource = AttachValidationMessagesToTable(dtDataSource)
@@ -392,12 +393,18 @@ Public Class CancelacionComprobantesForm
     ''' </summary>
     Private Sub DataGridView_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles DataGridView.SelectionChanged
         Try
-            ' Only single-row additions are filtered. Other selection actions pass through
-            ' unchecked.
+            ' Single-row additions check the controller row. Bulk selections check every selected
+            ' data row.
             If e.Action = System.ComponentModel.CollectionChangeAction.Add Then
                 If Not DataGridView.GetRowCellValue(e.ControllerRow, "IsValid") Then
                     DataGridView.UnselectRow(e.ControllerRow)
                 End If
+            ElseIf e.Action = System.ComponentModel.CollectionChangeAction.Refresh Then
+                For Each introw In DataGridView.GetSelectedRows()
+                    If Not DataGridView.IsGroupRow(introw) AndAlso Equals(DataGridView.GetRowCellValue(introw, "IsValid"), False) Then
+                        DataGridView.UnselectRow(introw)
+                    End If
+                Next
             End If
         Catch ex As Exception
         End Try
