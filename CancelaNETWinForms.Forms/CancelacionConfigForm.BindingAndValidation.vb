@@ -123,6 +123,7 @@ Partial Public Class CancelacionConfigForm
                 MessageBox.Show($"ConfigEmailSimpleButton_Click: {ex.Message}", "Información",
                                 MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Finally
+                If frmSender IsNot Nothing Then frmSender.Dispose()
 
                 ' Runs in Finally so the status text, cursor and event flag are reset even after a
                 ' failure.
