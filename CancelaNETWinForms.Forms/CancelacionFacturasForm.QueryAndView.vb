@@ -148,6 +148,7 @@ Partial Public Class CancelacionFacturasForm
 
                                 ' isFacturak selects the business-layer routine. Otherwise the
                                 ' form's own routine is used with the same arguments.
+                                If Not uuidsByRFC.ContainsKey(ProjectConfig.RFC) Then Continue For
                                 If isFacturak Then
                                     CancelacionCFDIBAL.ConsultarRespuestasPendientesDeClientes(0, uuids, uuidsByRFC(ProjectConfig.RFC), True, Nothing)
                                 Else
@@ -211,7 +212,7 @@ Partial Public Class CancelacionFacturasForm
                     ' returns True from this check. Otherwise the project is only logged.
                     If DFSCancelacionDentroRango Then
                         LOG($"Iniciando Proceso de consulta. ProjectId:{ProjectConfig.ProjectId}  RFC: {ProjectConfig.RFC}")
-                        Dim proceso As New Process()
+                        Using proceso As New Process()
                         proceso.StartInfo.FileName = "CancelaNET.exe"
                         ' Arguments in order: quoted login, quoted password, the fixed token
                         ' PCAMWSCM, 1, the ProjectId, and 1 or 0 for unattended mode.
@@ -222,6 +223,7 @@ Partial Public Class CancelacionFacturasForm
                         ' This blocks the UI thread until the helper exits, so invoice completion
                         ' below only runs after the helper has finished.
                         proceso.WaitForExit()
+                        End Using
                         AutoCompletarInformacionComprobantes(CancelacionConfigInfo.GeneralConfig.DataSource)
                     Else
                         LOG($"Las fechas de Solicitud de Cancelacion del ProjectId{ProjectConfig.ProjectId} RFC{ProjectConfig.RFC} ")
