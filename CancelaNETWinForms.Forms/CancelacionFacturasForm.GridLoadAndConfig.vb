@@ -144,6 +144,9 @@ Partial Public Class CancelacionFacturasForm
             ' through BitProcessAutomatic and the form closes.
             If ProcessAuto Then
                 BitProcessAutomatic("Ocurrio un error:  SATWebBrowser_DocumentCompleted2:" + ex.Message)
+                If splash.IsSplashFormVisible Then
+                    splash.CloseWaitForm()
+                End If
                 Me.Close()
             Else
                 ' Error is not handled by the Select, so later page loads in this session do
@@ -152,9 +155,9 @@ Partial Public Class CancelacionFacturasForm
                 MessageBox.Show(String.Format("SATWebBrowser_DocumentCompleted2: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
         Finally
-            ' This also runs on the early Exit Sub and after an exception, so the wait form is
-            ' never left open.
-            If splash.IsSplashFormVisible Then
+            ' This also runs on the early Exit Sub and after an exception. The wait form stays
+            ' open only while the pending cancellations are being retrieved.
+            If splash.IsSplashFormVisible AndAlso CLS_SATProcess.CurrentStep <> CLS_SATProcess.SATStep.RecuperandoPendientes Then
                 splash.CloseWaitForm()
             End If
         End Try
