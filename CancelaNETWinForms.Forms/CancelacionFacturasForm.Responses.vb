@@ -234,6 +234,10 @@ Partial Public Class CancelacionFacturasForm
 
                         Dim genCfg = New CLS_GeneralConfigBAL
                         cGeneralConfig = genCfg.LoadGeneralConfiguracion()
+
+                        ' Updated only once the setup succeeds, so the next row with the same
+                        ' receiver skips the setup.
+                        lastRfcReceptor = rfcReceptor
                     End If
 
                     ' Any exception thrown for a row only marks that row through SETROWMESSAGE.
@@ -343,8 +347,8 @@ Partial Public Class CancelacionFacturasForm
 
                             cancelacionBAL.NotificarRespuestaAProveedor(facturaInfo, Not AceptarCancelacion, MensajeRespuesta)
                         Catch ex As Exception
-                            If String.IsNullOrWhiteSpace(mensaje) Then mensaje += ", "
-                            mensaje = String.Format("No fue posible notificar al proveedor: {0}", ex.Message)
+                            If Not String.IsNullOrWhiteSpace(mensaje) Then mensaje += ", "
+                            mensaje += String.Format("No fue posible notificar al proveedor: {0}", ex.Message)
                         End Try
                     End If
 
@@ -352,10 +356,6 @@ Partial Public Class CancelacionFacturasForm
                     Callback.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "UPDATEROW", .Obj = factura, .StrValue = mensaje, .IntValue = facturaInfo.EstatusCancelacion})
                 Catch ex As Exception
                     Callback.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "SETROWMESSAGE", .Obj = factura, .StrValue = ex.Message})
-                Finally
-                    ' Updated even when the row fails, so the next row with the same receiver
-                    ' skips the setup.
-                    lastRfcReceptor = rfcReceptor
                 End Try
             Next
 
