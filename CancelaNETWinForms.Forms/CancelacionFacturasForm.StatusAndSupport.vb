@@ -105,7 +105,7 @@ Partial Public Class CancelacionFacturasForm
                 ComprobanteInfo.FolioCancelacion = CStr(Folio)
                 ' Enum.TryParse writes the enum default when PAC does not name an ePSECFDI member,
                 ' so PSECFDICAN is overwritten either way.
-                [Enum].TryParse(Of CLS_GeneralConfigInfo.ePSECFDI)(cancelacionFac.PAC, ComprobanteInfo.PSECFDICAN)
+                [Enum].TryParse(Of CLS_GeneralConfigInfo.ePSECFDI)(cancelacionFac?.PAC, ComprobanteInfo.PSECFDICAN)
             Else
                 ' Every consultation that does not end cancelled uses up a new CONS folio.
                 CurrentSerieInfo = m_SerieBAL.GetSerieFolio("CONS", 0, Transaction, False)
@@ -121,7 +121,7 @@ Partial Public Class CancelacionFacturasForm
                 .UUID_ = CancelacionInfo.UUID
                 .FolioSerie_ = CurrentSerieInfo.Serie
                 .FolioNumber_ = CStr(Folio)
-                [Enum].TryParse(Of CLS_GeneralConfigInfo.ePSECFDI)(cancelacionFac.PAC, .PSECFDI_)
+                [Enum].TryParse(Of CLS_GeneralConfigInfo.ePSECFDI)(cancelacionFac?.PAC, .PSECFDI_)
             End With
 
             If (CancelacionInfo.Details Is Nothing) Then
@@ -199,19 +199,27 @@ Partial Public Class CancelacionFacturasForm
                                                     gUsuario.Login, gUsuario.Password,
                                                     "ANED", ProjectID, UUIDS)
                 EnviarUUID = String.Empty
-                Dim myProcess As New Process()
-                myProcess.StartInfo.FileName = IO.Path.Combine(Application.StartupPath, "AuditaNET.exe")
-                myProcess.StartInfo.Arguments = parameters
-                myProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
-                myProcess.Start()
-                ' Blocks the calling thread until AuditaNET.exe exits.
-                myProcess.WaitForExit()
+                Using myProcess As New Process()
+                    myProcess.StartInfo.FileName = IO.Path.Combine(Application.StartupPath, "AuditaNET.exe")
+                    myProcess.StartInfo.Arguments = parameters
+                    myProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+                    myProcess.Start()
+                    ' Blocks the calling thread until AuditaNET.exe exits.
+                    myProcess.WaitForExit()
+                End Using
                 SplashDownloadUUID.Show("Espere un momento",
                                                 "Descarga Finalizada....")
                 SplashDownloadUUID.Hide()
             End If
         Catch ex As Exception
-
+            If SplashDownloadUUID IsNot Nothing Then
+                SplashDownloadUUID.Hide()
+            End If
+            If ProcessAuto Then
+                LOG($"EnviarUUIDAuditaNEt: {ex.Message}")
+            Else
+                MessageBox.Show($"EnviarUUIDAuditaNEt: {ex.Message}", "Información", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End If
         End Try
     End Function
 
@@ -345,7 +353,8 @@ Partial Public Class CancelacionFacturasForm
         Catch ex As Exception
 
             If ProcessAuto Then
-                LOG("Error loginSat() ")
+                LOG("Error loginSat() " & ex.Message)
+                Me.Close()
 
             Else
                 Throw New Exception("No se pudo iniciar sesión en SAT: " & ex.Message)
