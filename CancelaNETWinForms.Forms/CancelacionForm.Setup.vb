@@ -268,15 +268,15 @@ Partial Public Class CancelacionForm
     ''' </summary>
     Function TheRecordHasFieldsToFill(row As DataRow) As Boolean
 
-        If IsDBNull(row("UUID".ToUpper)) AndAlso String.IsNullOrWhiteSpace(row("UUID".ToUpper).ToString) Then
+        If IsDBNull(row("UUID".ToUpper)) OrElse String.IsNullOrWhiteSpace(row("UUID".ToUpper).ToString) Then
             Return True
-        ElseIf IsDBNull(row("RFCEmisor")) AndAlso String.IsNullOrWhiteSpace(row("RFCEmisor").ToString) Then
+        ElseIf IsDBNull(row("RFCEmisor")) OrElse String.IsNullOrWhiteSpace(row("RFCEmisor").ToString) Then
             Return True
-        ElseIf IsDBNull(row("EmisorRazonSocial")) AndAlso String.IsNullOrWhiteSpace(row("EmisorRazonSocial").ToString) Then
+        ElseIf IsDBNull(row("EmisorRazonSocial")) OrElse String.IsNullOrWhiteSpace(row("EmisorRazonSocial").ToString) Then
             Return True
-        ElseIf IsDBNull(row("RFCReceptor")) AndAlso String.IsNullOrWhiteSpace(row("RFCReceptor").ToString) Then
+        ElseIf IsDBNull(row("RFCReceptor")) OrElse String.IsNullOrWhiteSpace(row("RFCReceptor").ToString) Then
             Return True
-        ElseIf IsDBNull(row("ReceptorRazonSocial")) AndAlso String.IsNullOrWhiteSpace(row("ReceptorRazonSocial").ToString) Then
+        ElseIf IsDBNull(row("ReceptorRazonSocial")) OrElse String.IsNullOrWhiteSpace(row("ReceptorRazonSocial").ToString) Then
             Return True
         ElseIf IsDBNull(row("FechaEmision")) Then
             Return True
