@@ -123,11 +123,11 @@ Partial Public Class CancelacionForm
                     InstanceCancelacionCFDI(cCancelaBal)
                     Select Case TipoPendiente
                         Case eTipoCancelacion.Clientes
-                            ' A project whose RFC has no selected row makes this indexer throw
-                            ' KeyNotFoundException, which the per-project catch reports like a PAC
-                            ' error. For suppliers no selection is built, so the dictionary is
-                            ' empty when read here.
-                            cCancelaBal.ConsultarRespuestasPendientesDeClientes(0, ListaFacturas, ListByRFCEmisor(SingleProject.RFC), True, Nothing)
+                            ' A project whose RFC has no selected row is skipped. For suppliers
+                            ' no selection is built, so the dictionary is empty when read here.
+                            If ListByRFCEmisor.ContainsKey(SingleProject.RFC) Then
+                                cCancelaBal.ConsultarRespuestasPendientesDeClientes(0, ListaFacturas, ListByRFCEmisor(SingleProject.RFC), True, Nothing)
+                            End If
                         Case eTipoCancelacion.Proveedores
                             cCancelaBal.ConsultarRespuestasPendientesAProveedores(ListaFacturas, True)
                             ' With no DataSource, the business object completes the invoice data
