@@ -343,7 +343,7 @@ Partial Public Class CancelacionMonitorForm
                         InstanceCancelacionCFDI(auxCancelacionBAL)
                         Select Case TipoPendiente
                             Case LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.PorRespuesta_Clientes
-                                auxCancelacionBAL.ConsultarRespuestasPendientesDeClientes(0, LoadedUUIDs, UUIDs(itemProject.RFC), True, Nothing)
+                                If UUIDs.ContainsKey(itemProject.RFC) Then auxCancelacionBAL.ConsultarRespuestasPendientesDeClientes(0, LoadedUUIDs, UUIDs(itemProject.RFC), True, Nothing)
                             Case LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.PorRespuesta_Proveedores
                                 auxCancelacionBAL.ConsultarRespuestasPendientesAProveedores(LoadedUUIDs, True)
                                 If String.IsNullOrEmpty(CancelacionConfigInfo.GeneralConfig.DataSource) Then
@@ -391,7 +391,7 @@ Partial Public Class CancelacionMonitorForm
 
 
                             LOG(String.Format("Iniciando Proceso de consulta. ProjectId:{0}  RFC: {1}", itemProject.ProjectId, itemProject.RFC))
-                            Dim p As Process = New Process()
+                            Using p As Process = New Process()
                             ' Caret-escapes cmd.exe metacharacters so cmd passes them through
                             ' literally, for example a&b becomes a^&b. A null login or password
                             ' becomes an empty argument.
@@ -409,6 +409,7 @@ Partial Public Class CancelacionMonitorForm
                             ' Waiting makes the companies run one at a time, and autocompletion
                             ' starts only after that project's process has exited.
                             p.WaitForExit()
+                            End Using
                             AutoCompletarInformacionComprobantes(CancelacionConfigInfo.GeneralConfig.DataSource)
 
                         Else
