@@ -69,6 +69,7 @@ Partial Public Class CancelacionMonitorForm
 
                     currentRFCReceptor = row("RFCReceptor".ToUpper).ToString()
                     If currentRFCReceptor <> lastRFCReceptor Then
+                        lastRFCReceptor = String.Empty
                         ChangeConfig99ConnectionByRFC(currentRFCReceptor)
                         ComprobanteBAL = New CLS_ComprobanteBAL()
                         CancelacionBAL = New CLS_FacturasCancelacion_BAL()
@@ -77,6 +78,7 @@ Partial Public Class CancelacionMonitorForm
                         InstanceCancelacionCFDI(CancelacionCFDI)
                         gMaestraObservacionesBAL = New CLS_gMaestraObservaciones_BAL
                         GeneralConfigInfo = New CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
+                        lastRFCReceptor = currentRFCReceptor
                     End If
 
                     Dim ComprobanteInfo As CLS_FacturasCancelacion_Info = CancelacionBAL.GetEntityObject(row("NUM_DOC".ToUpper))
@@ -165,8 +167,6 @@ Partial Public Class CancelacionMonitorForm
                     Callback.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "UPDATEROW", .Obj = row, .StrValue = StrResponse, .IntValue = ComprobanteInfo.EstatusCancelacion})
                 Catch ex As Exception
                     Callback.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "SETROWMESSAGE", .Obj = row, .StrValue = ex.Message})
-                Finally
-                    lastRFCReceptor = currentRFCReceptor
                 End Try
             Next
 
@@ -208,7 +208,7 @@ Partial Public Class CancelacionMonitorForm
                 SplashDownloadUUID.Show("Espere un momento", $"Descargando Comprobantes.....")
                 Dim args As String = $"""{[GLOBAL].gUsuario.Login}"" ""{[GLOBAL].gUsuario.Password}"" {"ANED"} ""{ProjectID}"" ""{UUIDS}"""
                 EnviarUUID = String.Empty
-                Dim proceso As New Process
+                Using proceso As New Process
                 proceso.StartInfo.FileName = $"{Application.StartupPath}\{"AuditaNET.exe"}"
                 proceso.StartInfo.Arguments = args
                 proceso.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
@@ -216,6 +216,7 @@ Partial Public Class CancelacionMonitorForm
 
                 proceso.Start()
                 proceso.WaitForExit()
+                End Using
 
                 SplashDownloadUUID.Show("Espere un momento", $"Descarga Finalizada....")
                 SplashDownloadUUID.Hide()
@@ -223,6 +224,12 @@ Partial Public Class CancelacionMonitorForm
 
             End If
         Catch ex As Exception
+            If SplashDownloadUUID IsNot Nothing Then SplashDownloadUUID.Hide()
+            If ProcessAuto = True Then
+                LOG(String.Format("EnviarUUIDAuditaNEt: {0}", ex.Message))
+            Else
+                MessageBox.Show(String.Format("EnviarUUIDAuditaNEt: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End If
         End Try
     End Function
 
@@ -289,7 +296,7 @@ Partial Public Class CancelacionMonitorForm
                 attempLogin += 1
 
                 Dim error_free As Boolean = True
-                Dim loginForm As New SATProcess.SatLoginForm
+                Using loginForm As New SATProcess.SatLoginForm
 
                 loginForm.Size = New System.Drawing.Size(5, 5)
                 loginForm.AttemptLogin = attempLogin
@@ -300,7 +307,7 @@ Partial Public Class CancelacionMonitorForm
                 ElseIf loginForm.WebBrowserSAT Is Nothing Then
                     error_free = False
                 ElseIf loginForm.WebBrowserSAT IsNot Nothing Then
-                    If loginForm.WebBrowserSAT.Url.ToString() <> "https://portalcfdi.facturaelectronica.sat.gob.mx/" Then
+                    If loginForm.WebBrowserSAT.Url Is Nothing OrElse loginForm.WebBrowserSAT.Url.ToString() <> "https://portalcfdi.facturaelectronica.sat.gob.mx/" Then
                         error_free = False
                     End If
                 ElseIf loginForm.WebBrowserSAT IsNot Nothing AndAlso loginForm.WebBrowserSAT.Document IsNot Nothing AndAlso loginForm.WebBrowserSAT.Document.GetElementById("ctl00_MainContent_UpnlBusqueda") Is Nothing Then
@@ -321,6 +328,7 @@ Partial Public Class CancelacionMonitorForm
                 If error_free = True Then
                     flag = False
                 End If
+                End Using
 
             End While
 
