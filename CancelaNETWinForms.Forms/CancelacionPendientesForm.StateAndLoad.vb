@@ -240,15 +240,15 @@ Partial Public Class CancelacionPendientesForm
     ''' as missing only when DBNull. FolioSustitucion is required only when MotivoSAT is "01".
     ''' </summary>
     Function TheRecordHasFieldsToFill(row As DataRow) As Boolean
-        If IsDBNull(row("UUID".ToUpper)) AndAlso String.IsNullOrWhiteSpace(row("UUID".ToUpper).ToString) Then
+        If IsDBNull(row("UUID".ToUpper)) OrElse String.IsNullOrWhiteSpace(row("UUID".ToUpper).ToString) Then
             Return True
-        ElseIf IsDBNull(row("RFCEmisor")) AndAlso String.IsNullOrWhiteSpace(row("RFCEmisor").ToString) Then
+        ElseIf IsDBNull(row("RFCEmisor")) OrElse String.IsNullOrWhiteSpace(row("RFCEmisor").ToString) Then
             Return True
-        ElseIf IsDBNull(row("EmisorRazonSocial")) AndAlso String.IsNullOrWhiteSpace(row("EmisorRazonSocial").ToString) Then
+        ElseIf IsDBNull(row("EmisorRazonSocial")) OrElse String.IsNullOrWhiteSpace(row("EmisorRazonSocial").ToString) Then
             Return True
-        ElseIf IsDBNull(row("RFCReceptor")) AndAlso String.IsNullOrWhiteSpace(row("RFCReceptor").ToString) Then
+        ElseIf IsDBNull(row("RFCReceptor")) OrElse String.IsNullOrWhiteSpace(row("RFCReceptor").ToString) Then
             Return True
-        ElseIf IsDBNull(row("ReceptorRazonSocial")) AndAlso String.IsNullOrWhiteSpace(row("ReceptorRazonSocial").ToString) Then
+        ElseIf IsDBNull(row("ReceptorRazonSocial")) OrElse String.IsNullOrWhiteSpace(row("ReceptorRazonSocial").ToString) Then
             Return True
         ElseIf IsDBNull(row("FechaEmision")) Then
             Return True
@@ -256,11 +256,11 @@ Partial Public Class CancelacionPendientesForm
             Return True
         ElseIf IsDBNull(row("Total")) Then
             Return True
-        ElseIf IsDBNull(row("Estatus")) AndAlso String.IsNullOrWhiteSpace(row("Estatus").ToString) Then
+        ElseIf IsDBNull(row("Estatus")) OrElse String.IsNullOrWhiteSpace(row("Estatus").ToString) Then
             Return True
-        ElseIf IsDBNull(row("MotivoSAT")) AndAlso String.IsNullOrWhiteSpace(row("MotivoSAT").ToString) Then
+        ElseIf IsDBNull(row("MotivoSAT")) OrElse String.IsNullOrWhiteSpace(row("MotivoSAT").ToString) Then
             Return True
-        ElseIf row("MotivoSAT") = "01" AndAlso IsDBNull(row("FolioSustitucion")) AndAlso String.IsNullOrWhiteSpace(row("FolioSustitucion").ToString) Then
+        ElseIf row("MotivoSAT") = "01" AndAlso (IsDBNull(row("FolioSustitucion")) OrElse String.IsNullOrWhiteSpace(row("FolioSustitucion").ToString)) Then
             Return True
         Else
             Return False
