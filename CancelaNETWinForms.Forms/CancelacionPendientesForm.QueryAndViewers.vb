@@ -109,7 +109,7 @@ Partial Public Class CancelacionPendientesForm
                     Select Case TipoPendiente
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.eCancelacion
                             Dim Emisor As String = ProjectConfig.RFC
-                            CancelacionCFDI.ConsultarRespuestasPendientesDeClientes(0, UUIDSRevisados, PendientesARevisr(Emisor), True, Nothing)
+                            If PendientesARevisr.ContainsKey(Emisor) Then CancelacionCFDI.ConsultarRespuestasPendientesDeClientes(0, UUIDSRevisados, PendientesARevisr(Emisor), True, Nothing)
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.eSolicitudCancelar
                             CancelacionCFDI.ConsultarRespuestasPendientesAProveedores(UUIDSRevisados, True)
                             If String.IsNullOrEmpty(CancelacionConfigInfo.GeneralConfig.DataSource) Then
@@ -156,15 +156,16 @@ Partial Public Class CancelacionPendientesForm
 
                         LOG($"Iniciando Proceso de consulta. ProjectId:{ProjectConfig.ProjectId}  RFC: {ProjectConfig.RFC}")
 
-                        Dim NewProcess = New Process()
-                        NewProcess.StartInfo.FileName = "cmd.exe"
-                        NewProcess.StartInfo.Arguments = $"/CancelaNET.exe {gUsuario.Login} {gUsuario.Password} PCAMWSCM 1 {ProjectConfig.ProjectId} {If(ProcessAuto, 1, 0)} "
-                        NewProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
-                        NewProcess.Start()
+                        Using NewProcess As New Process()
+                            NewProcess.StartInfo.FileName = "cmd.exe"
+                            NewProcess.StartInfo.Arguments = $"/C CancelaNET.exe {gUsuario.Login} {gUsuario.Password} PCAMWSCM 1 {ProjectConfig.ProjectId} {If(ProcessAuto, 1, 0)} "
+                            NewProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+                            NewProcess.Start()
 
-                        BitProcessAutomatic($"Iniciando Proceso de consulta. ProjectId:{ProjectConfig.ProjectId}  RFC: {ProjectConfig.RFC}")
+                            BitProcessAutomatic($"Iniciando Proceso de consulta. ProjectId:{ProjectConfig.ProjectId}  RFC: {ProjectConfig.RFC}")
 
-                        NewProcess.WaitForExit()
+                            NewProcess.WaitForExit()
+                        End Using
                         AutoCompletarInformacionComprobantes(CancelacionConfigInfo.GeneralConfig.DataSource)
                     Else
                         LOG($"Las fechas de Solicitud de Cancelacion del ProjectId{ProjectConfig.ProjectId} RFC{ProjectConfig.RFC} ")
@@ -175,6 +176,7 @@ Partial Public Class CancelacionPendientesForm
                     If ProcessAuto Then
                         BitProcessAutomatic($"Ocurrio un conflicto. ProjectId:{ProjectConfig.ProjectId}  RFC: {ProjectConfig.RFC}  Error: {ex.Message}")
                         Close()
+                        Exit Sub
                     Else
                         MessageBox.Show($"Ocurrio un conflicto. ProjectId:{ProjectConfig.ProjectId}  RFC: {ProjectConfig.RFC}  Error: {ex.Message}", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     End If
