@@ -97,7 +97,9 @@ Partial Public Class CancelacionPendientesForm
     Private Sub ChangeConfig99ConnectionByRFC(RFC As String)
         Dim cp = CancelacionConfigInfo.ProjectsConfig.Find(Function(p) p.RFC = RFC)
         If (Not cp Is Nothing) Then
-            Call ChangeConfig99Connection(cp.ProjectId)
+            If Not ChangeConfig99Connection(cp.ProjectId) AndAlso CStr(cp.ProjectId) <> LORVAVEX.PROCNASA.GLOBAL.CONFIG.ProjectCode Then
+                Throw New Exception($"No fue posible cambiar la conexión al proyecto configurado con el RFC: {RFC}.")
+            End If
         Else
             ' With a single configured project, an unmatched RFC means the receipt belongs to
             ' another company. With several projects, it means the monitor XML lacks an entry. The
@@ -356,6 +358,7 @@ Partial Public Class CancelacionPendientesForm
                         InstanceCancelacionCFDI(BAL)
                         MaestraBAL = New LORVAVEX.MINETRA.Satelites.Facturak.Business.CLS_gMaestraObservaciones_BAL
                         GeneralConfig = New CLS_GeneralConfigBAL().LoadGeneralConfiguracion
+                        LastRfc = Rfc
                     End If
 
                     '@Section: Validaciones
@@ -474,11 +477,6 @@ Partial Public Class CancelacionPendientesForm
                   .Obj = ITM,
                   .StrValue = ex.Message
               })
-                Finally
-                    ' The RFC is recorded even when the switch above throws. Later rows with the
-                    ' same receiver then skip the switch and reuse the objects built for the
-                    ' previous receiver, which are still Nothing on the first group.
-                    LastRfc = Rfc
                 End Try
             Next
 
@@ -550,18 +548,23 @@ Partial Public Class CancelacionPendientesForm
                 ' space splits into several arguments. The UUID list has no spaces and stays one
                 ' argument.
                 Dim Argument = String.Format("{0} {1} {2} {3} {4}", LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login, LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password, "ANED", ProjectID, UUIDS)
-                ' The pending list is cleared before the tool runs, whether or not the download
-                ' later succeeds.
+                Using Proc1 As New Process With {.StartInfo = New ProcessStartInfo With {.FileName = String.Format("{0}\{1}", Application.StartupPath, "AuditaNET.exe"), .Arguments = Argument, .WindowStyle = ProcessWindowStyle.Hidden}}
+                    Proc1.Start()
+                    ' This blocks the calling thread until the external tool exits.
+                    Proc1.WaitForExit()
+                End Using
+                ' The pending list is cleared only after the tool has run.
                 EnviarUUID = String.Empty
-                Dim Proc1 As New Process With {.StartInfo = New ProcessStartInfo With {.FileName = String.Format("{0}\{1}", Application.StartupPath, "AuditaNET.exe"), .Arguments = Argument, .WindowStyle = ProcessWindowStyle.Hidden}}
-                Proc1.Start()
-                ' This blocks the calling thread until the external tool exits. Any exception is
-                ' swallowed.
-                Proc1.WaitForExit()
                 SplashDownloadUUID.Show("Espere un momento", "Descarga Finalizada....")
                 SplashDownloadUUID.Hide()
             End If
         Catch ex As Exception
+            If Not SplashDownloadUUID Is Nothing Then SplashDownloadUUID.Hide()
+            If ProcessAuto Then
+                LOG(String.Format("EnviarUUIDAuditaNEt: {0}", ex.Message))
+            Else
+                MessageBox.Show(String.Format("EnviarUUIDAuditaNEt: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            End If
         End Try
 
     End Function
