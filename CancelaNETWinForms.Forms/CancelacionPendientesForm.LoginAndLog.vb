@@ -92,7 +92,7 @@ Partial Public Class CancelacionPendientesForm
             While LoggedIn
                 AttemptCounter = AttemptCounter + 1
                 Dim IsLoggedIn As Boolean = True
-                Dim LoginForm As New SATProcess.SatLoginForm
+                Using LoginForm As New SATProcess.SatLoginForm
                 LoginForm.Size = New Size(5, 5)
                 LoginForm.AttemptLogin = AttemptCounter
                 LoginForm.ShowDialog()
@@ -104,7 +104,7 @@ Partial Public Class CancelacionPendientesForm
                 ElseIf LoginForm.WebBrowserSAT Is Nothing Then
                     IsLoggedIn = False
                 ElseIf LoginForm.WebBrowserSAT IsNot Nothing Then
-                    If LoginForm.WebBrowserSAT.Url.ToString() <> "https://portalcfdi.facturaelectronica.sat.gob.mx/" Then
+                    If LoginForm.WebBrowserSAT.Url Is Nothing OrElse LoginForm.WebBrowserSAT.Url.ToString() <> "https://portalcfdi.facturaelectronica.sat.gob.mx/" Then
                         IsLoggedIn = False
                     End If
                 End If
@@ -126,6 +126,7 @@ Partial Public Class CancelacionPendientesForm
                 If IsLoggedIn Then
                     LoggedIn = False
                 End If
+                End Using
             End While
 
             CheckForIllegalCrossThreadCalls = False
@@ -138,10 +139,11 @@ Partial Public Class CancelacionPendientesForm
                 SplashManager.CloseWaitForm()
             End If
         Catch ex As Exception
-            ' In automatic mode the error is only written to the log, so no exception escapes from
-            ' an unattended run.
+            ' In automatic mode the error is written to the log and the form closed, so no exception
+            ' escapes from an unattended run.
             If ProcessAuto Then
-                LOG("Error loginSat() ")
+                LOG(String.Format("Error loginSat() {0}", ex.Message))
+                Me.Close()
             Else
                 Throw New Exception(String.Format("No se pudo iniciar sesión en SAT: {0}", ex.Message))
             End If
