@@ -51,9 +51,12 @@ Partial Public Class CancellationForm
                 ' what gets restored after the loop.
                 Me.ProjectCode = CONFIG.ProjectCode
 
+                Try
                 For Each ProjectConfig In CancelacionConfigInfo.ProjectsConfig
 
-                    ChangeConfig99Connection(ProjectConfig.ProjectId)
+                    If (Not ChangeConfig99Connection(ProjectConfig.ProjectId)) AndAlso CStr(ProjectConfig.ProjectId) <> CONFIG.ProjectCode Then
+                        Throw New Exception(String.Format("No fue posible cambiar la conexión al proyecto: {0}", ProjectConfig.ProjectId))
+                    End If
 
                     Dim bal As New CLS_FacturasCancelacion_BAL
                     Dim olst_solicitud As New List(Of CLS_Facturas_Cancelacion_Info)
@@ -81,10 +84,12 @@ Partial Public Class CancellationForm
 
                 Next
 
+                Finally
                 ' Point the shared CONFIG connections back at the project that was active before
                 ' the loop, so later queries on this form do not run against the last project
                 ' visited.
                 ChangeConfig99Connection(Me.ProjectCode)
+                End Try
 
             End If
 
@@ -257,6 +262,7 @@ Partial Public Class CancellationForm
                         ' Download and open pdf file
                         Dim bytesToStr = System.Text.Encoding.Unicode.GetString(bytes)
                         Thread.Sleep(1000)
+                        System.IO.File.WriteAllBytes(voucher_name, bytes)
                         Progress("FORM_PDF", "Abriendo Comprobante Impreso")
                         Process.Start(voucher_name)
                         Progress("FORM_PDF", "Proceso finalizado")
@@ -396,10 +402,10 @@ Partial Public Class CancellationForm
     End Sub
 
     Private Sub FindBarButtonItem_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles FindBarButtonItem.ItemClick
+        ' bEnableEvents guards against re-entry while a background step or another handler is
+        ' running. Once past this check, the Finally block always sets it back to True.
+        If (Not bEnableEvents) Then Exit Sub
         Try
-            ' bEnableEvents guards against re-entry while a background step or another handler is
-            ' running. The Finally block always sets it back to True.
-            If (Not bEnableEvents) Then Exit Sub
             bEnableEvents = False
             Cursor = Cursors.WaitCursor
             If ComprobantesGridView.IsFindPanelVisible Then
