@@ -135,6 +135,7 @@ Partial Public Class CancellationForm
 
             Catch ex As Exception
                 MessageBox.Show($"PDFBarButtonItem_ItemClick: {ex.Message}", "Informacion", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                ChangeConfig99Connection(ProjectCode)
             Finally
                 bEnableEvents = True
                 Me.Cursor = Cursors.Default
@@ -198,7 +199,7 @@ Partial Public Class CancellationForm
 
                 End Select
 
-                If hitInfo.HitTest = GridHitTest.RowIndicator Or hitInfo.HitTest = GridHitTest.Column Then
+                If hitInfo.InRowCell Then
                     Dim o = hitInfo.HitTest.ToString & hitInfo.RowHandle.ToString
                     info = New DevExpress.Utils.ToolTipControlInfo(o, detalleEstatusCancelacion)
                 End If
