@@ -164,14 +164,14 @@ Partial Public Class CancellationForm
                                                  End Sub))
                         End If
 
-                        ' This switches back to this form's project database after the dialog
-                        ' closes, or after the missing data source message.
-                        ChangeConfig99Connection(ProjectCode)
-
                     Catch ex As Exception
                         ' Errors in the background work are shown here and do not reach the outer
                         ' Catch.
                         ShowMessageBox(String.Format("Sucedió el siguiente conflicto al tratar de cargar el XML: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Finally
+                        ' This switches back to this form's project database after the dialog
+                        ' closes, after the missing data source message, or after an error.
+                        ChangeConfig99Connection(ProjectCode)
                     End Try
                 End Sub)
 
