@@ -59,6 +59,7 @@ Partial Public Class CancellationForm
                 End If
             End If
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             ' Runs on every path, errors included.
             EnableButtons(True)
