@@ -92,9 +92,9 @@ Public Class InternalCancellationForm
                         If Not System.Text.RegularExpressions.Regex.IsMatch(Me.FolioSustitucionTextEdit.Text.Trim, sPatron) Then
                             Throw New Exception("El UUID Sustitución no cumple con el patrón requerido.")
                         End If
-                        ' Plain string equality, so the same UUID written in different letter case
-                        ' is not caught here.
-                        If Me.FolioSustitucionTextEdit.Text = Me.UUIDToCancel Then
+                        ' Compared ignoring letter case, so the same UUID written in different case
+                        ' is also caught here.
+                        If String.Equals(Me.FolioSustitucionTextEdit.Text, Me.UUIDToCancel, StringComparison.OrdinalIgnoreCase) Then
                             Throw New Exception("El UUID Sustitución no puede ser el mismo que la factura a cancelar.")
                         End If
                     End If
@@ -125,7 +125,7 @@ Public Class InternalCancellationForm
                 Me.Cursor = Cursors.WaitCursor
                 If FormIsValid() Then
                     Me.motivoCancelacionSAT = motivoCancelacionButtonEdit.Text
-                    Me.uuidSustitucionSAT = FolioSustitucionTextEdit.Text
+                    Me.uuidSustitucionSAT = If(motivoCancelacionButtonEdit.Text = "01", FolioSustitucionTextEdit.Text, String.Empty)
                     Me.folioCancelacionERP = FolioSAPTextEdit.Text
                     Me.motivoCancelacionERP = ComentarioTextEdit.Text
 
@@ -172,8 +172,8 @@ Public Class InternalCancellationForm
                 Me.ComentarioTextEdit.Enabled = False
                 Me.SaveBarButtonItem.Enabled = False
             End If
-            ' This also runs in read-only mode and overwrites the loaded key with "01".
-            If Me.IsSustitucion OrElse Me.eEsCancelable = CLS_ComprobanteInfo.eEsCancelable.No_Cancelable Then
+            ' This does not run in read-only mode, so the loaded key is kept.
+            If Not Me.esConsulta AndAlso (Me.IsSustitucion OrElse Me.eEsCancelable = CLS_ComprobanteInfo.eEsCancelable.No_Cancelable) Then
                 Dim ComprobanteX As CLS_gMaestraInfo = New CLS_gMaestraSAT_BAL().GetCFDIByUUID(Me.UUIDToCancel)
                 ' Setting the text raises TextChanged, which makes the replacement UUID field
                 ' visible.
@@ -232,8 +232,8 @@ Public Class InternalCancellationForm
     End Sub
 
     ''' <summary>
-    ''' Only the exact text "01" shows the field. Hiding it does not clear its text, which Save
-    ''' still copies into uuidSustitucionSAT.
+    ''' Only the exact text "01" shows the field. Hiding it does not clear its text, but Save
+    ''' copies it into uuidSustitucionSAT only for key "01".
     ''' </summary>
     Private Sub motivoCancelacionButtonEdit_TextChanged(sender As Object, e As EventArgs) Handles motivoCancelacionButtonEdit.TextChanged
         If motivoCancelacionButtonEdit.Text = "01" Then
