@@ -251,7 +251,9 @@ Public Class xCNP110011
 
                     Select Case TipoPendiente
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.CanceladosPorLosClientes
-                            oCancelacionCFDI.ConsultarRespuestasPendientesDeClientes(0, LoadedUUIDs, UUIDGroupedByRFCEmisor.Item(CancelacionConfigProject.RFC), True, Nothing)
+                            If UUIDGroupedByRFCEmisor.ContainsKey(CancelacionConfigProject.RFC) Then
+                                oCancelacionCFDI.ConsultarRespuestasPendientesDeClientes(0, LoadedUUIDs, UUIDGroupedByRFCEmisor.Item(CancelacionConfigProject.RFC), True, Nothing)
+                            End If
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.CanceladosAProveedores
 
                             oCancelacionCFDI.ConsultarRespuestasPendientesAProveedores(LoadedUUIDs, True)
@@ -302,8 +304,8 @@ Public Class xCNP110011
                     End If
                     ProjectandUUIDs.Clear()
                     ContAuto = 1
+                    ActualizarTabla()
                 End If
-                ActualizarTabla()
 
                 If SplashScreenManager.IsSplashFormVisible Then
                     SplashScreenManager.CloseWaitForm()
@@ -1157,8 +1159,9 @@ Public Class xCNP110011
                     Return True
                 End If
             End If
-        Catch
-            'No implementa nada, regresa un false 
+        Catch ex As Exception
+            'Propaga el error al llamador
+            Throw New Exception(String.Format("ChangeConfig99Connection: {0}", ex.Message))
         End Try
 
         Return False
@@ -1454,10 +1457,10 @@ Public Class xCNP110011
                             End If
                             CancelacionCFDI.NotificarRespuestaAProveedor(FacturasCancelacionInfo, Not AceptarCancelacion, Motivo2)
                         Catch ex As Exception
-                            If String.IsNullOrWhiteSpace(WarningMessage) Then
+                            If Not String.IsNullOrWhiteSpace(WarningMessage) Then
                                 WarningMessage += ", "
                             End If
-                            WarningMessage = String.Format("No fue posible notificar al proveedor: {0}", ex.Message)
+                            WarningMessage += String.Format("No fue posible notificar al proveedor: {0}", ex.Message)
                         End Try
                     End If
 
@@ -1538,6 +1541,11 @@ Public Class xCNP110011
 
             End If
         Catch ex As Exception
+            If Not SplashDownloadUUID Is Nothing Then
+                SplashDownloadUUID.Hide()
+            End If
+            MessageBox.Show(String.Format("EnviarUUIDAuditaNEt: {0}", ex.Message), "Información",
+                            MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Function
 
