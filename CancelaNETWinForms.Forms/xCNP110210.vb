@@ -375,11 +375,11 @@ Public Class xCNP110210
                     Select Case TipoPendiente
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.eCancelacionesPendientesPorResponderCliente
 
-                            ' The lookup by ProjectConfig.RFC throws KeyNotFoundException when no
-                            ' selected row has that emitter RFC, and that ends the whole query in
-                            ' the outer Catch. With several projects configured, every project's
-                            ' RFC needs at least one selected row.
-                            CancelacionCFDI.ConsultarRespuestasPendientesDeClientes(0, UUIDsConsultados, SolicitudesPendientesxEmisor(ProjectConfig.RFC), True, Nothing)
+                            ' A project whose RFC has no selected row is not queried, so only
+                            ' the emitters of the selected rows are consulted.
+                            If SolicitudesPendientesxEmisor.ContainsKey(ProjectConfig.RFC) Then
+                                CancelacionCFDI.ConsultarRespuestasPendientesDeClientes(0, UUIDsConsultados, SolicitudesPendientesxEmisor(ProjectConfig.RFC), True, Nothing)
+                            End If
 
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.eCancelacionesPendientesPorResponderProveedores
 
@@ -435,7 +435,7 @@ Public Class xCNP110210
                         Dim ComprobanteACancelarBAL As New CLS_ComprobantesACancelar_BAL
                         If ComprobanteACancelarBAL.ComprobantesACancelarSinFechaDeSolicitudDeCancelacion Then
 
-                            Dim myProcess = New Process
+                            Using myProcess As New Process
                             myProcess.StartInfo.FileName = "CancelaNET.exe"
                             ' Login and password go through QuoteArgument so spaces or quotes in
                             ' them stay within one argument each; the last argument is 1 in
@@ -445,6 +445,7 @@ Public Class xCNP110210
                             myProcess.Start()
                             ' Blocks the UI thread until the child process ends, with no timeout.
                             myProcess.WaitForExit()
+                            End Using
                             ' The form's version is called even when DataSource is empty; an empty
                             ' name matches none of its cases, so nothing is saved then.
                             AutoCompletarInformacionComprobantes(CancelacionConfigInfo.GeneralConfig.DataSource)
@@ -800,6 +801,7 @@ Public Class xCNP110210
             End If
 
         Catch ex As Exception
+            bEnableEvents = True
             MessageBox.Show(String.Format("AceptarCancelacionBarButtonItem_ItemClick: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
@@ -819,6 +821,7 @@ Public Class xCNP110210
             End If
 
         Catch ex As Exception
+            bEnableEvents = True
             MessageBox.Show(String.Format("RechazarCancelacionBarButtonItem_ItemClick: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
@@ -835,7 +838,7 @@ Public Class xCNP110210
         Try
 
             ' Verifica si la celda "RFCEmisor" está vacía.
-            Dim qualifiedName As String = FacturasGridView.GetRowCellValue(e.RowHandle, "RFCEmisor".ToUpper)
+            Dim qualifiedName As String = Convert.ToString(FacturasGridView.GetRowCellValue(e.RowHandle, "RFCEmisor".ToUpper))
             If String.IsNullOrWhiteSpace(qualifiedName) Then
                 ' Cambia el color de fondo para resaltar la excepción.
                 e.Appearance.BackColor = System.Drawing.Color.Salmon
