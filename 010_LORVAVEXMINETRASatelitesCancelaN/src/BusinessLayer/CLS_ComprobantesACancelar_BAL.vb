@@ -247,7 +247,7 @@ Namespace BusinessLayer
             eFieldObject.SectionType = "E"
             eFieldObject.FieldType = "TEXTO"
             eFieldObject.Length = 500
-            eFieldObject.TabIndex = 56
+            eFieldObject.TabIndex = 60
             eFieldObject.FieldName = "FolioSustitucion"
             eFieldObject.Coord_X = 5
             eFieldObject.Coord_Y = 320
