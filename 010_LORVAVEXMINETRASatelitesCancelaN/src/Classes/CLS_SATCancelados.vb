@@ -334,6 +334,7 @@ Public Class CLS_SATCancelados
             If rdoFechas Is Nothing Then
                 CurrentStep = Steps.Logout
                 HideWebBrowser.Navigate(Links.LogoutPage)
+                Exit Sub
             End If
             rdoFechas.InvokeMember("Click")
             Wait(3)
@@ -510,6 +511,7 @@ Public Class CLS_SATCancelados
             If rdoFechasTest Is Nothing Then
                 CurrentStep = Steps.Logout
                 HideWebBrowser.Navigate(Links.LogoutPage)
+                Exit Sub
             End If
             rdoFechasTest.InvokeMember("Click")
             Wait(3)
@@ -841,7 +843,7 @@ Public Class CLS_SATCancelados
                             'Crea el objeto de cancelación y lo guarda
                             CancelacionInfo = New CLS_FacturasCancelacion_Info()
                             With CancelacionInfo
-                                .Tipo = If(CurrentProcess = Process.CanceledInvoicesIssued, CLS_FacturasCancelacion_Info.eTipoCancelacion.Emitido, CLS_FacturasCancelacion_Info.eTipoCancelacion.Recibido)
+                                .Tipo = If(CurrentStep = Steps.OnGetCanceledInvoicesIssued OrElse CurrentStep = Steps.OnGetUUIDIssued, CLS_FacturasCancelacion_Info.eTipoCancelacion.Emitido, CLS_FacturasCancelacion_Info.eTipoCancelacion.Recibido)
                                 .UUID = UUID
                                 .EstatusCancelacion = CLS_ComprobanteInfo.eEstatusCancelacion.Cancelado
                                 ' Dates and amounts are parsed with the machine's current culture.
@@ -1131,8 +1133,8 @@ Public Class CLS_SATCancelados
                 ' The comparison is trimmed and case-insensitive. The first matching description
                 ' wins, and no match returns an empty key. A Nothing description throws and comes
                 ' back as a wrapped exception.
-                If CancellationMotives(x)("Descripcion").ToString().ToUpper().Trim = Description.ToUpper().Trim Then
-                    Res = CancellationMotives(x)("Clave")
+                If CancellationMotives.Rows(x)("Descripcion").ToString().ToUpper().Trim = Description.ToUpper().Trim Then
+                    Res = CancellationMotives.Rows(x)("Clave")
                     Exit For
                 End If
 
