@@ -28,6 +28,7 @@ Partial Public Class CancelaProjectsForm
     Private m_CancelacionBAL As CLS_FacturasCancelacion_BAL
     Private m_ComprobanteBAL As CLS_ComprobanteBAL
     Private m_SerieBAL As CLS_SerieBAL
+    Private m_AcuseUUID As String
 
     Public WithEvents SatBrowserHide As System.Windows.Forms.WebBrowser
 
@@ -132,7 +133,7 @@ Partial Public Class CancelaProjectsForm
                 .UUID_ = CancelacionInfo.UUID
                 .FolioSerie_ = CancelacionSerieInfo.Serie
                 .FolioNumber_ = NumberOfDoc
-                [Enum].TryParse(Of LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.Facturak.CLS_GeneralConfigInfo.ePSECFDI)(CfdiStatus.PAC, .PSECFDI_)
+                If CfdiStatus IsNot Nothing Then [Enum].TryParse(Of LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.Facturak.CLS_GeneralConfigInfo.ePSECFDI)(CfdiStatus.PAC, .PSECFDI_)
             End With
             ' Every consultation appends one detail row, so Details keeps the history of
             ' consultations for the UUID.
@@ -223,7 +224,12 @@ Partial Public Class CancelaProjectsForm
             End If
 
         Catch ex As Exception
-
+            If SplashDownloadUUID IsNot Nothing Then SplashDownloadUUID.Hide()
+            If ProcessAuto Then
+                LOG(String.Format("EnviarUUIDAuditaNEt: {0}", ex.Message))
+            Else
+                MessageBox.Show(String.Format("EnviarUUIDAuditaNEt: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End If
         End Try
 
     End Function
@@ -343,7 +349,7 @@ Partial Public Class CancelaProjectsForm
             While Login = True
                 cont += 1
                 Dim validacionLogin As Boolean = True
-                Dim form = New CancelaNETWinForms.Forms.SATProcess.SatLoginForm
+                Using form As New CancelaNETWinForms.Forms.SATProcess.SatLoginForm
                 form.Size = New Size(5, 5)
                 form.AttemptLogin = cont
                 form.ShowDialog()
@@ -374,6 +380,7 @@ Partial Public Class CancelaProjectsForm
                 If validacionLogin Then
                     Login = False
                 End If
+                End Using
             End While
 
             ' This setting is shared by every control in the process, not only this form.
@@ -393,7 +400,8 @@ Partial Public Class CancelaProjectsForm
 
         Catch ex As Exception
             If ProcessAuto Then
-                LOG("Error loginSat() ")
+                LOG(String.Format("Error loginSat(): {0}", ex.Message))
+                Me.Close()
             Else
                 Throw New Exception(String.Format("No se pudo iniciar sesión en SAT: {0}", ex.Message))
             End If
@@ -507,8 +515,8 @@ Partial Public Class CancelaProjectsForm
     ''' selection messages.
     ''' </summary>
     Private Sub AcuseCancelacionPDFBarButtonItem_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs)
+        If Not bEnableEvents Then Exit Sub
         Try
-            If Not bEnableEvents Then Exit Sub
             bEnableEvents = False
             Me.Cursor = Cursors.WaitCursor
             If FacturasGridView.SelectedRowsCount = 0 Then
@@ -550,6 +558,7 @@ Partial Public Class CancelaProjectsForm
                         AddHandler SATCancelados.OnFinished, AddressOf OnFinishedView
                         AddHandler SATCancelados.OnError, AddressOf OnError
 
+                        m_AcuseUUID = UUID
                         SetMessageToSplash("Descargando acuses", "Por favor espere...")
                         SATCancelados.Start()
 
@@ -592,17 +601,17 @@ Partial Public Class CancelaProjectsForm
         SetMessageToSplash(e.Caption, e.Description)
     End Sub
     Private Sub OnError(ByVal sender As Object, ByVal e As System.EventArgs)
-        ' The splash is closed before throwing so it does not stay on screen. The message comes
-        ' from the CLS_SATCancelados that raised the event.
+        ' The splash is closed before showing the message so it does not stay on screen. The
+        ' sender is the error message itself, not the CLS_SATCancelados that raised the event.
         CloseSplash()
-        Throw New Exception(DirectCast(sender, CLS_SATCancelados).ErrorMessage)
+        MessageBox.Show($"OnError: {sender}", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
 
     Private Sub OnFinishedView(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             CloseSplash()
-            ' The focused row is read when the download finishes, not when it was started.
-            OpenFile(CStr(FacturasGridView.GetRowCellValue(FacturasGridView.FocusedRowHandle, "UUID")))
+            ' The UUID used is the one recorded when the download was started.
+            OpenFile(m_AcuseUUID)
             MessageBox.Show("Finalizado Correctamente", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
             MessageBox.Show($"OnFinished: {ex.Message}", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
