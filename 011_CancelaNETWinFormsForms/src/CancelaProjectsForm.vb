@@ -134,6 +134,7 @@ Partial Public Class CancelaProjectsForm
 			LOG("Consulta al PAC")
 			For Each ProjectConfiguration In CancelacionConfigInfo.ProjectsConfig
 				Try
+					If TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.Cliente AndAlso Not dic.ContainsKey(ProjectConfiguration.RFC) Then Continue For
 					ChangeConfig99Connection(ProjectConfiguration.ProjectId)
 					Project = ProjectConfiguration.ProjectId
 					LOG(ProjectConfiguration.ProjectId.ToString)
@@ -204,13 +205,14 @@ Partial Public Class CancelaProjectsForm
 
 					If ComprobantesBL.ComprobantesACancelarSinFechaDeSolicitudDeCancelacion() = True Then
 						LOG($"Iniciando Proceso de consulta. ProjectId:{ProjectConfiguration.ProjectId}  RFC: {ProjectConfiguration.RFC}")
-						Dim p = New Process
+						Using p As New Process
 						p.StartInfo.FileName = "cmd.exe"
 						p.StartInfo.Arguments = $"/C CancelaNET.exe ""{gUsuario.Login}"" ""{gUsuario.Password}"" PCAMWSCM 1 {ProjectConfiguration.ProjectId} {If(ProcessAuto = True, 1, 0)} "
 						p.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
 						p.Start()
 						BitProcessAutomatic($"Iniciando Proceso de consulta. ProjectId:{ProjectConfiguration.ProjectId}  RFC: {ProjectConfiguration.RFC}")
 						p.WaitForExit()
+						End Using
 						AutoCompletarInformacionComprobantes(CancelacionConfigInfo.GeneralConfig.DataSource)
 					Else
 						LOG($"Las fechas de Solicitud de Cancelacion del ProjectId{ProjectConfiguration.ProjectId} RFC{ProjectConfiguration.RFC} ")
