@@ -192,11 +192,10 @@ Partial Public Class CancellationConsultForm
                             Dim Restantes2 As TimeSpan = TimeSpan.FromMinutes(2880 - Convert.ToInt32(Math.Round(iTimeSpan2.TotalMinutes, 2)))
 
                             ' Zero or negative time left shows "Plazo vencido". The day count
-                            ' comes from Convert.ToInt32, which rounds to the nearest day rather
-                            ' than truncating. hh:mm is the hours and minutes left after whole
+                            ' is the whole number of days, truncated. hh:mm is the hours and minutes left after whole
                             ' days are removed.
                             Dim TiempoRestante As String = If(Restantes2.TotalMinutes <= 0, "Plazo vencido", _
-                                If(Convert.ToInt32(Restantes2.TotalDays) > 0, String.Format("Dias:{0} Horas:{1}", Convert.ToInt32(Restantes2.TotalDays), Restantes2.ToString("hh\:mm")), String.Format("Horas:{0}", Restantes2.ToString("hh\:mm"))))
+                                If(Restantes2.Days > 0, String.Format("Dias:{0} Horas:{1}", Restantes2.Days, Restantes2.ToString("hh\:mm")), String.Format("Horas:{0}", Restantes2.ToString("hh\:mm"))))
 
                             itemRow.Item("TIEMPORESTANTE") = TiempoRestante
 
@@ -214,10 +213,10 @@ Partial Public Class CancellationConsultForm
 
     ''' <summary>
     ''' Counts elapsed time since the request with weekend time taken out. The loop steps one day at
-    ''' a time from the request until now. On each Saturday or Sunday step it overwrites NoDays with
-    ''' the hours from the request to that step, so the last weekend step before now decides the
-    ''' value. Example: request Friday 10:00, now Monday 10:00. The Saturday step gives 24 and the
-    ''' Sunday step gives 48, so the result is 72 - 48 = 24 hours.
+    ''' a time from the request until now. On each Saturday or Sunday step after the request it adds
+    ''' 24 hours to NoDays, so every weekend step before now is taken out.
+    ''' Example: request Friday 10:00, now Monday 10:00. The Saturday step and the
+    ''' Sunday step each add 24, so the result is 72 - 48 = 24 hours.
     ''' </summary>
     Private Function ValidarDias(ByVal tmpFechaSolicitud As Date) As TimeSpan
         Dim NoDays As Int32 = 0
@@ -225,10 +224,10 @@ Partial Public Class CancellationConsultForm
         Dim tmpDate As DateTime = tmpFechaSolicitud
 
         While tmpDate < iniTime
-            If tmpDate.DayOfWeek = DayOfWeek.Saturday OrElse tmpDate.DayOfWeek = DayOfWeek.Sunday Then
-                ' TotalHours is a Double; assigning it to Int32 rounds it to a whole number of
+            If tmpDate > tmpFechaSolicitud AndAlso (tmpDate.DayOfWeek = DayOfWeek.Saturday OrElse tmpDate.DayOfWeek = DayOfWeek.Sunday) Then
+                ' Each weekend step counts as a full day of 24
                 ' hours.
-                NoDays = (tmpDate - tmpFechaSolicitud).TotalHours
+                NoDays += 24
             End If
             tmpDate = tmpDate.AddDays(1)
         End While
@@ -318,10 +317,13 @@ Partial Public Class CancellationConsultForm
                                 splash.SetWaitFormDescription("Consultando en el SAT.")
                                 ' Runs on the UI thread while the wait form is shown, so the
                                 ' screen blocks until the query returns.
-                                UpdateDataCancellation()
-                                If splash.IsSplashFormVisible Then
-                                    splash.CloseWaitForm()
-                                End If
+                                Try
+                                    UpdateDataCancellation()
+                                Finally
+                                    If splash.IsSplashFormVisible Then
+                                        splash.CloseWaitForm()
+                                    End If
+                                End Try
                                 ' The list is cleared before reloading so it does not bring the
                                 ' same prompt up again.
                                 listOfRecordsWithEmptyFields = Nothing
@@ -404,8 +406,9 @@ Partial Public Class CancellationConsultForm
                 Next
 
                 If listUUID IsNot Nothing AndAlso listUUID.Count > 0 Then
-                    Dim MyFrmMain As New PendingRequestsForm With {.UUIDs = listUUID, .AceptarSolicitudes = AceptarSolicitud}
-                    MyFrmMain.ShowDialog()
+                    Using MyFrmMain As New PendingRequestsForm With {.UUIDs = listUUID, .AceptarSolicitudes = AceptarSolicitud}
+                        MyFrmMain.ShowDialog()
+                    End Using
                 End If
             End If
         Catch ex As Exception
@@ -454,8 +457,9 @@ Partial Public Class CancellationConsultForm
                     Next
 
                     If listUUID IsNot Nothing AndAlso listUUID.Rows.Count > 0 Then
-                        Dim MyFrmMain As New ProvidersInvoicesForm With {.CancelacionConfigInfo = CancelacionConfigInfo, .UUIDs = listUUID, .AceptarSolicitudes = AceptarSolicitud, .ProvidersList = providersList, .UniqueSupplier = CancelacionConfigInfo.GeneralConfig.UniqueSupplierSelection}
-                        MyFrmMain.ShowDialog()
+                        Using MyFrmMain As New ProvidersInvoicesForm With {.CancelacionConfigInfo = CancelacionConfigInfo, .UUIDs = listUUID, .AceptarSolicitudes = AceptarSolicitud, .ProvidersList = providersList, .UniqueSupplier = CancelacionConfigInfo.GeneralConfig.UniqueSupplierSelection}
+                            MyFrmMain.ShowDialog()
+                        End Using
                         ' The list is reloaded on a background thread only after the dialog
                         ' closes.
                         Callback.RunMethod(New Thread(Sub()
