@@ -143,6 +143,7 @@ Partial Public Class CancellationConsultForm
                         ChangeConfig99Connection(configuracion.ProjectId)
                         Me.Project = CStr(configuracion.ProjectId)
                         LOG(configuracion.ProjectId.ToString)
+                        If Me.TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.Clientes AndAlso Not elementos.ContainsKey(configuracion.RFC) Then Continue For
                         Dim CLS_Cancelacion As New CLS_CancelacionCFDI
                         InstanceCancelacionCFDI(CLS_Cancelacion)
                         Select Case Me.TipoPendiente
