@@ -160,9 +160,10 @@ Partial Public Class PendingCancellationForm
 
     Catch ex As Exception
 
-      ' In automatic mode the error is only logged and not rethrown.
+      ' In automatic mode the error is logged and the form closed, as after a third failed attempt; it is not rethrown.
       If ProcessAuto Then
-        LOG($"Error loginSat() ")
+        LOG($"Error loginSat(): {ex.Message}")
+        Me.Close()
       Else
         Throw New Exception($"No se pudo iniciar sesión en SAT: {ex.Message}")
       End If
