@@ -130,7 +130,7 @@ Partial Public Class PendingCancellationForm
                     InstanceCancelacionCFDI(tCancelacionBAL)
                     Select Case TipoPendiente
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.CLIENTES
-                            tCancelacionBAL.ConsultarRespuestasPendientesDeClientes(0, tLoadedUUIDs, tUUIDsByRFCEmisor(tConf.RFC), True, Nothing)
+                            If tUUIDsByRFCEmisor.ContainsKey(tConf.RFC) Then tCancelacionBAL.ConsultarRespuestasPendientesDeClientes(0, tLoadedUUIDs, tUUIDsByRFCEmisor(tConf.RFC), True, Nothing)
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.PROVEEDORES
                             tCancelacionBAL.ConsultarRespuestasPendientesAProveedores(tLoadedUUIDs, True)
                             If String.IsNullOrEmpty(CancelacionConfigInfo.GeneralConfig.DataSource) Then
@@ -174,13 +174,14 @@ Partial Public Class PendingCancellationForm
                     Dim tComprobantesBal = New CLS_ComprobantesACancelar_BAL()
                     If tComprobantesBal.ComprobantesACancelarSinFechaDeSolicitudDeCancelacion() = True Then
                         LOG($"Iniciando Proceso de consulta. ProjectId:{tConf.ProjectId}  RFC: {tConf.RFC}")
-                        Dim processConsultaPendientes = New Process()
+                        Using processConsultaPendientes = New Process()
                         processConsultaPendientes.StartInfo.FileName = "cmd.exe"
-                        processConsultaPendientes.StartInfo.Arguments = $"/CancelaNET.exe {gUsuario.Login} {gUsuario.Password} PCAMWSCM 1 {tConf.ProjectId} {If(ProcessAuto, 1, 0)} "
+                        processConsultaPendientes.StartInfo.Arguments = $"/C CancelaNET.exe {gUsuario.Login} {gUsuario.Password} PCAMWSCM 1 {tConf.ProjectId} {If(ProcessAuto, 1, 0)} "
                         processConsultaPendientes.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                         processConsultaPendientes.Start()
                         BitProcessAutomatic($"Iniciando Proceso de consulta. ProjectId:{tConf.ProjectId}  RFC: {tConf.RFC}")
                         processConsultaPendientes.WaitForExit()
+                        End Using
                         'FIN PROCESS
 
                         AutoCompletarInformacionComprobantes(CancelacionConfigInfo.GeneralConfig.DataSource)
