@@ -319,9 +319,10 @@ Partial Public Class PendingCancellationsForm
                         Select Case TipoPendiente
                             Case CLS_FacturasCancelacion_Info.eTipoCancelacion.DeMisClientes
                                 ' The UUIDs come from the rows selected for this configured RFC.
-                                ' If a configured RFC has no selected row, the lookup throws, and
-                                ' the Catch below reports it for that project only.
-                                cancelacion.ConsultarRespuestasPendientesDeClientes(0, arrayUUIDConsulted, projectandfacs(item.RFC), True, Nothing)
+                                ' A configured RFC with no selected row is skipped.
+                                If projectandfacs.ContainsKey(item.RFC) Then
+                                    cancelacion.ConsultarRespuestasPendientesDeClientes(0, arrayUUIDConsulted, projectandfacs(item.RFC), True, Nothing)
+                                End If
                             Case CLS_FacturasCancelacion_Info.eTipoCancelacion.DeMisProveedores
                                 cancelacion.ConsultarRespuestasPendientesAProveedores(arrayUUIDConsulted, True)
 
@@ -378,7 +379,7 @@ Partial Public Class PendingCancellationsForm
                         ' logged and skipped.
                         If ComprobantesACancelarNeBal.ComprobantesACancelarSinFechaDeSolicitudDeCancelacion Then
                             LOG(String.Format("Iniciando Proceso de consulta. ProjectId:{0}  RFC: {1}", item.ProjectId, item.RFC))
-                            Dim cancelProcess As New Process()
+                            Using cancelProcess As New Process()
                             cancelProcess.StartInfo.FileName = "CancelaNET.exe"
                             ' Argument order is login, password, the fixed mode token, 1, project
                             ' id, then 1 when unattended or 0 when interactive. The child process
@@ -391,6 +392,7 @@ Partial Public Class PendingCancellationsForm
                             ' This blocks the UI thread until the child exits, so the data
                             ' completion below only sees what the child has written.
                             cancelProcess.WaitForExit()
+                            End Using
                             AutoCompletarInformacionComprobantes(CancelacionConfigInfo.GeneralConfig.DataSource)
                         Else
                             LOG(String.Format("Las fechas de Solicitud de Cancelacion del ProjectId{0} RFC{1} ", item.ProjectId, item.RFC))
