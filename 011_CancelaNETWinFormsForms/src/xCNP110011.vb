@@ -115,7 +115,7 @@ Public Class xCNP110011
 
                 For Each item In CancelacionConfigInfo.ProjectsConfig
 
-                    ChangeConfig99Connection(item.ProjectId)
+                    CambiarConexionProyecto(item.ProjectId)
                     Project = item.ProjectId
                     If TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.PorResponderProveedores Then
                         Dim CancelacionCFDIBAL As New CLS_CancelacionCFDI
@@ -239,14 +239,16 @@ Public Class xCNP110011
                 Dim NewUUIDs As New List(Of String)
                 For Each item In CancelacionConfigInfo.ProjectsConfig
 
-                    ChangeConfig99Connection(item.ProjectId)
+                    CambiarConexionProyecto(item.ProjectId)
                     Project = item.ProjectId
                     Dim CancelacionBAL As New CLS_CancelacionCFDI
                     InstanceCancelacionCFDI(CancelacionBAL)
 
                     Select Case TipoPendiente
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.PorResponderClientes
-                            CancelacionBAL.ConsultarRespuestasPendientesDeClientes(0, NewUUIDs, NewPendientesDictionary(item.RFC), True, Nothing)
+                            If NewPendientesDictionary.ContainsKey(item.RFC) Then
+                                CancelacionBAL.ConsultarRespuestasPendientesDeClientes(0, NewUUIDs, NewPendientesDictionary(item.RFC), True, Nothing)
+                            End If
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.PorResponderProveedores
                             CancelacionBAL.ConsultarRespuestasPendientesAProveedores(NewUUIDs, True)
                             If String.IsNullOrEmpty(CancelacionConfigInfo.GeneralConfig.DataSource) Then
@@ -903,7 +905,7 @@ Public Class xCNP110011
 
             For Each item In CancelacionConfigInfo.ProjectsConfig
 
-                ChangeConfig99Connection(item.ProjectId)
+                CambiarConexionProyecto(item.ProjectId)
 
                 Dim BAL = New CLS_FacturasCancelacion_BAL
 
@@ -1065,7 +1067,7 @@ Public Class xCNP110011
     Private Sub ChangeConfig99ConnectionByRFC(RFC As String)
         Dim CancelacionConfigFind = CancelacionConfigInfo.ProjectsConfig.Find(Function(x) x.RFC = RFC)
         If CancelacionConfigFind IsNot Nothing Then
-            ChangeConfig99Connection(CancelacionConfigFind.ProjectId)
+            CambiarConexionProyecto(CancelacionConfigFind.ProjectId)
         Else
             If CancelacionConfigInfo.ProjectsConfig.Count > 1 Then
                 Throw New Exception($"No se encuentra el proyecto configurado con el RFC: {RFC}, revisar el XML de configuración del monitor.")
@@ -1074,6 +1076,12 @@ Public Class xCNP110011
             End If
         End If
 
+    End Sub
+
+    Private Sub CambiarConexionProyecto(ProjectId As Integer)
+        If Not ChangeConfig99Connection(ProjectId) AndAlso CStr(ProjectId) <> CONFIG.ProjectCode Then
+            Throw New Exception($"No fue posible cambiar la conexión al proyecto {ProjectId}.")
+        End If
     End Sub
 
     Private Sub InstanceCancelacionCFDI(ByRef CancelacionBAL As CLS_CancelacionCFDI)
@@ -1429,24 +1437,26 @@ Public Class xCNP110011
 
     Private Function EnviarUUIDAuditaNEt(ProjectKey As String, UUIDS As String)
         Try
-            If CancelacionConfigInfo.GeneralConfig.DataSource = "Auditanet" Then
+            If CancelacionConfigInfo.GeneralConfig.DataSource.ToUpper() = "AUDITANET" Then
                 SplashDownloadUUID = New CTRL_LoadingSplash(Me, CTRL_LoadingSplash.eLoadingType.Default, DevExpress.Utils.HorzAlignment.Center)
                 SplashDownloadUUID.Show("Espere un momento", "Procesando...")
                 SplashDownloadUUID.Show("Espere un momento", "Descargando Comprobantes.....")
                 Dim Arguments As String = String.Format("{0} {1} {2} {3} {4}", gUsuario.Login, gUsuario.Password, "ANED", ProjectKey, UUIDS)
                 EnviarUUID = ""
-                Dim proc As New Process()
-                proc.StartInfo.FileName = Path.Combine(Application.StartupPath, "AuditaNET.exe")
-                proc.StartInfo.Arguments = Arguments
-                proc.StartInfo.WorkingDirectory = System.Environment.CurrentDirectory
-                proc.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
-                proc.Start()
-                proc.WaitForExit()
+                Using proc As New Process()
+                    proc.StartInfo.FileName = Path.Combine(Application.StartupPath, "AuditaNET.exe")
+                    proc.StartInfo.Arguments = Arguments
+                    proc.StartInfo.WorkingDirectory = System.Environment.CurrentDirectory
+                    proc.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+                    proc.Start()
+                    proc.WaitForExit()
+                End Using
                 SplashDownloadUUID.Show("Espere un momento", "Descarga Finalizada....")
                 SplashDownloadUUID.Hide()
             End If
         Catch ex As Exception
-
+            If SplashDownloadUUID IsNot Nothing Then SplashDownloadUUID.Hide()
+            MessageBox.Show(String.Format("EnviarUUIDAuditaNEt: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Function
 
