@@ -263,10 +263,10 @@ Public Class xCNP110210
                     Select Case TipoPendiente
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.POR_RESPONDER
                             ' DictionaryMails has keys only for RFCEmisor values of selected rows.
-                            ' A project whose RFC has no selected row makes the indexer throw
-                            ' KeyNotFoundException, which ends the whole query through the outer
-                            ' Catch.
-                            CancelacionCfdiBAL.ConsultarRespuestasPendientesDeClientes(0, ApilationAcuses, DictionaryMails(projects.RFC), True, Nothing)
+                            ' A project whose RFC has no selected row is not consulted.
+                            If DictionaryMails.ContainsKey(projects.RFC) Then
+                                CancelacionCfdiBAL.ConsultarRespuestasPendientesDeClientes(0, ApilationAcuses, DictionaryMails(projects.RFC), True, Nothing)
+                            End If
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.POR_RESPONDER_A_PROVEEDOR
                             CancelacionCfdiBAL.ConsultarRespuestasPendientesAProveedores(ApilationAcuses, True)
                             If String.IsNullOrEmpty(CancelacionConfigInfo.GeneralConfig.DataSource) Then
@@ -641,6 +641,7 @@ Public Class xCNP110210
             End If
 
         Catch ex As Exception
+            bEnableEvents = True
             MessageBox.Show(String.Format("AceptarCancelacionBarButtonItem_ItemClick: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
@@ -654,6 +655,7 @@ Public Class xCNP110210
             End If
 
         Catch ex As Exception
+            bEnableEvents = True
             MessageBox.Show(String.Format("RechazarCancelacionBarButtonItem_ItemClick: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
@@ -948,11 +950,11 @@ Public Class xCNP110210
 
             End If
         Catch ex As Exception
-
+            Throw New Exception(String.Format("ChangeConfig99Connection: {0}", ex.Message))
         End Try
-        ' Any failure while switching is swallowed and only returns False, leaving GLOBAL.CONFIG
-        ' on the previous project. No caller here checks the result, so later queries in the loop
-        ' then run against whichever project was active before.
+        ' A failure while switching is rethrown. A project that is not found only returns False,
+        ' leaving GLOBAL.CONFIG on the previous project. No caller here checks the result, so later
+        ' queries in the loop then run against whichever project was active before.
         Return False
     End Function
 
@@ -1343,10 +1345,9 @@ Public Class xCNP110210
             If Not datatable Is Nothing AndAlso datatable.Rows.Count > 0 Then
                 For i As Integer = 0 To datatable.Rows.Count - 1
                     If Not FacturasGridView.IsGroupRow(i) Then
-                        If (datatable.Rows(i)("FechaEmision") IsNot DBNull.Value) Then
-                            ' Both dates are parsed from the column values as text. A null
-                            ' FechaSolicitudCancelacion throws and ends the pass through the outer
-                            ' Catch.
+                        If (datatable.Rows(i)("FechaEmision") IsNot DBNull.Value) AndAlso (datatable.Rows(i)("FechaSolicitudCancelacion") IsNot DBNull.Value) Then
+                            ' Both dates are parsed from the column values as text. Rows without
+                            ' a FechaSolicitudCancelacion are skipped.
                             Dim FechaEmision As Date = Date.Parse(datatable.Rows(i)("FechaEmision"))
                             Dim FechaSolicitud As Date = Date.Parse(datatable.Rows(i)("FechaSolicitudCancelacion"))
                             Dim Date1 As Date = Date.Now
@@ -1390,6 +1391,7 @@ Public Class xCNP110210
 
                                         Catch ex As Exception
                                             MensajeError &= ex.Message
+                                            LOG(String.Format("No fue posible notificar al proveedor. UUID: {0} Error: {1}", CancelacionInfo.UUID, MensajeError))
                                         End Try
 
                                     End If
