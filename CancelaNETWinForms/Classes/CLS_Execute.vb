@@ -351,8 +351,9 @@ Namespace Classes
             End Using
         End Sub
         Private Sub PerformMenuCertificado()
-            Dim xForm As New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.xFEC230011
-            xForm.ShowDialog()
+            Using xForm As New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.xFEC230011
+                xForm.ShowDialog()
+            End Using
         End Sub
         Public Sub PerformMenuFolios()
             Dim xForm As New LORVAVEX.MINETRA.Satelites.Facturak.eFacturasWinForms.xFEC260010
