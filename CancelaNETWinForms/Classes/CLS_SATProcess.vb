@@ -37,13 +37,17 @@ Public Class CLS_SATProcess
 
             System.Threading.Thread.Sleep(1000)
             StartWait()
-            ' Polls until one of three exits: the no-results panel shows, the results panel shows,
-            ' or count passes 100000. The count only advances when PnlNoResultados exists and
-            ' neither panel matches its style.
+            ' Polls until one of four exits: the no-results panel shows, the results panel shows,
+            ' count passes 100000, or the wait timer expires. The count only advances when
+            ' PnlNoResultados exists and neither panel matches its style.
             While True
                 ' Lets the browser and the UI thread process pending messages so the page can
                 ' update while this loop runs on that same thread.
                 Application.DoEvents()
+                If TimeOutExpired Then
+                    SatDataProcessScreenProgress = True
+                    Exit While
+                End If
                 LOG("despues de obtener el elemento PnlResultados")
                 LOG("despues de validar si no es vacio CtrlProgress")
                 noResultsShow = SATWebBrowser.Document.GetElementById("ctl00_MainContent_PnlNoResultados")
@@ -110,9 +114,7 @@ Public Class CLS_SATProcess
                                 End If
                                 cells = row.GetElementsByTagName("td")
                                 ' Only rows with exactly 17 cells are copied, so the checks on 14
-                                ' and 15 below always pass here. Cells 0–2, 13 and 14 are not
-                                ' read, so EfectodelComprobante and EstatusdeSolicitud stay
-                                ' DBNull.
+                                ' and 15 below always pass here. Cells 0–2 are not read.
                                 If Not cells Is Nothing And cells.Count = 17 Then
                                     dr = dataTable.NewRow()
                                     dr("FolioFiscal") = If(cells(3).InnerText Is Nothing, "", cells(3).InnerText.ToString())
@@ -125,6 +127,8 @@ Public Class CLS_SATProcess
                                     dr("FechaSolicitudAceptacionoRechazo") = If(cells(10).InnerText Is Nothing, "", cells(10).InnerText.ToString())
                                     dr("PACqueCertifico") = If(cells(11).InnerText Is Nothing, "", cells(11).InnerText.ToString())
                                     dr("Total") = If(cells(12).InnerText Is Nothing, "", cells(12).InnerText.ToString())
+                                    dr("EfectodelComprobante") = If(cells(13).InnerText Is Nothing, "", cells(13).InnerText.ToString())
+                                    dr("EstatusdeSolicitud") = If(cells(14).InnerText Is Nothing, "", cells(14).InnerText.ToString())
                                     If cells.Count > 14 Then
                                         dr("MotivoCancelacion") = If(cells(15).InnerText Is Nothing, "", cells(15).InnerText.ToString())
                                     End If
@@ -150,6 +154,7 @@ Public Class CLS_SATProcess
         End Try
     End Function
     Public Sub LOG(text As String)
+        If Not generarlog Then Return
         ' One file per day in LogWSC under the application folder, named by the current date as
         ' yyyy-MM-dd.TXT.
         Dim filePath As String = String.Format("{0}\{1}.TXT", path, System.DateTime.Now.Date.ToString("yyyy-MM-dd"))
