@@ -127,10 +127,10 @@ Public Class CanceledInvoiceAcksForm
                 ' set before the next AddNewRow call.
                 FacturasCanceladasGridView.AddNewRow()
                 FacturasCanceladasGridView.SetRowCellValue(DevExpress.XtraGrid.GridControl.NewItemRowHandle, FacturasCanceladasGridView.Columns.Item("Archivo"), F)
-                ' F is the full path, so the folio is whatever follows the first "_" anywhere in
-                ' it, with ".pdf" removed. For example, "C:\Acuses\Acuse_ABC123.pdf" gives
-                ' "ABC123". With no "_", IndexOf returns -1 and the whole path is kept.
-                FacturasCanceladasGridView.SetRowCellValue(DevExpress.XtraGrid.GridControl.NewItemRowHandle, FacturasCanceladasGridView.Columns.Item("FolioFiscal"), F?.Substring(F.IndexOf("_") + 1)?.Replace(".pdf", ""))
+                ' F is the full path, so the folio is whatever follows the first "_" in its file
+                ' name, with ".pdf" removed. For example, "C:\Acuses\Acuse_ABC123.pdf" gives
+                ' "ABC123". With no "_", IndexOf returns -1 and the whole file name is kept.
+                FacturasCanceladasGridView.SetRowCellValue(DevExpress.XtraGrid.GridControl.NewItemRowHandle, FacturasCanceladasGridView.Columns.Item("FolioFiscal"), Path.GetFileName(F)?.Substring(Path.GetFileName(F).IndexOf("_") + 1)?.Replace(".pdf", ""))
             Next
         Catch ex As Exception
             Throw New Exception($"LoadFilesInGrid: {ex.Message}")
@@ -262,12 +262,13 @@ Public Class CanceledInvoiceAcksForm
             Try
                 Cursor = Cursors.WaitCursor
                 bEnableEvents = False
-                Dim fdlg As New FolderBrowserDialog()
-                Dim dr = fdlg.ShowDialog()
-                ' If the dialog is cancelled, the previous path is kept.
-                If dr = DialogResult.OK Then
-                    PathButtonEdit.Text = fdlg.SelectedPath
-                End If
+                Using fdlg As New FolderBrowserDialog()
+                    Dim dr = fdlg.ShowDialog()
+                    ' If the dialog is cancelled, the previous path is kept.
+                    If dr = DialogResult.OK Then
+                        PathButtonEdit.Text = fdlg.SelectedPath
+                    End If
+                End Using
             Catch ex As Exception
                 MessageBox.Show($"PathButtonEdit_ButtonClick: {ex.Message}", "Información", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Finally
