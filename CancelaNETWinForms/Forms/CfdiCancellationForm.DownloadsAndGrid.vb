@@ -107,8 +107,11 @@ Partial Public Class CfdiCancellationForm
                             End With
                         End If
 
-                        Report.PerformReport(reportInfo.Id, Parameters, 0)
-                        qRbal.DeleteQRCode(id, gMaestraInfo.ID)
+                        Try
+                            Report.PerformReport(reportInfo.Id, Parameters, 0)
+                        Finally
+                            qRbal.DeleteQRCode(id, gMaestraInfo.ID)
+                        End Try
 
                         ' The selection is cleared after printing so the next action starts from
                         ' an empty selection.
@@ -164,9 +167,9 @@ Partial Public Class CfdiCancellationForm
 
                                         ' StreamWriter overwrites an existing file with the same
                                         ' name and writes UTF-8 without a BOM.
-                                        Dim destFileSW As New IO.StreamWriter(destFileName)
-                                        destFileSW.Write(Source)
-                                        destFileSW.Close()
+                                        Using destFileSW As New IO.StreamWriter(destFileName)
+                                            destFileSW.Write(Source)
+                                        End Using
                                         Satelites.AuditaNET.Core.BusinessLayer.CLS_Bitacora_BAL.pushBitacoraSAT("Descargas de XML", String.Format("{0}-{1}.xml", gMaestraInfo.Serie, gMaestraInfo.Folio), "", 0, "Descarga OK", gMaestraInfo.Origen, "")
                                     Catch ex As Exception
                                         ' Each failure replaces the previous message, so only the
@@ -226,6 +229,7 @@ Partial Public Class CfdiCancellationForm
                             ' closed and disposed after the loop.
                             Dim cryRecibosRpt As Crystal.ReportDocument = CLS_Report.LoadRPT(reportPathRecibos, Nothing)
                             Dim cryRpt As Crystal.ReportDocument = CLS_Report.LoadRPT(reportPath, Nothing)
+                            Try
 
 
                             For index = 0 To TempGridCheckMarkSelection.SelectedCount - 1
@@ -278,13 +282,14 @@ Partial Public Class CfdiCancellationForm
                                 End If
                                 qRbal.DeleteQRCode(id, gMaestraInfo.ID)
                             Next
-
+                            Finally
                             cryRecibosRpt.Close()
                             cryRecibosRpt.Dispose()
                             cryRecibosRpt = Nothing
                             cryRpt.Close()
                             cryRpt.Dispose()
                             cryRpt = Nothing
+                            End Try
                             If splashScreenManager1.IsSplashFormVisible Then
                                 splashScreenManager1.CloseWaitForm()
                             End If
@@ -423,14 +428,14 @@ Partial Public Class CfdiCancellationForm
             ' the current year, so it moves forward every January.
             Dim FechaLimite As New Date(DateTime.Now.Year, 3, 31)
             If (DiferenciaEjercicio = 1) Then
-                If (DateTime.Now < FechaLimite OrElse DateTime.Now = FechaLimite) Then
+                If (DateTime.Now.Date < FechaLimite OrElse DateTime.Now.Date = FechaLimite) Then
                     ' debajo del límite
                     ' mostrar un mensaje diciendo que si está seguro de continuar
                     If (MessageBox.Show("Ústed está seleccionando un comprobante del ejercicio anterior, sólo se permitirán cancelar hasta el 31 de Marzo del año en curso. ¿Desea continuar?", "Aviso", MessageBoxButtons.OKCancel, MessageBoxIcon.Information) = DialogResult.OK) Then
 
                         ' This is checked again after the modal prompt because the clock can pass
                         ' the limit while the OK/Cancel dialog is still open.
-                        If (DateTime.Now > FechaLimite) Then
+                        If (DateTime.Now.Date > FechaLimite) Then
                             ' Si selecciona del ejercicio anterior
                             ' YA ES 1ro. DE ABRIL ó DESPUES
                             MessageBox.Show("No se puede continuar con la cancelación porque esta fuera de la fecha límite establecida por el SAT", "Aviso", MessageBoxButtons.OK, MessageBoxIcon.Information)
