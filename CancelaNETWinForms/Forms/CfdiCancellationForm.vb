@@ -31,11 +31,11 @@ Partial Public Class CfdiCancellationForm
 #Region "Private"
 
         Private Sub LoadCFDIs(ByVal _anio As Integer, ByVal _mes As String, ByVal _mesNumero As Integer, ByVal _origen As String, ByVal _showCancelled As Boolean, ByVal _FieldsMaestra As CLS_gMaestraInfo.FieldNames, ByVal _FieldsPago As CLS_Pago.FieldNames, ByVal _FieldsDocto As CLS_DoctoRelacionado.FieldNames, ByVal _FieldsComprobante As CLS_gComprobanteInfo.FieldNames, ByVal _ReportInfo As CLS_ReportInfo, ByVal _ReportBAL As CLS_ReportBAL, ByVal _m_gMaestraBAL As CLS_gMaestraBAL, ByVal _PagosBAL As CLS_ComplementosPagosBAL, ByVal _ReportNameGenericPayments As String)
-            ' The connection is opened before Try, so an Open failure skips Finally. At that point
+            ' The connection is opened inside Try, so an Open failure still reaches Finally. At that point
             ' no splash or WAITGRID has been sent yet.
             Dim conn As New SqlConnection(CONFIG.CONN_STRING_BOOK)
-            conn.Open()
             Try
+                conn.Open()
                 Dim sw As New Stopwatch
                 sw.Start()
                 ' Clearing the data source and then sending WAITGRID blocks the other handlers
@@ -376,12 +376,12 @@ Partial Public Class CfdiCancellationForm
 
             If bEnableEvents = True Then
                 Try
-                    If String.IsNullOrEmpty(Me.OrigenlabelControl.Text) Then Throw New Exception("Para poder visualizar los datos, debe tener el permiso en AuditaNET: \n-Clientes")
+                    If String.IsNullOrEmpty(Me.OrigenlabelControl.Text) Then Throw New Exception("Para poder visualizar los datos, debe tener el permiso en AuditaNET: " & Environment.NewLine & "-Clientes")
                     ' Years before 2011 are rejected.
                     If Convert.ToInt32(Me.AnioSpinEdit.EditValue) < 2011 Then Throw New Exception("Debe establecer un año superior al 2010")
-                    ' With no month selected, SelectedItem is Nothing and this call throws, which
-                    ' ends in the message box below.
-                    If String.IsNullOrEmpty(Me.MonthComboBoxEdit.SelectedItem.ToString()) Then Throw New Exception("Debe establecer un mes")
+                    ' With no month selected, SelectedItem is Nothing and the month-required
+                    ' message ends in the message box below.
+                    If Me.MonthComboBoxEdit.SelectedItem Is Nothing OrElse String.IsNullOrEmpty(Me.MonthComboBoxEdit.SelectedItem.ToString()) Then Throw New Exception("Debe establecer un mes")
 
                     Me.ImportGrid2Control1.DataSource = Nothing
                     Me.ImportGrid2Control1.RefreshDataSource()
@@ -406,9 +406,11 @@ Partial Public Class CfdiCancellationForm
 
                     ' The values were copied into locals on this thread so the background lambda
                     ' uses what was read now, not what the fields hold later.
+                    bEnableEvents = False
                     CallBack.RunMethod(New Thread(Sub() LoadCFDIs(mv_anio, mv_mesNombre, mv_mesNumero, mv_origen, mv_showCancelled, mv_fieldsMaestra, mv_fieldsPago, mv_fieldsDocto, mv_fieldsComprobante, mv_reportInfo, mv_reportBal, mv_gMaestraBAL, mv_pagosBAL, mv_reportNameGenericPayments)))
 
                 Catch ex As Exception
+                    bEnableEvents = True
                     MessageBox.Show($"SearchSimpleButton_Click {ex.Message}", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End Try
             End If
