@@ -116,6 +116,7 @@ Public Class SatLoginForm
                 ' Proceso para iniciar sesión
                 If e.Url.ToString.Contains(PortalSATcontrasena) Then
                     ' Iniciar sesión con E.Firma
+                    PreviousStep = StepNumber
                     StepNumber = 1
                     ' Steps never run inside this handler; each one runs from sleep_Tick after the
                     ' interval set here.
@@ -123,11 +124,13 @@ Public Class SatLoginForm
                     sleep.Start()
                 ElseIf e.Url.ToString.Contains(PortalSATeFirma) Then
                     ' Autentificar con el certificado *.cer y la llave *.key
+                    PreviousStep = StepNumber
                     StepNumber = 2
                     sleep.Interval = 1000
                     sleep.Start()
                 ElseIf e.Url.ToString.Contains(PortalSATsesion) Then
                     ' Sesión iniciada
+                    PreviousStep = StepNumber
                     StepNumber = 3
                     sleep.Interval = 1000
                     sleep.Start()
@@ -214,6 +217,7 @@ Public Class SatLoginForm
 
     Private Sub SatLoginForm_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
         ' Runs on every close path, so the downloaded .cer and .key never outlive the form.
+        sleep.Stop()
         DeleteCerKey()
         CloseSplash()
     End Sub
@@ -257,6 +261,7 @@ Public Class SatLoginForm
         Catch ex As Exception
             CloseSplash()
             ErrorMessage = $"LoadData: {ex.Message}"
+            Me.Close()
         End Try
     End Sub
 
@@ -284,11 +289,11 @@ Public Class SatLoginForm
             Dim certExtension As String = Path.GetExtension(pCertificatePath).ToString.ToUpper
             Dim keyExtension As String = Path.GetExtension(pKeyPath).ToString.ToUpper
 
-            If String.IsNullOrWhiteSpace(certExtension) AndAlso certExtension.Trim.Equals(".CER", StringComparison.OrdinalIgnoreCase) Then
+            If String.IsNullOrWhiteSpace(certExtension) OrElse Not certExtension.Trim.Equals(".CER", StringComparison.OrdinalIgnoreCase) Then
                 Throw New Exception("El certificado no es válido, se requiere un archivo *.cer")
             End If
 
-            If String.IsNullOrWhiteSpace(keyExtension) AndAlso keyExtension.Trim.Equals(".KEY", StringComparison.OrdinalIgnoreCase) Then
+            If String.IsNullOrWhiteSpace(keyExtension) OrElse Not keyExtension.Trim.Equals(".KEY", StringComparison.OrdinalIgnoreCase) Then
                 Throw New Exception("El certificado no es válido, se requiere un archivo *.key")
             End If
 
