@@ -252,6 +252,7 @@ Public Class UsersByClassificationForm
                 ClasificacionesButtonEdit.Text = String.Empty
                 ClasificacionesButtonEdit.Tag = String.Empty
                 dtUsuariosClasificacion.Rows.Clear()
+                Modified = False
                 Exit Select
             Case Else
                 Exit Select
