@@ -146,7 +146,7 @@ Public Class xCNP100010
 
             ' Reads the configured interval in seconds and enforces a 3-second floor. For example,
             ' TimeInterval 2 gives 2000 ms, raised to 3000; TimeInterval 60 gives 60000 ms.
-            ProcessTimer.Interval = CancelacionConfigInfo.GeneralConfig.TimeInterval * 1000
+            ProcessTimer.Interval = Math.Max(CInt(CancelacionConfigInfo.GeneralConfig.TimeInterval * 1000), 3000)
             If ProcessTimer.Interval < 3000 Then
                 ProcessTimer.Interval = 3000
             End If
@@ -538,8 +538,8 @@ Public Class xCNP100010
 
                     msg += "Consulta realizada, Clientes."
                     Dim reintentos As String = String.Empty
-                    If RetryClientResponse > 0 Then
-                        reintentos = String.Format("Reintento: {0}/{1}", RetryClientResponse, CancelacionConfigInfo.GeneralConfig.Attemps)
+                    If RetryClientResponse AndAlso AttempsCounterClientResponse > 0 Then
+                        reintentos = String.Format("Reintento: {0}/{1}", AttempsCounterClientResponse, CancelacionConfigInfo.GeneralConfig.Attemps)
                         msg += reintentos
                     End If
                     Log(vbNewLine)
@@ -549,8 +549,10 @@ Public Class xCNP100010
                         Try
                             ' Repoints the global connection settings to this company's databases,
                             ' so the BAL and CLS_CompaniaBAL calls below act on it. If this
-                            ' returns False, the previous company's settings remain in effect.
-                            ChangeConfig99Connection(Myproject.ProjectId)
+                            ' returns False, the company is skipped and the error is logged.
+                            If Not ChangeConfig99Connection(Myproject.ProjectId) Then
+                                Throw New Exception("No se pudo cambiar la conexión a la Empresa configurada.")
+                            End If
                             Dim Compania As CoreFoundation.eBook.EntityObjects.DefaultBooks.CLS_CompaniaInfo = New CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_CompaniaBAL().GetCompaniaInfo
                             If Compania Is Nothing Then
                                 Throw New Exception("No se encuentra la configuración de la Empresa, primero debe configurar su RFC")
@@ -583,7 +585,7 @@ Public Class xCNP100010
                         End Try
                     Next
                     If Not RetryClientResponse Then
-                        RetryClientResponse = False
+                        AttempsCounterClientResponse = 0
                     End If
                     SaveDateClientResponse(DateAndTime.Now)
                 End If
@@ -605,15 +607,17 @@ Public Class xCNP100010
                     msg += "Consulta realizada, Proveedores."
 
                     Dim reintentos As String = String.Empty
-                    If RetrySupplierResponse > 0 Then
-                        reintentos = String.Format("Reintento: {0}/{1}", RetrySupplierResponse, CancelacionConfigInfo.GeneralConfig.Attemps)
+                    If RetrySupplierResponse AndAlso AttempsCounterSupplierResponse > 0 Then
+                        reintentos = String.Format("Reintento: {0}/{1}", AttempsCounterSupplierResponse, CancelacionConfigInfo.GeneralConfig.Attemps)
                         msg += reintentos
                     End If
                     Log(vbNewLine)
                     Log(String.Concat("PROCESO EJECUTADO: Consultando solicitudes de cancelación de proveedores. ", reintentos))
                     For Each Myproject In CancelacionConfigInfo.ProjectsConfig
                         Try
-                            ChangeConfig99Connection(Myproject.ProjectId)
+                            If Not ChangeConfig99Connection(Myproject.ProjectId) Then
+                                Throw New Exception("No se pudo cambiar la conexión a la Empresa configurada.")
+                            End If
                             Dim Compania As CoreFoundation.eBook.EntityObjects.DefaultBooks.CLS_CompaniaInfo = New CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_CompaniaBAL().GetCompaniaInfo
                             If Compania Is Nothing Then
                                 Throw New Exception("No se encuentra la configuración de la Empresa, primero debe configurar su RFC")
@@ -651,7 +655,7 @@ Public Class xCNP100010
                         End Try
                     Next
                     If Not RetrySupplierResponse Then
-                        RetrySupplierResponse = False
+                        AttempsCounterSupplierResponse = 0
                     End If
                     SaveDateSupplierResponse(DateAndTime.Now)
                 End If
