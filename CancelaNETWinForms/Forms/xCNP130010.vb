@@ -231,6 +231,8 @@ Public Class xCNP130010
                 dtDetailPendientes = ObjBal.GetCancelacionesDetails(lstNUM_DOC)
             End If
 
+            If (dtHeaderPendientes Is Nothing) Then Return Nothing
+
             dtHeaderPendientes.TableName = "Header"
             dtDetailPendientes.TableName = "Details"
 
