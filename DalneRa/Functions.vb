@@ -17,9 +17,8 @@ Module Functions
     Public idBkTendenciasTemp_99 As Integer
     Public idBkCompara_99 As Integer
     ''' <summary>
-    ''' obtainFormulas appends six entries on each call, and nothing in this module clears the list.
-    ''' Unless it is cleared elsewhere, a second month close in the same session passes both months'
-    ''' formulas to calculateBook.
+    ''' obtainFormulas appends six entries on each call. calculateBooksCierreMes clears the list
+    ''' before calling it, so each month close passes only that month's formulas to calculateBook.
     ''' </summary>
     Public formulass As New List(Of String)
     Public codNumPlantilla_99 As String
@@ -526,12 +525,11 @@ Module Functions
                     sqlupd = "DELETE FROM " & bookToUpdate & " WHERE cuenta='" & CUENTA & "';"
                     sqlupd = sqlupd & "INSERT INTO " & bookToUpdate & " (num_doc, anio, tipoinf, cuenta, depto, cuentaDepto, "
                     sqlupd = sqlupd & " TACU, TBALANCE1, TBALANCE2) "
-                    ' By this point MES and ANIO have each been stepped back twice, so for a MES
-                    ' of 1 or 2 the inserted anio is one less than the year passed in: MES 2 of
-                    ' year 24 inserts anio 23. With depto '50', the stored cuentaDepto
-                    ' 390011010050 is what the cuentadepto formula in obtainFormulas gives for
-                    ' this row.
-                    sqlupd = sqlupd & " VALUES (1, " & ANIO & ", 1, '" & CUENTA & "', '50', '" & CUENTA & "50',"
+                    ' By this point MES and ANIO have each been stepped back twice, so the
+                    ' inserted anio is taken from ANOANTERIOR, the year passed in. With depto
+                    ' '50', the stored cuentaDepto 390011010050 is what the cuentadepto formula
+                    ' in obtainFormulas gives for this row.
+                    sqlupd = sqlupd & " VALUES (1, " & ANOANTERIOR & ", 1, '" & CUENTA & "', '50', '" & CUENTA & "50',"
                     sqlupd = sqlupd & SaldoMes1 & "," & SaldoMes2 & "," & SaldoMes3 & ")"
 
                     If DataAccess.SqlHelper.ExecuteNonQuery(sqlupd, [GLOBAL].CONFIG.SystemConnectionString) < 0 Then
@@ -856,7 +854,7 @@ Module Functions
 
         ' The delete, one insert per key and the num_doc update go as a single batch between begin
         ' tran and commit tran, so the old rows are replaced rather than added to.
-        Qry = "begin tran; " & "delete from " & bookToUpdate & ";" & vbCrLf
+        Qry = "set xact_abort on; begin tran; " & "delete from " & bookToUpdate & ";" & vbCrLf
 
 
         Try
@@ -935,6 +933,7 @@ Module Functions
         monthName = ""
         'obtengo la formula de cada mes
         loadArguments()   'Carga arrreglos de formulas
+        formulass.Clear()
         obtainFormulas(mes)
         '16  Actualizo las formulas del mes vigente en el Book Real
         calculateBook(bookRealId, formulass)
@@ -1096,7 +1095,7 @@ Module Functions
 
             ' Runs of apostrophes in the tnombremes text collapse to one, so "nombremes =
             ' ''MARZO''" becomes "nombremes = 'MARZO'". Single apostrophes pass through unchanged.
-            For i = 1 To Len(fieldNamenombreMes.Trim())
+            For i = 1 To Len(fieldNamenombreMes)
                 If Mid(fieldNamenombreMes, i, 1) = "'" Then
                     If Mid(fieldNamenombreMes, i, 1) = "'" And apostrofe = True Then
                         'nada
@@ -1536,7 +1535,7 @@ Module Functions
 
                     Dim rpt_cls As New LORVAVEX.MINETRA.WinForms.eBook.CLS_Report
 
-                    Dim oRep As New CrystalDecisions.CrystalReports.Engine.ReportDocument
+                    Dim oRep As CrystalDecisions.CrystalReports.Engine.ReportDocument
 
                     Dim Param As Hashtable = Nothing
                     oRep = LORVAVEX.MINETRA.WinForms.eBook.CLS_Report.LoadRPT(CR_File, Param, [GLOBAL].CONFIG.SystemConnectionString)
@@ -1575,6 +1574,10 @@ Module Functions
                     oRep.Export()
 
                     oDOptions = Nothing
+
+                    oRep.Close()
+                    oRep.Dispose()
+                    dgv.Dispose()
 
                     'Controlar Barra de Progreso
                     If barraProgress IsNot Nothing Then barraProgress.Refresh() : Application.DoEvents()
