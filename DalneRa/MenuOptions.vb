@@ -207,7 +207,7 @@ Public Class MenuOptions
                 Using FRM As New frm_SucsGetChangeData
                     With FRM
                         FRM.prop_CambiaEmpresaAutomatico = True
-                        FRM.WorkSpace = BUS_DashBoard.WorkSpace
+                        If Not BUS_DashBoard Is Nothing Then FRM.WorkSpace = BUS_DashBoard.WorkSpace
                         FRM.initialCompanyValue = lEmpresa
                         FRM.txtUenName.Text = lEmpresa
                         ' Month 1 to 12 maps to list index 0 to 11, so "3" selects index 2; a
@@ -217,8 +217,8 @@ Public Class MenuOptions
                         FRM.ShowDialog()
                     End With
                 End Using
-                ' Runs after the dialog closes, whatever the user chose in it.
-                LORVAVEX.MINETRA.WinForms.Estuder.CLS_EXEC_MENU_OPTIONS.performModifyWS(BUS_DashBoard.WorkSpaceId, CStr(0), "", "")
+                ' Runs after the dialog closes, whatever the user chose in it, when a dashboard was loaded.
+                If Not BUS_DashBoard Is Nothing Then LORVAVEX.MINETRA.WinForms.Estuder.CLS_EXEC_MENU_OPTIONS.performModifyWS(BUS_DashBoard.WorkSpaceId, CStr(0), "", "")
             Else
                 MessageBox.Show("No recibí parámetros: [Empresa, Mes, Anio]", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
