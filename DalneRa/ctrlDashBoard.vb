@@ -22,7 +22,7 @@ Public Class ctrlDashBoard
                 bContinua = False
                 Me.Cursor = Cursors.WaitCursor
 
-                If Me.dgvDashBoard.CurrentRow IsNot Nothing AndAlso dgvDashBoard.Columns(e.ColumnIndex).Name.Trim.ToUpper = Anexxe.Name.Trim.ToUpper AndAlso
+                If e.RowIndex >= 0 AndAlso Me.dgvDashBoard.CurrentRow IsNot Nothing AndAlso dgvDashBoard.Columns(e.ColumnIndex).Name.Trim.ToUpper = Anexxe.Name.Trim.ToUpper AndAlso
                     Not String.IsNullOrEmpty(Me.dgvDashBoard.CurrentRow.Cells("Anexo").Value.ToString.Trim) Then
 
                     ' A positive integer in the Anexo cell is used as a dashboard id. Any other
