@@ -144,8 +144,8 @@ Public Class frmCatalogoMaestroContpaq
     End Function
 
     ''' <summary>
-    ''' A failed insert is reported and the loop moves on, so the caller can still return True with
-    ''' some rows missing.
+    ''' A failed insert is reported and the exception is raised again, so the loop stops and the
+    ''' caller returns False.
     ''' </summary>
     Private Sub insertaCuenta(tableNameCatMaestro As String, rowCuenta As DataRow, CveDepto As String)
         Try
@@ -176,6 +176,7 @@ Public Class frmCatalogoMaestroContpaq
             SqlHelper.ExecuteNonQuery(_query, CONFIG.SystemConnectionString)
         Catch ex As Exception
             MessageBox.Show("Inserta cuenta en Catálogo Maestro: " & ex.Message)
+            Throw
         End Try
 
     End Sub
