@@ -125,11 +125,12 @@ Public Class frmDesgloseCuentasERPcarone
             Dim l_str_ConsoftsExeName As String = "eFacturas.exe"
             Dim l_str_params As String = LORVAVEX.PROCNASA.[GLOBAL].gUsuario.Login & " " & LORVAVEX.PROCNASA.[GLOBAL].gUsuario.Password & " " & "CCB4" & " " & l_str_RFC_Emisor & l_str_RFC_Receptor
             Dim l_info = New System.Diagnostics.ProcessStartInfo(l_str_ConsoftsExeName, l_str_params)
-            Dim l_proc = New System.Diagnostics.Process()
-            l_proc.StartInfo = l_info
-            l_proc.Start()
-            ' This blocks the form until the viewer process exits.
-            l_proc.WaitForExit()
+            Using l_proc As New System.Diagnostics.Process()
+                l_proc.StartInfo = l_info
+                l_proc.Start()
+                ' This blocks the form until the viewer process exits.
+                l_proc.WaitForExit()
+            End Using
 
         Catch ex As Exception
             MessageBox.Show("btnVerFactura_ItemClick: " + ex.Message)
