@@ -369,13 +369,18 @@ Public Class frmMain
         End If
     End Sub
     ''' <summary>
-    ''' Checks only that a brand code was entered. Whether it exists in the catalog is checked later
-    ''' by the brand query.
+    ''' Checks only that a brand code was entered and a year was selected. Whether the brand exists
+    ''' in the catalog is checked later by the brand query.
     ''' </summary>
     Private Function isValidInfo() As Boolean
         If Len(txtBrandName.Text.Trim) = 0 Then
             MessageBox.Show("Debe seleccionar la clave de Marca", "Aviso")
             txtBrandName.Focus()
+            Return False
+        End If
+        If lstYears.SelectedItem Is Nothing Then
+            MessageBox.Show("Debe seleccionar el año", "Aviso")
+            lstYears.Focus()
             Return False
         End If
 
