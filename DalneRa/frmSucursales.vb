@@ -476,7 +476,7 @@ Public Class frmSucursales
                 yAct = lastYear
             End If
 
-            Me.CtrlDashBoard.dgvDashBoard.Columns(7).HeaderText = lTitles(nMonth) + " '" + yAct
+            If Me.CtrlDashBoard.dgvDashBoard.Columns.Count > 7 Then Me.CtrlDashBoard.dgvDashBoard.Columns(7).HeaderText = lTitles(nMonth) + " '" + yAct
             If nMonth > 0 Then
                 nMonth -= 1
             Else
@@ -484,7 +484,7 @@ Public Class frmSucursales
                 yAct = lastYear
             End If
 
-            Me.CtrlDashBoard.dgvDashBoard.Columns(9).HeaderText = lTitles(nMonth) + " '" + yAct
+            If Me.CtrlDashBoard.dgvDashBoard.Columns.Count > 9 Then Me.CtrlDashBoard.dgvDashBoard.Columns(9).HeaderText = lTitles(nMonth) + " '" + yAct
             If nMonth > 0 Then
                 nMonth -= 1
             Else
@@ -492,7 +492,7 @@ Public Class frmSucursales
                 yAct = lastYear
             End If
 
-            Me.CtrlDashBoard.dgvDashBoard.Columns(11).HeaderText = lTitles(nMonth) + " '" + yAct
+            If Me.CtrlDashBoard.dgvDashBoard.Columns.Count > 11 Then Me.CtrlDashBoard.dgvDashBoard.Columns(11).HeaderText = lTitles(nMonth) + " '" + yAct
             If nMonth > 0 Then
                 nMonth -= 1
             Else
@@ -500,7 +500,7 @@ Public Class frmSucursales
                 yAct = lastYear
             End If
 
-            Me.CtrlDashBoard.dgvDashBoard.Columns(13).HeaderText = lTitles(nMonth) + " '" + yAct
+            If Me.CtrlDashBoard.dgvDashBoard.Columns.Count > 13 Then Me.CtrlDashBoard.dgvDashBoard.Columns(13).HeaderText = lTitles(nMonth) + " '" + yAct
             If nMonth > 0 Then
                 nMonth -= 1
             Else
@@ -508,7 +508,7 @@ Public Class frmSucursales
                 yAct = lastYear
             End If
 
-            Me.CtrlDashBoard.dgvDashBoard.Columns(15).HeaderText = lTitles(nMonth) + " '" + yAct
+            If Me.CtrlDashBoard.dgvDashBoard.Columns.Count > 15 Then Me.CtrlDashBoard.dgvDashBoard.Columns(15).HeaderText = lTitles(nMonth) + " '" + yAct
         End If
     End Sub
 
@@ -654,7 +654,6 @@ Public Class frmSucursales
     End Sub
 
     Private Sub tsbtnHome_Click(sender As Object, e As EventArgs) Handles tsbtnHome.Click
-        Me.CtrlDashBoard.ReloadPrincipalDashBoard()
         If Me.bContinua Then
             Try
                 Me.bContinua = False
@@ -1168,6 +1167,7 @@ Public Class frmSucursales
 
 
             frmMaximoDetalleERP.ShowDialog()
+            frmMaximoDetalleERP.Dispose()
         Catch ex As Exception
             MessageBox.Show("tsbtnMaximoDetalleERP_Click:" & ex.Message)
         End Try
