@@ -262,6 +262,7 @@ Public Class frm_SucsGetChangeData
                 Dim i As Integer
                 Dim currentString As String = ""
                 Dim exclamationFound As Boolean = False
+                field6NameTemplate = field6NameTemplate.Trim
                 ' Collapses each run of consecutive single quotes into one, so a''b becomes a'b.
                 ' All other characters are copied unchanged.
                 For i = 1 To Len(field6NameTemplate.Trim)
@@ -417,6 +418,10 @@ Public Class frm_SucsGetChangeData
     Private Sub posicionarEnPeriodoEmpresa()
         'Obtener la clave de Empresa, tomar el cuarto digito de la Clave y ubicar el periodo de proceso de su sistema contable
         Try
+            MesProceso = 0
+            AnioProceso = 0
+            numMesEF = 0
+            numAnioEF = 0
             If Not String.IsNullOrEmpty(txtUenName.Text) Then
                 ' Takes the fourth character of the displayed company text and converts it
                 ' implicitly to Integer. Text shorter than four characters or a non-digit throws,
@@ -468,8 +473,8 @@ Public Class frm_SucsGetChangeData
                 Dim dataRowsMesP() As DataRow = dtProjects.Select("ProgramName='" & ProgramName & "' AND Sectionname='" & SectionName & "' AND Variablename='MesProceso'")
                 If Not dataRowsMesP Is Nothing AndAlso dataRowsMesP.Length > 0 Then
                     ' A DBNull value or a missing row keeps the previous MesProceso. These fields
-                    ' are not reset between companies, so a company without its own row inherits
-                    ' the last company's period.
+                    ' are reset for each company in posicionarEnPeriodoEmpresa, so a company
+                    ' without its own row keeps zero.
                     MesProceso = IIf(IsDBNull(dataRowsMesP(0)("NumeroValue")), MesProceso, dataRowsMesP(0)("NumeroValue"))
                 End If
 
