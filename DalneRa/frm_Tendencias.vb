@@ -143,9 +143,11 @@ Public Class frm_Tendencias
                 consultDataTable = SqlHelper.ExecuteDatatable(query, CONFIG.SystemConnectionString)
                 If consultDataTable Is Nothing Then
                     MessageBox.Show("No hay registros en book de Meses/Fórmulas.")
+                    Functions.changeCancel = True
                     Exit Sub
                 ElseIf consultDataTable.Rows.Count = 0 Then
                     MessageBox.Show("No hay registros en book de Meses/Fórmulas.")
+                    Functions.changeCancel = True
                     Exit Sub
                 End If
                 ' This upper-case month name is what saveAditionalInfo stores with the session.
@@ -381,6 +383,7 @@ Public Class frm_Tendencias
                 saveAditionalInfo()
             Catch ex As Exception
                 MessageBox.Show(Application.ProductName & ": Error el ejecutar query " & strUpdate & ex.Message)
+                Functions.changeCancel = True
             Finally
                 Me.Cursor = System.Windows.Forms.Cursors.Default
                 ' Exit Sub inside the Try still runs this Finally, so the form is disposed on
@@ -436,7 +439,7 @@ Public Class frm_Tendencias
     End Sub
 
     ''' <summary>
-    ''' Only the company is checked here. Year and month come from the list selections.
+    ''' The company and the selected year are checked here. The month comes from the list selection.
     ''' </summary>
     Private Function isValidInfo() As Boolean
         Dim retVal As Boolean
@@ -444,6 +447,10 @@ Public Class frm_Tendencias
         If txtUenName.Text.Trim.Length = 0 Then
             MessageBox.Show("Debe seleccionar la clave de Empresa", "Aviso")
             txtUenName.Focus()
+            retVal = False
+        ElseIf lstYears.SelectedItem Is Nothing Then
+            MessageBox.Show("Debe seleccionar el año", "Aviso")
+            lstYears.Focus()
             retVal = False
         Else
             retVal = True
