@@ -354,6 +354,7 @@ Public Class frm_UENsMakeAdition
                 Return 0
             End If
         ElseIf infoType = "H" Then
+            If IsNothing(bookInfo) OrElse bookInfo.Id <= 0 Then Return 0
             tableName = bookInfo.HeaderTableName
         Else
             Return 0
@@ -440,9 +441,9 @@ Public Class frm_UENsMakeAdition
                     & "t00plan,tmesplan,tacuplan,tmesantplan, sal00plan,tmesAnioAnt,tacuAnioAnt,nombremes" _
                     & ")VALUES (" _
                     & "'" & bookToWriteId & "',getdate(),'LORVAVEX',0,0,0,1,'" & Replace(acc.year, "'", "''") & "','" & Replace(acc.infoType, "'", "''") & "','" & Replace(acc.account, "'", "''") & "','" & Replace(acc.dept, "'", "''") & "','" & Replace(acc.branch, "'", "''") & "','" & Replace(keyValue, "'", "''") & "'," _
-                    & acc.InitialBalance & "," & acc.MonthBalance & "," & acc.AccumulatedBalance & "," & acc.PreviewMonthBalance & "," & acc.Sal00Balance & "," _
-                    & acc.InitialBudget & "," & acc.MonthBudget & "," & acc.AccumulatedBudget & "," & acc.PreviewMonthBudged & "," & acc.Sal00Budget & "," _
-                    & acc.MonthPreviewYear & "," & acc.AccumulatedPreviewYear & ",'" & Replace(Me.selectedMonth, "'", "''") & "');" & vbCrLf
+                    & sqlNum(acc.InitialBalance) & "," & sqlNum(acc.MonthBalance) & "," & sqlNum(acc.AccumulatedBalance) & "," & sqlNum(acc.PreviewMonthBalance) & "," & sqlNum(acc.Sal00Balance) & "," _
+                    & sqlNum(acc.InitialBudget) & "," & sqlNum(acc.MonthBudget) & "," & sqlNum(acc.AccumulatedBudget) & "," & sqlNum(acc.PreviewMonthBudged) & "," & sqlNum(acc.Sal00Budget) & "," _
+                    & sqlNum(acc.MonthPreviewYear) & "," & sqlNum(acc.AccumulatedPreviewYear) & ",'" & Replace(Me.selectedMonth, "'", "''") & "');" & vbCrLf
             Next
 
             ' Copies each row's cve_enc into num_doc. Reads in this form filter on num_doc>0.
@@ -476,6 +477,10 @@ Public Class frm_UENsMakeAdition
             Return 0
         End Try
 
+    End Function
+
+    Private Function sqlNum(ByVal value As Object) As String
+        Return Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Private Sub saveAditionalInfoX()
