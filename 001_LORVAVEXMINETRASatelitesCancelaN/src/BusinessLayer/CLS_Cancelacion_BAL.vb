@@ -949,22 +949,20 @@ Public Class CLS_Cancelacion_BAL
 				' Both lists are split on comma, semicolon and space. A stored address is kept
 				' only when it also appears in the incoming list, and each incoming address is
 				' added once, so the saved value holds the incoming addresses. Example: stored
-				' "a@x;b@x" and incoming "b@x;c@x" give "b@x;c@x". Presence is tested with
-				' IndexOf, which is a substring match, so "a@x" counts as present once "ba@x" is
-				' in the string. Empty pieces are never added, because IndexOf of an empty string
-				' is 0.
-				Dim emailsOriginales() As String = SupplierENT.Email.Split(New Char() {","c, ";"c, " "c})
-				Dim emailsNuevosArray() As String = EmailEmisor.Split(New Char() {","c, ";"c, " "c})
+				' "a@x;b@x" and incoming "b@x;c@x" give "b@x;c@x". Presence is tested against
+				' the whole addresses already added, and empty pieces are dropped by the split.
+				Dim emailsOriginales() As String = SupplierENT.Email.Split(New Char() {","c, ";"c, " "c}, StringSplitOptions.RemoveEmptyEntries)
+				Dim emailsNuevosArray() As String = EmailEmisor.Split(New Char() {","c, ";"c, " "c}, StringSplitOptions.RemoveEmptyEntries)
 				emailsCadena = String.Empty
 				For Each strOriginal As String In emailsOriginales
 					For Each strNuevo As String In emailsNuevosArray
 						'Agregando Correos
-						If (strOriginal = strNuevo AndAlso emailsCadena.IndexOf(strOriginal) < 0) Then
+						If (strOriginal = strNuevo AndAlso Array.IndexOf(emailsCadena.Split(";"c), strOriginal) < 0) Then
 							If (Not String.IsNullOrWhiteSpace(emailsCadena)) Then
 								emailsCadena &= ";"
 							End If
 							emailsCadena &= strOriginal
-						ElseIf (strOriginal <> strNuevo AndAlso emailsCadena.IndexOf(strNuevo) < 0) Then
+						ElseIf (strOriginal <> strNuevo AndAlso Array.IndexOf(emailsCadena.Split(";"c), strNuevo) < 0) Then
 							If (Not String.IsNullOrWhiteSpace(emailsCadena)) Then
 								emailsCadena &= ";"
 							End If
