@@ -530,7 +530,7 @@ Public Class CLS_Cancelacion_BAL
 				html.AppendLine(String.Format("<td align = left colspan = 1> {0} </td>", linea("UUID").ToString))
 				html.AppendLine(String.Format("<td align = right colspan = 1> {0} </td>", monto.ToString("C2")))
 				html.AppendLine(String.Format("<td align = left colspan = 1> {0} </td>", fechaSolicitud))
-				html.AppendLine(String.Format("<td align = left colspan = 1> {0} </td>", GetEstatusCancelacion(linea("Estatus de Cancelacion"))))
+				html.AppendLine(String.Format("<td align = left colspan = 1> {0} </td>", GetEstatusCancelacion(DirectCast([Enum].Parse(GetType(CLS_ComprobanteInfo.eEstatusCancelacion), linea("Estatus de Cancelacion").ToString(), True), CLS_ComprobanteInfo.eEstatusCancelacion))))
 				html.AppendLine("</tr>")
 
 			Next
