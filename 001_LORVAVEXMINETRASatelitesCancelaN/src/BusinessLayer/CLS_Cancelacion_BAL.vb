@@ -1034,6 +1034,7 @@ Public Class CLS_Cancelacion_BAL
 		Try
 			Dim con As Stopwatch = Stopwatch.StartNew
 			Dim tasks As List(Of Task(Of CLS_FacturasCancelacion_Info)) = New List(Of Task(Of CLS_FacturasCancelacion_Info))
+			Dim existenErrores As Boolean = False
 			For Each cancelacion As CLS_FacturasCancelacion_Info In solicitudes
 				Try
 					CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = ConfigSatelite.CancelaCFDI.eStep.NOTICE, .MssgGral = "Respondiendo a solicitudes de cancelación", .MssgDet = "3, 5 segundos"})
@@ -1050,6 +1051,10 @@ Public Class CLS_Cancelacion_BAL
 			Dim results = Await Task.WhenAll(tasks)
 
 			For Each rest In results
+				If rest Is Nothing Then
+					existenErrores = True
+					Continue For
+				End If
 				Dim Solicitud = solicitudes.Find(Function(valor) valor.UUID = rest.UUID)
 				If Solicitud IsNot Nothing Then
 					Dim compareCancelacion = rest
@@ -1061,7 +1066,7 @@ Public Class CLS_Cancelacion_BAL
 			' Elapsed.Seconds is only the seconds component (0-59). A run of 75 seconds prints 15.
 			Console.WriteLine(con.Elapsed.Seconds)
 
-			CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = ConfigSatelite.CancelaCFDI.eStep.FIN, .MssgGral = "El proceso de respuesta a solicitudes de cancelación fue finalizado correctamente"})
+			CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = ConfigSatelite.CancelaCFDI.eStep.FIN, .MssgGral = If(existenErrores, "El proceso de respuesta a solicitudes de cancelación fue finalizado", "El proceso de respuesta a solicitudes de cancelación fue finalizado correctamente")})
 		Catch ex As Exception
 			CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = ConfigSatelite.CancelaCFDI.eStep.ERR, .MssgError = String.Format("Se ha generado un error al responder las solicitudes de cancelación '{0}'", ex.Message)})
 		End Try
@@ -1069,8 +1074,12 @@ Public Class CLS_Cancelacion_BAL
 
 	Private Async Function ResponderSolicitudAsync(CallBack As CLS_BackgroundCallBack, cancelacion As CLS_FacturasCancelacion_Info, blnAceptacion As Boolean, tipoCancelacion As CLS_FacturasCancelacion_Info.eTipoCancelacion, motivo As String) As Task(Of CLS_FacturasCancelacion_Info)
 		' There is no Await in this function, so it runs synchronously on the caller's thread and
-		' returns a task that is already complete.
-		ResponderSolicitud(CallBack, cancelacion, blnAceptacion, tipoCancelacion, motivo, True)
+		' returns a task that is already complete, or Nothing when the answer returned an error message.
+		Dim mensaje As String = ResponderSolicitud(CallBack, cancelacion, blnAceptacion, tipoCancelacion, motivo, True)
+		If Not String.IsNullOrWhiteSpace(mensaje) Then
+			CallBack.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = ConfigSatelite.CancelaCFDI.eStep.ERR, .MssgError = String.Format("{0}: {1}", cancelacion.UUID, mensaje)})
+			Return Nothing
+		End If
 		Return cancelacion
 	End Function
 
