@@ -859,11 +859,10 @@ Public Class CLS_SATCancelados
                         End If
                     End If
                     If Cancelacion Is Nothing Then
-                        ' Tipo follows CurrentProcess, not the page the row came from. UUIDs that
-                        ' fall through from the issued search to the received page are still
-                        ' recorded as Emitidas.
+                        ' Tipo follows the page the row came from, so UUIDs that fall through from
+                        ' the issued search to the received page are recorded as Recibidas.
                         Cancelacion = New CLS_FacturasCancelacion_Info With {
-                            .Tipo = IIf(CurrentProcess = Process.CanceledInvoicesIssued, CLS_FacturasCancelacion_Info.eTipoCancelacion.Emitidas, CLS_FacturasCancelacion_Info.eTipoCancelacion.Recibidas),
+                            .Tipo = IIf(CurrentStep = Steps.OnGetCanceledInvoicesIssued OrElse CurrentStep = Steps.OnGetUUIDIssued, CLS_FacturasCancelacion_Info.eTipoCancelacion.Emitidas, CLS_FacturasCancelacion_Info.eTipoCancelacion.Recibidas),
                             .UUID = UUID,
                             .EstatusCancelacion = CLS_ComprobanteInfo.eEstatusCancelacion.Cancelado,
                             .RFCReceptor = Tbody.Children(i)?.Children(4)?.InnerText,
