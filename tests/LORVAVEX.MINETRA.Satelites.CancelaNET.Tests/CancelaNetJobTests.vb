@@ -229,6 +229,22 @@ Public Class CancelaNetJobTests
     End Sub
 
     <Fact>
+    Public Sub AnsweringRequestsKeepsEverySupplierAddressGiven()
+        ReadyForCancellation(10)
+        project.SetDocument("eFact_GeneralConfig", "CFDIEnProduccion", False, "CFDVersion", Cfdi40, "PSECFDI", 0)
+        Dim supplier As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_SupplierBAL()
+        Dim books As New CLS_Book With {.ConnectionString = project.Book}
+        If Not books.ChkifBookExists("eFact_Supplier") Then books.CreateBook(supplier.GetBookStructure("CancelaNet"))
+        project.SetDocument("eFact_Supplier", "Rfc", Proveedor, "RazonSocial", "Proveedor", "Email", "anterior@correo.example")
+        Dim rows = PendingRequests(1)
+        rows.Rows(0)("EmailEmisor") = "ana.proveedor@correo.example;proveedor@correo.example"
+
+        Run(Sub(callback) Call New CLS_Cancelacion_BAL() With {.CurrentDirectory = project.Folder}.ReponderSolicitudesCancelacion(callback, rows, True))
+
+        Assert.Equal("ana.proveedor@correo.example;proveedor@correo.example", supplier.GetEntityObjectByRfc(Proveedor).Email)
+    End Sub
+
+    <Fact>
     Public Sub AnsweringStopsWhenFewerFoliosRemainThanRowsSelected()
         ReadyForCancellation(1)
         Dim rows = PendingRequests(2)
