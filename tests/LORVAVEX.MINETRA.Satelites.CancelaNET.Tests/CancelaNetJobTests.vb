@@ -245,6 +245,15 @@ Public Class CancelaNetJobTests
     End Sub
 
     <Fact>
+    Public Sub TheSummaryTableNamesTheStatusOfEachRequest()
+        Dim bal As New CLS_Cancelacion_BAL()
+        Dim table = bal.ConfiguracionTablaComprobantes()
+        table.Rows.Add(1, Proveedor, Project.Rfc, Guid.NewGuid().ToString().ToUpperInvariant(), Now, "Proveedor", "Empresa", Today, 1160D, "EnProceso")
+
+        Assert.Contains("Comentario: En Proceso", bal.GetPlantilla(table))
+    End Sub
+
+    <Fact>
     Public Sub AnsweringStopsWhenFewerFoliosRemainThanRowsSelected()
         ReadyForCancellation(1)
         Dim rows = PendingRequests(2)
