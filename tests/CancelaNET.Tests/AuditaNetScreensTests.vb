@@ -69,6 +69,35 @@ Public Class AuditaNetScreensTests
         Assert.Equal(march.OrderBy(Function(u) u), table.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("UUID"))).OrderBy(Function(u) u))
     End Sub
 
+    ''' <summary>PCANC / CfdiCancellationForm: with no month chosen the search asks for one; with the database out of reach it reports the error instead of ending the program.</summary>
+    <Fact>
+    Public Sub CfdiCancellationFormAsksForTheMonthAndReportsAnUnreachableDatabase()
+        Dim book As String = LORVAVEX.PROCNASA.GLOBAL.CONFIG.CONN_STRING_BOOK
+        Using dialogs As New Dialogs(DialogResult.OK)
+            Using form As New CfdiCancellationForm()
+                form.Show()
+                CancelaNETFormsTests.Item(Of DevExpress.XtraEditors.SpinEdit)(form, "AnioSpinEdit").EditValue = 2025
+                CancelaNETFormsTests.Item(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "MonthComboBoxEdit").SelectedIndex = -1
+                CancelaNETFormsTests.Item(Of DevExpress.XtraEditors.SimpleButton)(form, "SearchSimpleButton").PerformClick()
+                Assert.Contains("Debe establecer un mes", dialogs.All)
+                CancelaNETFormsTests.Item(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "MonthComboBoxEdit").SelectedIndex = 2
+                LORVAVEX.PROCNASA.GLOBAL.CONFIG.CONN_STRING_BOOK = "Data Source=127.0.0.1,1;User ID=sa;Password=x;Initial Catalog=eBook;Connect Timeout=2"
+                Try
+                    CancelaNETFormsTests.Item(Of DevExpress.XtraEditors.SimpleButton)(form, "SearchSimpleButton").PerformClick()
+                    Dim load As Threading.Thread = CType(GetType(CfdiCancellationForm).GetField("CallBack", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(form), LORVAVEX.PROCNASA.BackgroundTask.CLS_BackgroundCallBack).ThreadToRun
+                    Dim until As Date = Now.AddSeconds(30)
+                    While Now < until AndAlso load.IsAlive
+                        Application.DoEvents()
+                        Threading.Thread.Sleep(20)
+                    End While
+                Finally
+                    LORVAVEX.PROCNASA.GLOBAL.CONFIG.CONN_STRING_BOOK = book
+                End Try
+                Assert.Equal(2, dialogs.Shown.Count)
+            End Using
+        End Using
+    End Sub
+
     ''' <summary>PCANC's cancel (CLS_Cancelaciones.CancelaCFDI): the PAC cancels the invoice, and the request is recorded with a CANC folio while the transaction holds the series.</summary>
     <Fact>
     Public Sub CancelaCfdiCancelsAtThePacAndRecordsTheCancellation()
