@@ -314,7 +314,7 @@ Partial Public Class CancelacionFacturasForm
                 ElseIf xf.WebBrowserSAT IsNot Nothing Then
                     ' A login counts only when the browser ends exactly on the portal root
                     ' address.
-                    If xf.WebBrowserSAT.Url.ToString <> "https://portalcfdi.facturaelectronica.sat.gob.mx/" Then
+                    If xf.WebBrowserSAT.Url Is Nothing OrElse xf.WebBrowserSAT.Url.ToString <> "https://portalcfdi.facturaelectronica.sat.gob.mx/" Then
                         IsCorrectLogin = False
                     End If
                 ElseIf xf.WebBrowserSAT IsNot Nothing AndAlso xf.WebBrowserSAT.Document IsNot Nothing AndAlso xf.WebBrowserSAT.Document.GetElementById("ctl00_MainContent_UpnlBusqueda") Is Nothing Then
