@@ -359,7 +359,7 @@ Partial Public Class CancelaProjectsForm
                 ElseIf form.WebBrowserSAT Is Nothing Then
                     validacionLogin = False
                 ElseIf Not form.WebBrowserSAT Is Nothing Then
-                    If Not form.WebBrowserSAT.Url.ToString = "https://portalcfdi.facturaelectronica.sat.gob.mx/" Then
+                    If form.WebBrowserSAT.Url Is Nothing OrElse Not form.WebBrowserSAT.Url.ToString = "https://portalcfdi.facturaelectronica.sat.gob.mx/" Then
                         validacionLogin = False
                     End If
                 ElseIf Not form.WebBrowserSAT Is Nothing AndAlso form.WebBrowserSAT.Document IsNot Nothing AndAlso form.WebBrowserSAT.Document.GetElementById("ctl00_MainContent_UpnlBusqueda") Is Nothing Then
