@@ -303,7 +303,7 @@ Partial Public Class CancelacionFacturasForm
             While State
                 AttempLogin += 1
                 Dim IsCorrectLogin As Boolean = True
-                Dim xf = New CancelaNETWinForms.Forms.SATProcess.SatLoginForm
+                Using xf As New CancelaNETWinForms.Forms.SATProcess.SatLoginForm
                 xf.Size = New Size(5, 5)
                 xf.AttemptLogin = AttempLogin
                 xf.ShowDialog()
@@ -335,6 +335,7 @@ Partial Public Class CancelacionFacturasForm
                 If IsCorrectLogin Then
                     State = False
                 End If
+                End Using
 
             End While
 
@@ -454,7 +455,10 @@ Partial Public Class CancelacionFacturasForm
         End Try
     End Sub
 
+    Private m_AcuseUUID As String
+
     Private Sub AcuseCancelacionPDFBarButtonItem_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles AcuseCancelacionPDFBarButtonItem.ItemClick
+        If Not bEnableEvents Then Exit Sub
         Try
             If bEnableEvents Then
                 bEnableEvents = False
@@ -508,6 +512,7 @@ Partial Public Class CancelacionFacturasForm
                             AddHandler SATProcess.OnProgressChanged, AddressOf OnProgressChanged
                             AddHandler SATProcess.OnFinished, AddressOf OnFinishedView
                             AddHandler SATProcess.OnError, AddressOf OnError
+                            m_AcuseUUID = UUID
                             SetMessageToSplash("Descargando acuses", "Por favor espere...")
                             SATProcess.Start()
                         End If
@@ -550,15 +555,16 @@ Partial Public Class CancelacionFacturasForm
 
     Private Sub OnError(sender As Object, e As EventArgs)
         CloseSplash()
-        ' The splash is closed before the SAT process error message is raised.
-        Throw New Exception(CType(sender, CLS_SATCancelados).ErrorMessage)
+        ' The splash is closed before the SAT process error message is shown. The sender is the
+        ' error message itself.
+        MessageBox.Show($"OnError: {sender}", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
 
     Private Sub OnFinishedView(sender As Object, e As EventArgs)
         Try
             CloseSplash()
-            ' The focused row is read again here, when the download finishes.
-            OpenFile(FacturasGridView.GetRowCellValue(FacturasGridView.FocusedRowHandle, "UUID"))
+            ' The UUID used is the one recorded when the download was started.
+            OpenFile(m_AcuseUUID)
             MessageBox.Show("Finalizado Correctamente",
                             "Información",
                             MessageBoxButtons.OK,
