@@ -148,6 +148,19 @@ Public Class CancelaNETFormsTests
         Assert.Equal(pending.OrderBy(Function(u) u), table.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("UUID"))).OrderBy(Function(u) u))
     End Sub
 
+    ''' <summary>PCAN: a request whose issuer RFC is blank, not null, counts as one whose data is still to be filled.</summary>
+    <Fact>
+    Public Sub PendingListPcanCountsABlankFieldAsMissing()
+        Dim table As New DataTable()
+        For Each column In {"UUID", "RFCEmisor", "EmisorRazonSocial", "RFCReceptor", "ReceptorRazonSocial", "FechaEmision", "FechaSolicitudCancelacion", "Total"}
+            table.Columns.Add(column)
+        Next
+        Dim row = table.Rows.Add(Guid.NewGuid().ToString(), "", "Emisor", Project.Rfc, "Empresa de pruebas", Today, Now, 100)
+        Using form As New CancelacionForm()
+            Assert.True(form.TheRecordHasFieldsToFill(row))
+        End Using
+    End Sub
+
     ''' <summary>
     ''' CNAA / CancelacionCfdiForm: a supplier's request received through the PAC is listed; answered
     ''' through CLS_Cancelacion_BAL (as the answer form hands its rows over) it reaches the PAC with
