@@ -106,7 +106,7 @@ Partial Public Class PendingCancellationForm
       While denyAccess
         numIntent = numIntent + 1
         Dim isValid As Boolean = True
-        Dim frm As SatLoginForm = New SatLoginForm()
+        Using frm As SatLoginForm = New SatLoginForm()
         frm.Size = New Size(5, 5)
         frm.AttemptLogin = numIntent
         frm.ShowDialog()
@@ -116,7 +116,7 @@ Partial Public Class PendingCancellationForm
         ElseIf frm.WebBrowserSAT Is Nothing Then
           isValid = False
         ElseIf frm.WebBrowserSAT IsNot Nothing Then
-          If Not frm.WebBrowserSAT.Url.ToString() = "https://portalcfdi.facturaelectronica.sat.gob.mx/" Then
+          If frm.WebBrowserSAT.Url Is Nothing OrElse Not frm.WebBrowserSAT.Url.ToString() = "https://portalcfdi.facturaelectronica.sat.gob.mx/" Then
             isValid = False
           End If
         ElseIf frm.WebBrowserSAT IsNot Nothing AndAlso frm.WebBrowserSAT.Document IsNot Nothing AndAlso
@@ -138,6 +138,7 @@ Partial Public Class PendingCancellationForm
         If isValid Then
           denyAccess = False
         End If
+        End Using
       End While
 
       ' This property is shared on Control, so it turns off the cross-thread check for every
