@@ -195,6 +195,7 @@ Partial Public Class PendingCancellationForm
                     If (ProcessAuto) Then
                         BitProcessAutomatic($"Ocurrio un conflicto. ProjectId:{tConf.ProjectId}  RFC: {tConf.RFC}  Error: {ex.Message}")
                         Me.Close()
+                        Exit Sub
                     Else
                         MessageBox.Show($"Ocurrio un conflicto. ProjectId:{tConf.ProjectId}  RFC: {tConf.RFC}  Error: {ex.Message}", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     End If
