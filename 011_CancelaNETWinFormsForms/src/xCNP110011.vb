@@ -294,8 +294,8 @@ Public Class xCNP110011
                     End If
                     ProjectandUUIDs.Clear()
                     ContAuto = 1
+                    ActualizarTabla()
                 End If
-                ActualizarTabla()
 
                 If splash.IsSplashFormVisible Then
                     splash.CloseWaitForm()
