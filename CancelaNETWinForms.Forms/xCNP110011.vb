@@ -111,7 +111,7 @@ Public Class xCNP110011
                 RespuestaRibbonPageGroup.Visible = TipoPendiente <> CLS_FacturasCancelacion_Info.eTipoCancelacion.CanceladosPorLosClientes
 
                 For Each CancelacionConfigProject As CancelacionConfigProjectsConfig In CancelacionConfigInfo.ProjectsConfig
-                    ChangeConfig99Connection(CancelacionConfigProject.ProjectId)
+                    CambiarConexionProyecto(CancelacionConfigProject.ProjectId)
                     Project = CancelacionConfigProject.ProjectId
                     If TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.CanceladosAProveedores Then
                         Dim CancelacionCFDI = New CLS_CancelacionCFDI()
@@ -243,7 +243,7 @@ Public Class xCNP110011
                 Dim LoadedUUIDs As New List(Of String)
 
                 For Each CancelacionConfigProject In CancelacionConfigInfo.ProjectsConfig
-                    ChangeConfig99Connection(CancelacionConfigProject.ProjectId)
+                    CambiarConexionProyecto(CancelacionConfigProject.ProjectId)
                     Project = CancelacionConfigProject.ProjectId
                     Dim oCancelacionCFDI As New CLS_CancelacionCFDI
 
@@ -995,7 +995,7 @@ Public Class xCNP110011
             Dim DtDlleTotal As New DataTable
 
             For Each CancelacionConfigProject In CancelacionConfigInfo.ProjectsConfig
-                ChangeConfig99Connection(CancelacionConfigProject.ProjectId)
+                CambiarConexionProyecto(CancelacionConfigProject.ProjectId)
 
                 Dim FacturasCancelacionBAL = New CLS_FacturasCancelacion_BAL
                 Dim DtHeader As DataTable = Nothing
@@ -1170,13 +1170,19 @@ Public Class xCNP110011
     Private Sub ChangeConfig99ConnectionByRFC(RFC As String)
         Dim CancelacionConfigProject = CancelacionConfigInfo.ProjectsConfig.Find(Function(x) x.RFC = RFC)
         If Not CancelacionConfigProject Is Nothing Then
-            ChangeConfig99Connection(CancelacionConfigProject.ProjectId)
+            CambiarConexionProyecto(CancelacionConfigProject.ProjectId)
         Else
             If CancelacionConfigInfo.ProjectsConfig.Count > 1 Then
                 Throw New Exception(String.Format("No se encuentra el proyecto configurado con el RFC: {0}, revisar el XML de configuración del monitor.", RFC))
             Else
                 Throw New Exception(String.Format("El comprobante con el RFCReceptor: {0} no corresponde a la compañia configurada.", RFC))
             End If
+        End If
+    End Sub
+
+    Private Sub CambiarConexionProyecto(ProjectId As Integer)
+        If Not ChangeConfig99Connection(ProjectId) AndAlso CStr(ProjectId) <> PROCNASA.GLOBAL.CONFIG.ProjectCode Then
+            Throw New Exception(String.Format("No fue posible cambiar la conexión al proyecto {0}.", ProjectId))
         End If
     End Sub
 
