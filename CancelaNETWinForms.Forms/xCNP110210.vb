@@ -1202,8 +1202,8 @@ Public Class xCNP110210
                 End If
             End If
 
-        Catch
-
+        Catch ex As Exception
+            Throw New Exception(String.Format("ChangeConfig99Connection: {0}", ex.Message))
         End Try
 
         Return False
@@ -1660,8 +1660,8 @@ Public Class xCNP110210
     ''' First, its FechaEmision is earlier than now minus RejectPrevious years (TypeRejectPrevious
     ''' "Años") or months (any other value). Second, its request is at least RejectAfterHours old.
     ''' Example: with RejectPrevious 6 months and RejectAfterHours 48, a request on an invoice
-    ''' issued 7 months ago is rejected once it is 48 hours old. Rows with no FechaEmision are
-    ''' skipped.
+    ''' issued 7 months ago is rejected once it is 48 hours old. Rows with no FechaEmision or no
+    ''' FechaSolicitudCancelacion are skipped.
     ''' </summary>
     Private Sub RechazarSolicitudAutomatico()
         Dim WCF As DevExpress.XtraSplashScreen.SplashScreenManager
@@ -1678,7 +1678,7 @@ Public Class xCNP110210
 
             If CancelacionesPendientes IsNot Nothing AndAlso CancelacionesPendientes.Rows.Count > 0 Then
                 For i As Integer = 0 To CancelacionesPendientes.Rows.Count - 1
-                    If Not FacturasGridView.IsGroupRow(i) AndAlso CancelacionesPendientes.Rows(i)("FechaEmision") IsNot DBNull.Value Then
+                    If Not FacturasGridView.IsGroupRow(i) AndAlso CancelacionesPendientes.Rows(i)("FechaEmision") IsNot DBNull.Value AndAlso CancelacionesPendientes.Rows(i)("FechaSolicitudCancelacion") IsNot DBNull.Value Then
                         Dim FechaEmision As DateTime = DateTime.Parse(CancelacionesPendientes.Rows(i)("FechaEmision"))
                         Dim FechaSolicitud As DateTime = DateTime.Parse(CancelacionesPendientes.Rows(i)("FechaSolicitudCancelacion"))
                         Dim LimiteRechazo As DateTime = Now
@@ -1732,6 +1732,7 @@ Public Class xCNP110210
                                         CancelacionBAL.NotificarRespuestaAProveedorPlantilla(CancelacionInfo, True, CancelacionInfo.MotivoCancelacion)
                                     Catch ex As Exception
                                         strMensaje &= ex.Message
+                                        LOG(String.Format("No fue posible notificar al proveedor. UUID: {0} Error: {1}", CancelacionInfo.UUID, strMensaje))
                                     End Try
                                 End If
                             End If
