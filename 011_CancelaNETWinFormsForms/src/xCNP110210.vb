@@ -314,7 +314,7 @@ Public Class xCNP110210
                     Try
                         Dim CancelacionesACancelarBAL = New CLS_ComprobantesACancelar_BAL
                         If (CancelacionesACancelarBAL.ComprobantesACancelarSinFechaDeSolicitudDeCancelacion()) = True Then
-                            Dim process As New System.Diagnostics.Process()
+                            Using process As New System.Diagnostics.Process()
                             process.StartInfo.FileName = "CancelaNET.exe"
                             ' Login and password are quoted because they may hold spaces or
                             ' quotes. ProjectId is numeric and goes in bare. The last argument is
@@ -325,6 +325,7 @@ Public Class xCNP110210
                             ' Blocks the UI thread until the external process ends, so the reload
                             ' below sees its results.
                             process.WaitForExit()
+                            End Using
                             ' Unlike the Load path, there is no empty-DataSource check here. With
                             ' an empty value no Case matches, and nothing is saved.
                             AutoCompletarInformacionComprobantes(CancelacionConfigInfo.GeneralConfig.DataSource)
@@ -666,7 +667,7 @@ Public Class xCNP110210
     ''' </summary>
     Private Sub FacturasGridView_RowStyle(ByVal sender As Object, ByVal e As DevExpress.XtraGrid.Views.Grid.RowStyleEventArgs) Handles FacturasGridView.RowStyle
         Try
-            If String.IsNullOrWhiteSpace(CType(FacturasGridView.GetRowCellValue(e.RowHandle, "RFCEmisor".ToUpper()), String)) Then
+            If String.IsNullOrWhiteSpace(Convert.ToString(FacturasGridView.GetRowCellValue(e.RowHandle, "RFCEmisor".ToUpper()))) Then
                 e.Appearance.BackColor = Color.Salmon
                 e.Appearance.BackColor2 = Color.SeaShell
             End If
