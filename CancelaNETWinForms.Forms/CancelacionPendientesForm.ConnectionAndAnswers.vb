@@ -538,9 +538,9 @@ Partial Public Class CancelacionPendientesForm
 
     Private Function EnviarUUIDAuditaNEt(ProjectID As String, UUIDS As String)
         Try
-            ' This comparison is exact and case-sensitive, unlike the ToUpper match in
+            ' This comparison ignores case, like the ToUpper match in
             ' AutoCompletarInformacionComprobantes.
-            If (CancelacionConfigInfo.GeneralConfig.DataSource = "Auditanet") Then
+            If (CancelacionConfigInfo.GeneralConfig.DataSource.ToUpper() = "AUDITANET") Then
                 SplashDownloadUUID = New CTRL_LoadingSplash(Me)
                 SplashDownloadUUID.Show("Espere un momento", "Procesando...")
                 SplashDownloadUUID.Show("Espere un momento", "Descargando Comprobantes.....")
