@@ -401,6 +401,7 @@ Public Class frm_SucsGetChangeData
     ''' </summary>
     Private Sub saveAditionalInfo()
         Try
+            If WorkSpace Is Nothing Then Exit Sub
             Dim sessionWorkSpace As CLS_SessionWorkSpace = WorkSpace.GetSessionWorkSpaceInfo()
             If Not sessionWorkSpace Is Nothing Then
                 sessionWorkSpace.AditionalInfo1 = UenDescription
