@@ -248,7 +248,7 @@ Public Class frmMain
 
                 ' Collapses each run of apostrophes to a single one, so "a''b" becomes "a'b" and
                 ' "'''x" becomes "'x". Any other character resets the run.
-                For cont = 1 To Len(Field6.Trim)
+                For cont = 1 To Len(Field6)
 
                     If Mid(Field6, cont, 1) <> "'" Then
                         bol_FirstVal = False
