@@ -249,7 +249,7 @@ Public Class frm_Consejo
                     ' Collapses each run of consecutive single quotes into one: "a''b" becomes
                     ' "a'b". The result is stored back, so later branches see the collapsed text
                     ' and it stays unchanged.
-                    For index = 1 To Len(campoNomMes1.Trim)
+                    For index = 1 To Len(campoNomMes1)
                         If Mid(campoNomMes1, index, 1) = Chr(39) Then
                             If Not ((Mid(campoNomMes1, index, 1) = Chr(39)) And car) Then
                                 car = True
