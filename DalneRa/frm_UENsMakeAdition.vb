@@ -430,7 +430,7 @@ Public Class frm_UENsMakeAdition
 
         ' The delete and every insert are sent as a single batch inside one transaction, so the
         ' previous run's contents are replaced as a whole.
-        Dim sqlCode As String = "begin tran; delete from " & tableToWrite & ";" & vbCrLf
+        Dim sqlCode As String = "set xact_abort on; begin tran; delete from " & tableToWrite & ";" & vbCrLf
 
         Try
 
