@@ -206,7 +206,7 @@ Public Class frm_Tendencias
                 ' The whole rebuild is sent as one batch. The result table is emptied, refilled
                 ' with the key columns of the selected year's book, and then filled month by month
                 ' by the updates below.
-                strUpdate = "begin tran; delete from " & ResultBookTableName & ";"
+                strUpdate = "set xact_abort on; begin tran; delete from " & ResultBookTableName & ";"
                 strUpdate = strUpdate & vbCrLf & "insert into " & ResultBookTableName & " (cve_bloq, num_doc, fha_alta, fha_cambio, usuario, ultimousr, actualizado, numdocpadre, blqpadre, cont_enc, anio, tipoinf, cuenta, depto, sucursal, cuentadepto) " & _
                                 " select cve_bloq, num_doc, fha_alta, fha_cambio, usuario, ultimousr, actualizado, numdocpadre, blqpadre, cont_enc, anio, tipoinf, cuenta, depto, sucursal, cuentadepto from " & t_Name & ";"
 
