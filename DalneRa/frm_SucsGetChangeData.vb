@@ -368,6 +368,11 @@ Public Class frm_SucsGetChangeData
             txtUenName.Focus()
             Return False
         End If
+        If ListBoxAnios.SelectedItem Is Nothing Then
+            MessageBox.Show("Debe seleccionar el año", "Aviso")
+            ListBoxAnios.Focus()
+            Return False
+        End If
         Return True
     End Function
     Private Sub get_EmpresaHelp()
