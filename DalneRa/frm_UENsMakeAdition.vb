@@ -134,8 +134,7 @@ Public Class frm_UENsMakeAdition
 
             Try
 
-                ' The year is read inside the Try, so a missing selection is reported by the Catch
-                ' below.
+                ' isValidInfo has already asked for a missing year.
                 yearToProcess = lstYears.SelectedItem.ToString.Trim
 
 
@@ -329,6 +328,11 @@ Public Class frm_UENsMakeAdition
         If txtUenName.Text.Trim.Length = 0 Then
             MessageBox.Show("Debe seleccionar la clave de UEN a utilizar", "Aviso")
             txtUenName.Focus()
+            Return False
+        End If
+        If lstYears.SelectedItem Is Nothing Then
+            MessageBox.Show("Debe seleccionar el año", "Aviso")
+            lstYears.Focus()
             Return False
         End If
 
