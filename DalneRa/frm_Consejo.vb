@@ -382,6 +382,11 @@ Public Class frm_Consejo
             txtUenName.Focus()
             Return False
         End If
+        If lstYears.SelectedItem Is Nothing Then
+            MessageBox.Show("Debe seleccionar el año", "Aviso")
+            lstYears.Focus()
+            Return False
+        End If
         Return True
     End Function
 
