@@ -97,11 +97,10 @@ Partial Public Class CancelacionForm
                             Dim Restantes2 As TimeSpan = TimeSpan.FromMinutes(2880 - Convert.ToInt32(Math.Round(iTimeSpan2.TotalMinutes, 2)))
 
                             ' Zero or negative time left shows "Plazo vencido". The day count
-                            ' comes from Convert.ToInt32, which rounds to the nearest day rather
-                            ' than truncating. hh:mm is the hours and minutes left after whole
+                            ' is the whole number of days, truncated. hh:mm is the hours and minutes left after whole
                             ' days are removed.
                             Dim TiempoRestante As String = If(Restantes2.TotalMinutes <= 0, "Plazo vencido", _
-                                If(Convert.ToInt32(Restantes2.TotalDays) > 0, String.Format("Dias:{0} Horas:{1}", Convert.ToInt32(Restantes2.TotalDays), Restantes2.ToString("hh\:mm")), String.Format("Horas:{0}", Restantes2.ToString("hh\:mm"))))
+                                If(Restantes2.Days > 0, String.Format("Dias:{0} Horas:{1}", Restantes2.Days, Restantes2.ToString("hh\:mm")), String.Format("Horas:{0}", Restantes2.ToString("hh\:mm"))))
 
                             itemRow.Item("TIEMPORESTANTE") = TiempoRestante
 
@@ -123,10 +122,9 @@ Partial Public Class CancelacionForm
         Dim tmpDate As DateTime = tmpFechaSolicitud
 
         While tmpDate < iniTime
-            If tmpDate.DayOfWeek = DayOfWeek.Saturday OrElse tmpDate.DayOfWeek = DayOfWeek.Sunday Then
-                ' TotalHours is a Double; assigning it to Int32 rounds it to a whole number of
-                ' hours.
-                NoDays = (tmpDate - tmpFechaSolicitud).TotalHours
+            If tmpDate > tmpFechaSolicitud AndAlso (tmpDate.DayOfWeek = DayOfWeek.Saturday OrElse tmpDate.DayOfWeek = DayOfWeek.Sunday) Then
+                ' Each weekend step counts as a full day of 24 hours.
+                NoDays += 24
             End If
             tmpDate = tmpDate.AddDays(1)
         End While
@@ -216,10 +214,13 @@ Partial Public Class CancelacionForm
                                 splash.SetWaitFormDescription("Consultando en el SAT.")
                                 ' Runs on the UI thread while the wait form is shown, so the
                                 ' screen blocks until the query returns.
-                                UpdateDataCancellation()
-                                If splash.IsSplashFormVisible Then
-                                    splash.CloseWaitForm()
-                                End If
+                                Try
+                                    UpdateDataCancellation()
+                                Finally
+                                    If splash.IsSplashFormVisible Then
+                                        splash.CloseWaitForm()
+                                    End If
+                                End Try
                                 ' The list is cleared before reloading so it does not bring the
                                 ' same prompt up again.
                                 listOfRecordsWithEmptyFields = Nothing
@@ -315,8 +316,9 @@ Partial Public Class CancelacionForm
                     Next
 
                     If listUUID IsNot Nothing AndAlso listUUID.Rows.Count > 0 Then
-                        Dim MyFrmMain As New CancellationResponseForm With {.CancelacionConfigInfo = CancelacionConfigInfo, .UUIDs = listUUID, .AceptarSolicitudes = AceptarSolicitud, .ProvidersList = providersList, .UniqueSupplier = CancelacionConfigInfo.GeneralConfig.UniqueSupplierSelection}
-                        MyFrmMain.ShowDialog()
+                        Using MyFrmMain As New CancellationResponseForm With {.CancelacionConfigInfo = CancelacionConfigInfo, .UUIDs = listUUID, .AceptarSolicitudes = AceptarSolicitud, .ProvidersList = providersList, .UniqueSupplier = CancelacionConfigInfo.GeneralConfig.UniqueSupplierSelection}
+                            MyFrmMain.ShowDialog()
+                        End Using
                         ' The list is reloaded on a background thread only after the dialog
                         ' closes.
                         Callback.RunMethod(New Thread(Sub()
