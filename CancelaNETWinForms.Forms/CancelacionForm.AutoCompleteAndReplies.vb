@@ -679,7 +679,7 @@ Partial Public Class CancelacionForm
                 ElseIf loginForm.WebBrowserSAT IsNot Nothing Then
                     ' Success requires the browser to end on the portal root exactly, trailing
                     ' slash included.
-                    If loginForm.WebBrowserSAT.Url.ToString <> "https://portalcfdi.facturaelectronica.sat.gob.mx/" Then
+                    If loginForm.WebBrowserSAT.Url Is Nothing OrElse loginForm.WebBrowserSAT.Url.ToString <> "https://portalcfdi.facturaelectronica.sat.gob.mx/" Then
                         bLoginCorrecto = False
                     End If
                 ElseIf loginForm.WebBrowserSAT IsNot Nothing AndAlso loginForm.WebBrowserSAT.Document IsNot Nothing Then
