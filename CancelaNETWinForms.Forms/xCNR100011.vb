@@ -808,11 +808,12 @@ Public Class xCNR100011
     End Sub
 
     ''' <summary>
-    ''' Closes the wait form first so it does not stay over the form after a download error.
+    ''' Closes the wait form first so it does not stay over the form after a download error. The
+    ''' sender is the error message itself.
     ''' </summary>
     Private Sub OnError(sender As Object, e As EventArgs)
         CloseSplash()
-        Throw New Exception(DirectCast(sender, CLS_SATCancelados).ErrorMessage)
+        MessageBox.Show(String.Format("OnError: {0}", sender), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
 
     Private Sub OnFinished(sender As Object, e As EventArgs)
