@@ -237,10 +237,10 @@ Public Class PendingCancellationsForm
                     InstanceCancelacionCFDI(CancelacionBAL)
                     Select Case Me.TipoPendiente
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.CancelacionesDeClientes
-                            ' The selection must include at least one row for every configured
-                            ' project RFC. A missing key throws, and the whole query is reported
-                            ' as failed.
-                            CancelacionBAL.ConsultarRespuestasPendientesDeClientes(0, AllUUIDList, UUIDList(ProjectConfig.RFC), True, Nothing)
+                            ' A configured project RFC with no selected row is skipped.
+                            If UUIDList.ContainsKey(ProjectConfig.RFC) Then
+                                CancelacionBAL.ConsultarRespuestasPendientesDeClientes(0, AllUUIDList, UUIDList(ProjectConfig.RFC), True, Nothing)
+                            End If
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.CancelacionesAProveedores
                             CancelacionBAL.ConsultarRespuestasPendientesAProveedores(AllUUIDList, True)
                             CancelacionBAL.AutoCompletarInformacionComprobantes()
