@@ -279,7 +279,10 @@ Public Class PendingCancellationsForm2
 
                 Select Case TipoPendiente
                     Case LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.Clientes
-                        CancelacionBAL.ConsultarRespuestasPendientesDeClientes(0, LoadedUUIDs, UUIDsDictionry(ProjectItem.RFC), True, Nothing)
+                        ' A configured project RFC with no selected row is skipped.
+                        If UUIDsDictionry.ContainsKey(ProjectItem.RFC) Then
+                            CancelacionBAL.ConsultarRespuestasPendientesDeClientes(0, LoadedUUIDs, UUIDsDictionry(ProjectItem.RFC), True, Nothing)
+                        End If
                     Case LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.Proveedores
                         CancelacionBAL.ConsultarRespuestasPendientesAProveedores(LoadedUUIDs, True)
                         'Completar la información del comprobante
