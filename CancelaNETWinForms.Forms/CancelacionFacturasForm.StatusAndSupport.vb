@@ -187,7 +187,7 @@ Partial Public Class CancelacionFacturasForm
 
     Private Function EnviarUUIDAuditaNEt(ProjectID As String, UUIDS As String)
         Try
-            If CancelacionConfigInfo.GeneralConfig.DataSource = "Auditanet" Then
+            If CancelacionConfigInfo.GeneralConfig.DataSource.ToUpper() = "AUDITANET" Then
                 SplashDownloadUUID = New CTRL_LoadingSplash(Me, CTRL_LoadingSplash.eLoadingType.Normal, DevExpress.Utils.HorzAlignment.Center)
                 SplashDownloadUUID.Show("Espere un momento",
                                     "Procesando...")
