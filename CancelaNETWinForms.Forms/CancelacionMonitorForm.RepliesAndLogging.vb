@@ -202,7 +202,7 @@ Partial Public Class CancelacionMonitorForm
 
     Private Function EnviarUUIDAuditaNEt(ByVal ProjectID As String, ByVal UUIDS As String)
         Try
-            If CancelacionConfigInfo.GeneralConfig.DataSource = "Auditanet" Then
+            If CancelacionConfigInfo.GeneralConfig.DataSource.ToUpper() = "AUDITANET" Then
                 SplashDownloadUUID = New CTRL_LoadingSplash(Me, CTRL_LoadingSplash.eLoadingType.WithProgess, DevExpress.Utils.HorzAlignment.Center)
                 SplashDownloadUUID.Show("Espere un momento", "Procesando...")
                 SplashDownloadUUID.Show("Espere un momento", $"Descargando Comprobantes.....")
