@@ -199,7 +199,7 @@ Partial Public Class CancelaProjectsForm
 
     Private Function EnviarUUIDAuditaNEt(ProjectID As String, UUIDS As String)
         Try
-            If CancelacionConfigInfo.GeneralConfig.DataSource = "Auditanet" Then
+            If CancelacionConfigInfo.GeneralConfig.DataSource.ToUpper() = "AUDITANET" Then
                 SplashDownloadUUID = New CTRL_LoadingSplash(Me, CTRL_LoadingSplash.eLoadingType.UserDefined, HorzAlignment.Center)
                 SplashDownloadUUID.Show("Espere un momento", "Procesando...")
                 SplashDownloadUUID.Show("Espere un momento", "Descargando Comprobantes.....")
