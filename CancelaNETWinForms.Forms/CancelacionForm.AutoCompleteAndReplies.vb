@@ -66,8 +66,8 @@ Partial Public Class CancelacionForm
 
                 For Each transaction As CLS_FacturasCancelacion_Info In CancelacionPorResponderSinRFCEmisorConEstatusEnProceso
 
-                    ' The source name is compared case-insensitively here. The download at
-                    ' EnviarUUIDAuditaNEt compares it case-sensitively.
+                    ' The source name is compared case-insensitively here, as in the download at
+                    ' EnviarUUIDAuditaNEt.
                     Select Case DataSource.ToUpper()
 
                         Case "AUDITANET", "SAT"
@@ -529,7 +529,7 @@ Partial Public Class CancelacionForm
 
 
     ''' <summary>
-    ''' Runs only when DataSource is exactly "Auditanet". It starts AuditaNET.exe from the startup
+    ''' Runs only when DataSource is "Auditanet", in any case. It starts AuditaNET.exe from the startup
     ''' folder with login, password, "ANED", project and the UUID list, and waits for it to exit.
     ''' Any exception is swallowed.
     ''' </summary>
@@ -537,7 +537,7 @@ Partial Public Class CancelacionForm
 
         Try
 
-            If CancelacionConfigInfo.GeneralConfig.DataSource = "Auditanet" Then
+            If CancelacionConfigInfo.GeneralConfig.DataSource.ToUpper() = "AUDITANET" Then
                 SplashDownloadUUID = New LORVAVEX.PROCNASA.Controls.CTRL_LoadingSplash(Me, LORVAVEX.PROCNASA.Controls.CTRL_LoadingSplash.eLoadingType.Default, DevExpress.Utils.HorzAlignment.Center)
                 SplashDownloadUUID.Show("Espere un momento", "Procesando...")
 
