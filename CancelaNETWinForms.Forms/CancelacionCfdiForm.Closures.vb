@@ -346,8 +346,9 @@ Partial Public Class CancelacionCfdiForm
                 ' still returned.
                 If dtUuids IsNot Nothing AndAlso dtUuids.Rows.Count > 0 Then
 
-                    Dim responseForm As New CancellationResponseForm() With {.CancelacionConfigInfo = Me.CancelacionConfigInfo, .UUIDs = dtUuids, .AceptarSolicitudes = AceptarSolicitud, .ProvidersList = providers, .UniqueSupplier = Me.CancelacionConfigInfo.GeneralConfig.UniqueSupplierSelection}
-                    responseForm.ShowDialog()
+                    Using responseForm As New CancellationResponseForm() With {.CancelacionConfigInfo = Me.CancelacionConfigInfo, .UUIDs = dtUuids, .AceptarSolicitudes = AceptarSolicitud, .ProvidersList = providers, .UniqueSupplier = Me.CancelacionConfigInfo.GeneralConfig.UniqueSupplierSelection}
+                        responseForm.ShowDialog()
+                    End Using
 
                     ' ShowDialog blocks, so the splash appears only after the dialog closes.
                     Me.ImageSplash.Show("Espere un momento", "Actualizando tabla...")
