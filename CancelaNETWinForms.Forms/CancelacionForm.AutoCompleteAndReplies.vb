@@ -531,7 +531,7 @@ Partial Public Class CancelacionForm
     ''' <summary>
     ''' Runs only when DataSource is "Auditanet", in any case. It starts AuditaNET.exe from the startup
     ''' folder with login, password, "ANED", project and the UUID list, and waits for it to exit.
-    ''' Any exception is swallowed.
+    ''' An exception hides the splash and is logged in automatic mode, or shown otherwise.
     ''' </summary>
     Private Function EnviarUUIDAuditaNEt(ProjectID As String, UUIDS As String)
 
@@ -561,6 +561,12 @@ Partial Public Class CancelacionForm
                 SplashDownloadUUID.Hide()
             End If
         Catch ex As Exception
+            If SplashDownloadUUID IsNot Nothing Then SplashDownloadUUID.Hide()
+            If ProcessAuto Then
+                LOG(String.Format("EnviarUUIDAuditaNEt: {0}", ex.Message))
+            Else
+                MessageBox.Show(String.Format("EnviarUUIDAuditaNEt: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End If
         End Try
 
     End Function
@@ -714,10 +720,10 @@ Partial Public Class CancelacionForm
                 splashLogin.CloseWaitForm()
             End If
         Catch ex As Exception
-            ' In automatic mode, login errors are only logged, so the caller continues without a
-            ' session.
+            ' In automatic mode, login errors are logged with their message and the form closes.
             If ProcessAuto = True Then
-                LOG("Error loginSat() ")
+                LOG(String.Format("Error loginSat(): {0}", ex.Message))
+                Me.Close()
             Else
                 Throw New Exception(String.Format("No se pudo iniciar sesión en SAT: {0}", ex.Message))
             End If
