@@ -105,7 +105,7 @@ Partial Public Class CancelacionFacturasForm
                 ComprobanteInfo.FolioCancelacion = CStr(Folio)
                 ' Enum.TryParse writes the enum default when PAC does not name an ePSECFDI member,
                 ' so PSECFDICAN is overwritten either way.
-                [Enum].TryParse(Of CLS_GeneralConfigInfo.ePSECFDI)(cancelacionFac.PAC, ComprobanteInfo.PSECFDICAN)
+                [Enum].TryParse(Of CLS_GeneralConfigInfo.ePSECFDI)(cancelacionFac?.PAC, ComprobanteInfo.PSECFDICAN)
             Else
                 ' Every consultation that does not end cancelled uses up a new CONS folio.
                 CurrentSerieInfo = m_SerieBAL.GetSerieFolio("CONS", 0, Transaction, False)
@@ -121,7 +121,7 @@ Partial Public Class CancelacionFacturasForm
                 .UUID_ = CancelacionInfo.UUID
                 .FolioSerie_ = CurrentSerieInfo.Serie
                 .FolioNumber_ = CStr(Folio)
-                [Enum].TryParse(Of CLS_GeneralConfigInfo.ePSECFDI)(cancelacionFac.PAC, .PSECFDI_)
+                [Enum].TryParse(Of CLS_GeneralConfigInfo.ePSECFDI)(cancelacionFac?.PAC, .PSECFDI_)
             End With
 
             If (CancelacionInfo.Details Is Nothing) Then
@@ -187,7 +187,7 @@ Partial Public Class CancelacionFacturasForm
 
     Private Function EnviarUUIDAuditaNEt(ProjectID As String, UUIDS As String)
         Try
-            If CancelacionConfigInfo.GeneralConfig.DataSource = "Auditanet" Then
+            If CancelacionConfigInfo.GeneralConfig.DataSource.ToUpper() = "AUDITANET" Then
                 SplashDownloadUUID = New CTRL_LoadingSplash(Me, CTRL_LoadingSplash.eLoadingType.Normal, DevExpress.Utils.HorzAlignment.Center)
                 SplashDownloadUUID.Show("Espere un momento",
                                     "Procesando...")
@@ -199,19 +199,27 @@ Partial Public Class CancelacionFacturasForm
                                                     gUsuario.Login, gUsuario.Password,
                                                     "ANED", ProjectID, UUIDS)
                 EnviarUUID = String.Empty
-                Dim myProcess As New Process()
-                myProcess.StartInfo.FileName = IO.Path.Combine(Application.StartupPath, "AuditaNET.exe")
-                myProcess.StartInfo.Arguments = parameters
-                myProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
-                myProcess.Start()
-                ' Blocks the calling thread until AuditaNET.exe exits.
-                myProcess.WaitForExit()
+                Using myProcess As New Process()
+                    myProcess.StartInfo.FileName = IO.Path.Combine(Application.StartupPath, "AuditaNET.exe")
+                    myProcess.StartInfo.Arguments = parameters
+                    myProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+                    myProcess.Start()
+                    ' Blocks the calling thread until AuditaNET.exe exits.
+                    myProcess.WaitForExit()
+                End Using
                 SplashDownloadUUID.Show("Espere un momento",
                                                 "Descarga Finalizada....")
                 SplashDownloadUUID.Hide()
             End If
         Catch ex As Exception
-
+            If SplashDownloadUUID IsNot Nothing Then
+                SplashDownloadUUID.Hide()
+            End If
+            If ProcessAuto Then
+                LOG($"EnviarUUIDAuditaNEt: {ex.Message}")
+            Else
+                MessageBox.Show($"EnviarUUIDAuditaNEt: {ex.Message}", "Información", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End If
         End Try
     End Function
 
@@ -295,7 +303,7 @@ Partial Public Class CancelacionFacturasForm
             While State
                 AttempLogin += 1
                 Dim IsCorrectLogin As Boolean = True
-                Dim xf = New CancelaNETWinForms.Forms.SATProcess.SatLoginForm
+                Using xf As New CancelaNETWinForms.Forms.SATProcess.SatLoginForm
                 xf.Size = New Size(5, 5)
                 xf.AttemptLogin = AttempLogin
                 xf.ShowDialog()
@@ -306,7 +314,7 @@ Partial Public Class CancelacionFacturasForm
                 ElseIf xf.WebBrowserSAT IsNot Nothing Then
                     ' A login counts only when the browser ends exactly on the portal root
                     ' address.
-                    If xf.WebBrowserSAT.Url.ToString <> "https://portalcfdi.facturaelectronica.sat.gob.mx/" Then
+                    If xf.WebBrowserSAT.Url Is Nothing OrElse xf.WebBrowserSAT.Url.ToString <> "https://portalcfdi.facturaelectronica.sat.gob.mx/" Then
                         IsCorrectLogin = False
                     End If
                 ElseIf xf.WebBrowserSAT IsNot Nothing AndAlso xf.WebBrowserSAT.Document IsNot Nothing AndAlso xf.WebBrowserSAT.Document.GetElementById("ctl00_MainContent_UpnlBusqueda") Is Nothing Then
@@ -327,6 +335,7 @@ Partial Public Class CancelacionFacturasForm
                 If IsCorrectLogin Then
                     State = False
                 End If
+                End Using
 
             End While
 
@@ -345,7 +354,8 @@ Partial Public Class CancelacionFacturasForm
         Catch ex As Exception
 
             If ProcessAuto Then
-                LOG("Error loginSat() ")
+                LOG("Error loginSat() " & ex.Message)
+                Me.Close()
 
             Else
                 Throw New Exception("No se pudo iniciar sesión en SAT: " & ex.Message)
@@ -445,7 +455,10 @@ Partial Public Class CancelacionFacturasForm
         End Try
     End Sub
 
+    Private m_AcuseUUID As String
+
     Private Sub AcuseCancelacionPDFBarButtonItem_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles AcuseCancelacionPDFBarButtonItem.ItemClick
+        If Not bEnableEvents Then Exit Sub
         Try
             If bEnableEvents Then
                 bEnableEvents = False
@@ -499,6 +512,7 @@ Partial Public Class CancelacionFacturasForm
                             AddHandler SATProcess.OnProgressChanged, AddressOf OnProgressChanged
                             AddHandler SATProcess.OnFinished, AddressOf OnFinishedView
                             AddHandler SATProcess.OnError, AddressOf OnError
+                            m_AcuseUUID = UUID
                             SetMessageToSplash("Descargando acuses", "Por favor espere...")
                             SATProcess.Start()
                         End If
@@ -541,15 +555,16 @@ Partial Public Class CancelacionFacturasForm
 
     Private Sub OnError(sender As Object, e As EventArgs)
         CloseSplash()
-        ' The splash is closed before the SAT process error message is raised.
-        Throw New Exception(CType(sender, CLS_SATCancelados).ErrorMessage)
+        ' The splash is closed before the SAT process error message is shown. The sender is the
+        ' error message itself.
+        MessageBox.Show($"OnError: {sender}", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
 
     Private Sub OnFinishedView(sender As Object, e As EventArgs)
         Try
             CloseSplash()
-            ' The focused row is read again here, when the download finishes.
-            OpenFile(FacturasGridView.GetRowCellValue(FacturasGridView.FocusedRowHandle, "UUID"))
+            ' The UUID used is the one recorded when the download was started.
+            OpenFile(m_AcuseUUID)
             MessageBox.Show("Finalizado Correctamente",
                             "Información",
                             MessageBoxButtons.OK,

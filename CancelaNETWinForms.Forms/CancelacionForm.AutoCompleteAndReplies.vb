@@ -66,8 +66,8 @@ Partial Public Class CancelacionForm
 
                 For Each transaction As CLS_FacturasCancelacion_Info In CancelacionPorResponderSinRFCEmisorConEstatusEnProceso
 
-                    ' The source name is compared case-insensitively here. The download at
-                    ' EnviarUUIDAuditaNEt compares it case-sensitively.
+                    ' The source name is compared case-insensitively here, as in the download at
+                    ' EnviarUUIDAuditaNEt.
                     Select Case DataSource.ToUpper()
 
                         Case "AUDITANET", "SAT"
@@ -529,15 +529,15 @@ Partial Public Class CancelacionForm
 
 
     ''' <summary>
-    ''' Runs only when DataSource is exactly "Auditanet". It starts AuditaNET.exe from the startup
+    ''' Runs only when DataSource is "Auditanet", in any case. It starts AuditaNET.exe from the startup
     ''' folder with login, password, "ANED", project and the UUID list, and waits for it to exit.
-    ''' Any exception is swallowed.
+    ''' An exception hides the splash and is logged in automatic mode, or shown otherwise.
     ''' </summary>
     Private Function EnviarUUIDAuditaNEt(ProjectID As String, UUIDS As String)
 
         Try
 
-            If CancelacionConfigInfo.GeneralConfig.DataSource = "Auditanet" Then
+            If CancelacionConfigInfo.GeneralConfig.DataSource.ToUpper() = "AUDITANET" Then
                 SplashDownloadUUID = New LORVAVEX.PROCNASA.Controls.CTRL_LoadingSplash(Me, LORVAVEX.PROCNASA.Controls.CTRL_LoadingSplash.eLoadingType.Default, DevExpress.Utils.HorzAlignment.Center)
                 SplashDownloadUUID.Show("Espere un momento", "Procesando...")
 
@@ -561,6 +561,12 @@ Partial Public Class CancelacionForm
                 SplashDownloadUUID.Hide()
             End If
         Catch ex As Exception
+            If SplashDownloadUUID IsNot Nothing Then SplashDownloadUUID.Hide()
+            If ProcessAuto Then
+                LOG(String.Format("EnviarUUIDAuditaNEt: {0}", ex.Message))
+            Else
+                MessageBox.Show(String.Format("EnviarUUIDAuditaNEt: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End If
         End Try
 
     End Function
@@ -679,7 +685,7 @@ Partial Public Class CancelacionForm
                 ElseIf loginForm.WebBrowserSAT IsNot Nothing Then
                     ' Success requires the browser to end on the portal root exactly, trailing
                     ' slash included.
-                    If loginForm.WebBrowserSAT.Url.ToString <> "https://portalcfdi.facturaelectronica.sat.gob.mx/" Then
+                    If loginForm.WebBrowserSAT.Url Is Nothing OrElse loginForm.WebBrowserSAT.Url.ToString <> "https://portalcfdi.facturaelectronica.sat.gob.mx/" Then
                         bLoginCorrecto = False
                     End If
                 ElseIf loginForm.WebBrowserSAT IsNot Nothing AndAlso loginForm.WebBrowserSAT.Document IsNot Nothing Then
@@ -714,10 +720,10 @@ Partial Public Class CancelacionForm
                 splashLogin.CloseWaitForm()
             End If
         Catch ex As Exception
-            ' In automatic mode, login errors are only logged, so the caller continues without a
-            ' session.
+            ' In automatic mode, login errors are logged with their message and the form closes.
             If ProcessAuto = True Then
-                LOG("Error loginSat() ")
+                LOG(String.Format("Error loginSat(): {0}", ex.Message))
+                Me.Close()
             Else
                 Throw New Exception(String.Format("No se pudo iniciar sesión en SAT: {0}", ex.Message))
             End If

@@ -111,7 +111,7 @@ Public Class xCNP110011
                 RespuestaRibbonPageGroup.Visible = TipoPendiente <> CLS_FacturasCancelacion_Info.eTipoCancelacion.CanceladosPorLosClientes
 
                 For Each CancelacionConfigProject As CancelacionConfigProjectsConfig In CancelacionConfigInfo.ProjectsConfig
-                    ChangeConfig99Connection(CancelacionConfigProject.ProjectId)
+                    CambiarConexionProyecto(CancelacionConfigProject.ProjectId)
                     Project = CancelacionConfigProject.ProjectId
                     If TipoPendiente = CLS_FacturasCancelacion_Info.eTipoCancelacion.CanceladosAProveedores Then
                         Dim CancelacionCFDI = New CLS_CancelacionCFDI()
@@ -243,7 +243,7 @@ Public Class xCNP110011
                 Dim LoadedUUIDs As New List(Of String)
 
                 For Each CancelacionConfigProject In CancelacionConfigInfo.ProjectsConfig
-                    ChangeConfig99Connection(CancelacionConfigProject.ProjectId)
+                    CambiarConexionProyecto(CancelacionConfigProject.ProjectId)
                     Project = CancelacionConfigProject.ProjectId
                     Dim oCancelacionCFDI As New CLS_CancelacionCFDI
 
@@ -251,7 +251,9 @@ Public Class xCNP110011
 
                     Select Case TipoPendiente
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.CanceladosPorLosClientes
-                            oCancelacionCFDI.ConsultarRespuestasPendientesDeClientes(0, LoadedUUIDs, UUIDGroupedByRFCEmisor.Item(CancelacionConfigProject.RFC), True, Nothing)
+                            If UUIDGroupedByRFCEmisor.ContainsKey(CancelacionConfigProject.RFC) Then
+                                oCancelacionCFDI.ConsultarRespuestasPendientesDeClientes(0, LoadedUUIDs, UUIDGroupedByRFCEmisor.Item(CancelacionConfigProject.RFC), True, Nothing)
+                            End If
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.CanceladosAProveedores
 
                             oCancelacionCFDI.ConsultarRespuestasPendientesAProveedores(LoadedUUIDs, True)
@@ -302,8 +304,8 @@ Public Class xCNP110011
                     End If
                     ProjectandUUIDs.Clear()
                     ContAuto = 1
+                    ActualizarTabla()
                 End If
-                ActualizarTabla()
 
                 If SplashScreenManager.IsSplashFormVisible Then
                     SplashScreenManager.CloseWaitForm()
@@ -993,7 +995,7 @@ Public Class xCNP110011
             Dim DtDlleTotal As New DataTable
 
             For Each CancelacionConfigProject In CancelacionConfigInfo.ProjectsConfig
-                ChangeConfig99Connection(CancelacionConfigProject.ProjectId)
+                CambiarConexionProyecto(CancelacionConfigProject.ProjectId)
 
                 Dim FacturasCancelacionBAL = New CLS_FacturasCancelacion_BAL
                 Dim DtHeader As DataTable = Nothing
@@ -1157,8 +1159,9 @@ Public Class xCNP110011
                     Return True
                 End If
             End If
-        Catch
-            'No implementa nada, regresa un false 
+        Catch ex As Exception
+            'Propaga el error al llamador
+            Throw New Exception(String.Format("ChangeConfig99Connection: {0}", ex.Message))
         End Try
 
         Return False
@@ -1167,13 +1170,19 @@ Public Class xCNP110011
     Private Sub ChangeConfig99ConnectionByRFC(RFC As String)
         Dim CancelacionConfigProject = CancelacionConfigInfo.ProjectsConfig.Find(Function(x) x.RFC = RFC)
         If Not CancelacionConfigProject Is Nothing Then
-            ChangeConfig99Connection(CancelacionConfigProject.ProjectId)
+            CambiarConexionProyecto(CancelacionConfigProject.ProjectId)
         Else
             If CancelacionConfigInfo.ProjectsConfig.Count > 1 Then
                 Throw New Exception(String.Format("No se encuentra el proyecto configurado con el RFC: {0}, revisar el XML de configuración del monitor.", RFC))
             Else
                 Throw New Exception(String.Format("El comprobante con el RFCReceptor: {0} no corresponde a la compañia configurada.", RFC))
             End If
+        End If
+    End Sub
+
+    Private Sub CambiarConexionProyecto(ProjectId As Integer)
+        If Not ChangeConfig99Connection(ProjectId) AndAlso CStr(ProjectId) <> PROCNASA.GLOBAL.CONFIG.ProjectCode Then
+            Throw New Exception(String.Format("No fue posible cambiar la conexión al proyecto {0}.", ProjectId))
         End If
     End Sub
 
@@ -1454,10 +1463,10 @@ Public Class xCNP110011
                             End If
                             CancelacionCFDI.NotificarRespuestaAProveedor(FacturasCancelacionInfo, Not AceptarCancelacion, Motivo2)
                         Catch ex As Exception
-                            If String.IsNullOrWhiteSpace(WarningMessage) Then
+                            If Not String.IsNullOrWhiteSpace(WarningMessage) Then
                                 WarningMessage += ", "
                             End If
-                            WarningMessage = String.Format("No fue posible notificar al proveedor: {0}", ex.Message)
+                            WarningMessage += String.Format("No fue posible notificar al proveedor: {0}", ex.Message)
                         End Try
                     End If
 
@@ -1538,6 +1547,11 @@ Public Class xCNP110011
 
             End If
         Catch ex As Exception
+            If Not SplashDownloadUUID Is Nothing Then
+                SplashDownloadUUID.Hide()
+            End If
+            MessageBox.Show(String.Format("EnviarUUIDAuditaNEt: {0}", ex.Message), "Información",
+                            MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Function
 

@@ -375,11 +375,11 @@ Public Class xCNP110210
                     Select Case TipoPendiente
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.eCancelacionesPendientesPorResponderCliente
 
-                            ' The lookup by ProjectConfig.RFC throws KeyNotFoundException when no
-                            ' selected row has that emitter RFC, and that ends the whole query in
-                            ' the outer Catch. With several projects configured, every project's
-                            ' RFC needs at least one selected row.
-                            CancelacionCFDI.ConsultarRespuestasPendientesDeClientes(0, UUIDsConsultados, SolicitudesPendientesxEmisor(ProjectConfig.RFC), True, Nothing)
+                            ' A project whose RFC has no selected row is not queried, so only
+                            ' the emitters of the selected rows are consulted.
+                            If SolicitudesPendientesxEmisor.ContainsKey(ProjectConfig.RFC) Then
+                                CancelacionCFDI.ConsultarRespuestasPendientesDeClientes(0, UUIDsConsultados, SolicitudesPendientesxEmisor(ProjectConfig.RFC), True, Nothing)
+                            End If
 
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.eCancelacionesPendientesPorResponderProveedores
 
@@ -435,7 +435,7 @@ Public Class xCNP110210
                         Dim ComprobanteACancelarBAL As New CLS_ComprobantesACancelar_BAL
                         If ComprobanteACancelarBAL.ComprobantesACancelarSinFechaDeSolicitudDeCancelacion Then
 
-                            Dim myProcess = New Process
+                            Using myProcess As New Process
                             myProcess.StartInfo.FileName = "CancelaNET.exe"
                             ' Login and password go through QuoteArgument so spaces or quotes in
                             ' them stay within one argument each; the last argument is 1 in
@@ -445,6 +445,7 @@ Public Class xCNP110210
                             myProcess.Start()
                             ' Blocks the UI thread until the child process ends, with no timeout.
                             myProcess.WaitForExit()
+                            End Using
                             ' The form's version is called even when DataSource is empty; an empty
                             ' name matches none of its cases, so nothing is saved then.
                             AutoCompletarInformacionComprobantes(CancelacionConfigInfo.GeneralConfig.DataSource)
@@ -800,6 +801,7 @@ Public Class xCNP110210
             End If
 
         Catch ex As Exception
+            bEnableEvents = True
             MessageBox.Show(String.Format("AceptarCancelacionBarButtonItem_ItemClick: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
@@ -819,6 +821,7 @@ Public Class xCNP110210
             End If
 
         Catch ex As Exception
+            bEnableEvents = True
             MessageBox.Show(String.Format("RechazarCancelacionBarButtonItem_ItemClick: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
@@ -835,7 +838,7 @@ Public Class xCNP110210
         Try
 
             ' Verifica si la celda "RFCEmisor" está vacía.
-            Dim qualifiedName As String = FacturasGridView.GetRowCellValue(e.RowHandle, "RFCEmisor".ToUpper)
+            Dim qualifiedName As String = Convert.ToString(FacturasGridView.GetRowCellValue(e.RowHandle, "RFCEmisor".ToUpper))
             If String.IsNullOrWhiteSpace(qualifiedName) Then
                 ' Cambia el color de fondo para resaltar la excepción.
                 e.Appearance.BackColor = System.Drawing.Color.Salmon
@@ -1199,8 +1202,8 @@ Public Class xCNP110210
                 End If
             End If
 
-        Catch
-
+        Catch ex As Exception
+            Throw New Exception(String.Format("ChangeConfig99Connection: {0}", ex.Message))
         End Try
 
         Return False
@@ -1657,8 +1660,8 @@ Public Class xCNP110210
     ''' First, its FechaEmision is earlier than now minus RejectPrevious years (TypeRejectPrevious
     ''' "Años") or months (any other value). Second, its request is at least RejectAfterHours old.
     ''' Example: with RejectPrevious 6 months and RejectAfterHours 48, a request on an invoice
-    ''' issued 7 months ago is rejected once it is 48 hours old. Rows with no FechaEmision are
-    ''' skipped.
+    ''' issued 7 months ago is rejected once it is 48 hours old. Rows with no FechaEmision or no
+    ''' FechaSolicitudCancelacion are skipped.
     ''' </summary>
     Private Sub RechazarSolicitudAutomatico()
         Dim WCF As DevExpress.XtraSplashScreen.SplashScreenManager
@@ -1675,7 +1678,7 @@ Public Class xCNP110210
 
             If CancelacionesPendientes IsNot Nothing AndAlso CancelacionesPendientes.Rows.Count > 0 Then
                 For i As Integer = 0 To CancelacionesPendientes.Rows.Count - 1
-                    If Not FacturasGridView.IsGroupRow(i) AndAlso CancelacionesPendientes.Rows(i)("FechaEmision") IsNot DBNull.Value Then
+                    If Not FacturasGridView.IsGroupRow(i) AndAlso CancelacionesPendientes.Rows(i)("FechaEmision") IsNot DBNull.Value AndAlso CancelacionesPendientes.Rows(i)("FechaSolicitudCancelacion") IsNot DBNull.Value Then
                         Dim FechaEmision As DateTime = DateTime.Parse(CancelacionesPendientes.Rows(i)("FechaEmision"))
                         Dim FechaSolicitud As DateTime = DateTime.Parse(CancelacionesPendientes.Rows(i)("FechaSolicitudCancelacion"))
                         Dim LimiteRechazo As DateTime = Now
@@ -1729,6 +1732,7 @@ Public Class xCNP110210
                                         CancelacionBAL.NotificarRespuestaAProveedorPlantilla(CancelacionInfo, True, CancelacionInfo.MotivoCancelacion)
                                     Catch ex As Exception
                                         strMensaje &= ex.Message
+                                        LOG(String.Format("No fue posible notificar al proveedor. UUID: {0} Error: {1}", CancelacionInfo.UUID, strMensaje))
                                     End Try
                                 End If
                             End If

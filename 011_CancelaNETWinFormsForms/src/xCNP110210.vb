@@ -263,10 +263,10 @@ Public Class xCNP110210
                     Select Case TipoPendiente
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.POR_RESPONDER
                             ' DictionaryMails has keys only for RFCEmisor values of selected rows.
-                            ' A project whose RFC has no selected row makes the indexer throw
-                            ' KeyNotFoundException, which ends the whole query through the outer
-                            ' Catch.
-                            CancelacionCfdiBAL.ConsultarRespuestasPendientesDeClientes(0, ApilationAcuses, DictionaryMails(projects.RFC), True, Nothing)
+                            ' A project whose RFC has no selected row is not consulted.
+                            If DictionaryMails.ContainsKey(projects.RFC) Then
+                                CancelacionCfdiBAL.ConsultarRespuestasPendientesDeClientes(0, ApilationAcuses, DictionaryMails(projects.RFC), True, Nothing)
+                            End If
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.POR_RESPONDER_A_PROVEEDOR
                             CancelacionCfdiBAL.ConsultarRespuestasPendientesAProveedores(ApilationAcuses, True)
                             If String.IsNullOrEmpty(CancelacionConfigInfo.GeneralConfig.DataSource) Then
@@ -314,7 +314,7 @@ Public Class xCNP110210
                     Try
                         Dim CancelacionesACancelarBAL = New CLS_ComprobantesACancelar_BAL
                         If (CancelacionesACancelarBAL.ComprobantesACancelarSinFechaDeSolicitudDeCancelacion()) = True Then
-                            Dim process As New System.Diagnostics.Process()
+                            Using process As New System.Diagnostics.Process()
                             process.StartInfo.FileName = "CancelaNET.exe"
                             ' Login and password are quoted because they may hold spaces or
                             ' quotes. ProjectId is numeric and goes in bare. The last argument is
@@ -325,6 +325,7 @@ Public Class xCNP110210
                             ' Blocks the UI thread until the external process ends, so the reload
                             ' below sees its results.
                             process.WaitForExit()
+                            End Using
                             ' Unlike the Load path, there is no empty-DataSource check here. With
                             ' an empty value no Case matches, and nothing is saved.
                             AutoCompletarInformacionComprobantes(CancelacionConfigInfo.GeneralConfig.DataSource)
@@ -641,6 +642,7 @@ Public Class xCNP110210
             End If
 
         Catch ex As Exception
+            bEnableEvents = True
             MessageBox.Show(String.Format("AceptarCancelacionBarButtonItem_ItemClick: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
@@ -654,6 +656,7 @@ Public Class xCNP110210
             End If
 
         Catch ex As Exception
+            bEnableEvents = True
             MessageBox.Show(String.Format("RechazarCancelacionBarButtonItem_ItemClick: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
@@ -664,7 +667,7 @@ Public Class xCNP110210
     ''' </summary>
     Private Sub FacturasGridView_RowStyle(ByVal sender As Object, ByVal e As DevExpress.XtraGrid.Views.Grid.RowStyleEventArgs) Handles FacturasGridView.RowStyle
         Try
-            If String.IsNullOrWhiteSpace(CType(FacturasGridView.GetRowCellValue(e.RowHandle, "RFCEmisor".ToUpper()), String)) Then
+            If String.IsNullOrWhiteSpace(Convert.ToString(FacturasGridView.GetRowCellValue(e.RowHandle, "RFCEmisor".ToUpper()))) Then
                 e.Appearance.BackColor = Color.Salmon
                 e.Appearance.BackColor2 = Color.SeaShell
             End If
@@ -948,11 +951,11 @@ Public Class xCNP110210
 
             End If
         Catch ex As Exception
-
+            Throw New Exception(String.Format("ChangeConfig99Connection: {0}", ex.Message))
         End Try
-        ' Any failure while switching is swallowed and only returns False, leaving GLOBAL.CONFIG
-        ' on the previous project. No caller here checks the result, so later queries in the loop
-        ' then run against whichever project was active before.
+        ' A failure while switching is rethrown. A project that is not found only returns False,
+        ' leaving GLOBAL.CONFIG on the previous project. No caller here checks the result, so later
+        ' queries in the loop then run against whichever project was active before.
         Return False
     End Function
 
@@ -1343,10 +1346,9 @@ Public Class xCNP110210
             If Not datatable Is Nothing AndAlso datatable.Rows.Count > 0 Then
                 For i As Integer = 0 To datatable.Rows.Count - 1
                     If Not FacturasGridView.IsGroupRow(i) Then
-                        If (datatable.Rows(i)("FechaEmision") IsNot DBNull.Value) Then
-                            ' Both dates are parsed from the column values as text. A null
-                            ' FechaSolicitudCancelacion throws and ends the pass through the outer
-                            ' Catch.
+                        If (datatable.Rows(i)("FechaEmision") IsNot DBNull.Value) AndAlso (datatable.Rows(i)("FechaSolicitudCancelacion") IsNot DBNull.Value) Then
+                            ' Both dates are parsed from the column values as text. Rows without
+                            ' a FechaSolicitudCancelacion are skipped.
                             Dim FechaEmision As Date = Date.Parse(datatable.Rows(i)("FechaEmision"))
                             Dim FechaSolicitud As Date = Date.Parse(datatable.Rows(i)("FechaSolicitudCancelacion"))
                             Dim Date1 As Date = Date.Now
@@ -1390,6 +1392,7 @@ Public Class xCNP110210
 
                                         Catch ex As Exception
                                             MensajeError &= ex.Message
+                                            LOG(String.Format("No fue posible notificar al proveedor. UUID: {0} Error: {1}", CancelacionInfo.UUID, MensajeError))
                                         End Try
 
                                     End If
