@@ -214,9 +214,12 @@ Partial Public Class CancelacionFacturasForm
                         LOG($"Iniciando Proceso de consulta. ProjectId:{ProjectConfig.ProjectId}  RFC: {ProjectConfig.RFC}")
                         Using proceso As New Process()
                         proceso.StartInfo.FileName = "CancelaNET.exe"
-                        ' Arguments in order: quoted login, quoted password, the fixed token
-                        ' PCAMWSCM, 1, the ProjectId, and 1 or 0 for unattended mode.
-                        proceso.StartInfo.Arguments = $"""{LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login}"" ""{LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password}"" PCAMWSCM 1 {ProjectConfig.ProjectId} {If(ProcessAuto = True, 1, 0)} "
+                        ' Arguments in order: quoted login, the fixed token PCAMWSCM, 1, the
+                        ' ProjectId, and 1 or 0 for unattended mode. The password goes in the
+                        ' environment, off the command line.
+                        proceso.StartInfo.UseShellExecute = False
+                        proceso.StartInfo.EnvironmentVariables("CANCELANET_PASSWORD") = LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password
+                        proceso.StartInfo.Arguments = $"""{LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login}"" PCAMWSCM 1 {ProjectConfig.ProjectId} {If(ProcessAuto = True, 1, 0)} "
                         proceso.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                         proceso.Start()
                         BitProcessAutomatic($"Iniciando Proceso de consulta. ProjectId:{ProjectConfig.ProjectId}  RFC: {ProjectConfig.RFC}")

@@ -393,14 +393,16 @@ Partial Public Class CancelacionMonitorForm
                             LOG(String.Format("Iniciando Proceso de consulta. ProjectId:{0}  RFC: {1}", itemProject.ProjectId, itemProject.RFC))
                             Using p As Process = New Process()
                             ' Caret-escapes cmd.exe metacharacters so cmd passes them through
-                            ' literally, for example a&b becomes a^&b. A null login or password
-                            ' becomes an empty argument.
+                            ' literally, for example a&b becomes a^&b. A null login becomes an
+                            ' empty argument. The password goes in the environment, which the
+                            ' child inherits through cmd, off the command line.
                             Dim loginArgument As String = Regex.Replace(If(LORVAVEX.PROCNASA.[GLOBAL].gUsuario.Login, String.Empty), "([&|<>^()%!""])", "^$1")
-                            Dim passwordArgument As String = Regex.Replace(If(LORVAVEX.PROCNASA.[GLOBAL].gUsuario.Password, String.Empty), "([&|<>^()%!""])", "^$1")
                             p.StartInfo.FileName = "cmd.exe"
+                            p.StartInfo.UseShellExecute = False
+                            p.StartInfo.EnvironmentVariables("CANCELANET_PASSWORD") = LORVAVEX.PROCNASA.[GLOBAL].gUsuario.Password
                             ' The last argument is 1 for unattended runs and 0 otherwise. The
                             ' project id selects the company for the child process.
-                            p.StartInfo.Arguments = $"/C CancelaNET.exe {loginArgument} {passwordArgument} PCAMWSCM 1 {itemProject.ProjectId} {If(ProcessAuto = True, 1, 0)} "
+                            p.StartInfo.Arguments = $"/C CancelaNET.exe {loginArgument} PCAMWSCM 1 {itemProject.ProjectId} {If(ProcessAuto = True, 1, 0)} "
                             p.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                             p.Start()
 

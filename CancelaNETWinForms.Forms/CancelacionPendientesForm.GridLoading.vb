@@ -80,10 +80,12 @@ Partial Public Class CancelacionPendientesForm
                         If MessageBox.Show("Existen registros por llenar sus campos. ¿Desea autocompletar los datos de los comprobantes?", "Información", MessageBoxButtons.OKCancel, MessageBoxIcon.Information) = Windows.Forms.DialogResult.OK Then
                             Dim p As New System.Diagnostics.Process
                             p.StartInfo.FileName = "CancelaNET.exe"
-                            ' Inner double quotes become \" so each value stays one quoted
-                            ' argument. For example, a"b is passed as "a\"b". A null login or
-                            ' password is sent as an empty string.
-                            p.StartInfo.Arguments = String.Format("""{0}"" ""{1}"" PCAMWSCM 1 {2} {3} ", If(gUsuario.Login, "").Replace("""", "\"""), If(gUsuario.Password, "").Replace("""", "\"""), CONFIG.ProjectCode, 1)
+                            ' Inner double quotes become \" so the login stays one quoted
+                            ' argument. For example, a"b is passed as "a\"b". A null login is
+                            ' sent as an empty string. The password goes in the environment.
+                            p.StartInfo.UseShellExecute = False
+                            p.StartInfo.EnvironmentVariables("CANCELANET_PASSWORD") = gUsuario.Password
+                            p.StartInfo.Arguments = String.Format("""{0}"" PCAMWSCM 1 {1} {2} ", If(gUsuario.Login, "").Replace("""", "\"""), CONFIG.ProjectCode, 1)
                             p.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                             p.Start()
                             ' This blocks the UI until the external process ends. The reload then

@@ -157,8 +157,10 @@ Partial Public Class CancelacionPendientesForm
                         LOG($"Iniciando Proceso de consulta. ProjectId:{ProjectConfig.ProjectId}  RFC: {ProjectConfig.RFC}")
 
                         Using NewProcess As New Process()
-                            NewProcess.StartInfo.FileName = "cmd.exe"
-                            NewProcess.StartInfo.Arguments = $"/C CancelaNET.exe {gUsuario.Login} {gUsuario.Password} PCAMWSCM 1 {ProjectConfig.ProjectId} {If(ProcessAuto, 1, 0)} "
+                            NewProcess.StartInfo.FileName = "CancelaNET.exe"
+                            NewProcess.StartInfo.UseShellExecute = False
+                            NewProcess.StartInfo.EnvironmentVariables("CANCELANET_PASSWORD") = gUsuario.Password
+                            NewProcess.StartInfo.Arguments = $"{gUsuario.Login} PCAMWSCM 1 {ProjectConfig.ProjectId} {If(ProcessAuto, 1, 0)} "
                             NewProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                             NewProcess.Start()
 

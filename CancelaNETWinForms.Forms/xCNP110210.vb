@@ -437,10 +437,12 @@ Public Class xCNP110210
 
                             Using myProcess As New Process
                             myProcess.StartInfo.FileName = "CancelaNET.exe"
-                            ' Login and password go through QuoteArgument so spaces or quotes in
-                            ' them stay within one argument each; the last argument is 1 in
-                            ' automatic mode and 0 otherwise.
-                            myProcess.StartInfo.Arguments = String.Format("{0} {1} PCAMWSCM 1 {2} {3} ", QuoteArgument(gUsuario.Login), QuoteArgument(gUsuario.Password), ProjectConfig.ProjectId, If(IsAutomatic, 1, 0))
+                            ' The login goes through QuoteArgument so spaces or quotes in it stay
+                            ' within one argument; the password goes in the environment, off the
+                            ' command line; the last argument is 1 in automatic mode and 0 otherwise.
+                            myProcess.StartInfo.UseShellExecute = False
+                            myProcess.StartInfo.EnvironmentVariables("CANCELANET_PASSWORD") = gUsuario.Password
+                            myProcess.StartInfo.Arguments = String.Format("{0} PCAMWSCM 1 {1} {2} ", QuoteArgument(gUsuario.Login), ProjectConfig.ProjectId, If(IsAutomatic, 1, 0))
                             myProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                             myProcess.Start()
                             ' Blocks the UI thread until the child process ends, with no timeout.

@@ -206,8 +206,10 @@ Partial Public Class CancelaProjectsForm
 					If ComprobantesBL.ComprobantesACancelarSinFechaDeSolicitudDeCancelacion() = True Then
 						LOG($"Iniciando Proceso de consulta. ProjectId:{ProjectConfiguration.ProjectId}  RFC: {ProjectConfiguration.RFC}")
 						Using p As New Process
-						p.StartInfo.FileName = "cmd.exe"
-						p.StartInfo.Arguments = $"/C CancelaNET.exe ""{gUsuario.Login}"" ""{gUsuario.Password}"" PCAMWSCM 1 {ProjectConfiguration.ProjectId} {If(ProcessAuto = True, 1, 0)} "
+						p.StartInfo.FileName = "CancelaNET.exe"
+						p.StartInfo.UseShellExecute = False
+						p.StartInfo.EnvironmentVariables("CANCELANET_PASSWORD") = gUsuario.Password
+						p.StartInfo.Arguments = $"""{gUsuario.Login}"" PCAMWSCM 1 {ProjectConfiguration.ProjectId} {If(ProcessAuto = True, 1, 0)} "
 						p.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
 						p.Start()
 						BitProcessAutomatic($"Iniciando Proceso de consulta. ProjectId:{ProjectConfiguration.ProjectId}  RFC: {ProjectConfiguration.RFC}")

@@ -175,8 +175,10 @@ Partial Public Class PendingCancellationForm
                     If tComprobantesBal.ComprobantesACancelarSinFechaDeSolicitudDeCancelacion() = True Then
                         LOG($"Iniciando Proceso de consulta. ProjectId:{tConf.ProjectId}  RFC: {tConf.RFC}")
                         Using processConsultaPendientes = New Process()
-                        processConsultaPendientes.StartInfo.FileName = "cmd.exe"
-                        processConsultaPendientes.StartInfo.Arguments = $"/C CancelaNET.exe {gUsuario.Login} {gUsuario.Password} PCAMWSCM 1 {tConf.ProjectId} {If(ProcessAuto, 1, 0)} "
+                        processConsultaPendientes.StartInfo.FileName = "CancelaNET.exe"
+                        processConsultaPendientes.StartInfo.UseShellExecute = False
+                        processConsultaPendientes.StartInfo.EnvironmentVariables("CANCELANET_PASSWORD") = gUsuario.Password
+                        processConsultaPendientes.StartInfo.Arguments = $"{gUsuario.Login} PCAMWSCM 1 {tConf.ProjectId} {If(ProcessAuto, 1, 0)} "
                         processConsultaPendientes.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                         processConsultaPendientes.Start()
                         BitProcessAutomatic($"Iniciando Proceso de consulta. ProjectId:{tConf.ProjectId}  RFC: {tConf.RFC}")

@@ -381,10 +381,12 @@ Partial Public Class PendingCancellationsForm
                             LOG(String.Format("Iniciando Proceso de consulta. ProjectId:{0}  RFC: {1}", item.ProjectId, item.RFC))
                             Using cancelProcess As New Process()
                             cancelProcess.StartInfo.FileName = "CancelaNET.exe"
-                            ' Argument order is login, password, the fixed mode token, 1, project
-                            ' id, then 1 when unattended or 0 when interactive. The child process
-                            ' receives the current user's credentials on its command line.
-                            cancelProcess.StartInfo.Arguments = String.Format("{0} {1} PCAMWSCM 1 {2} {3} ", LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login, LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password, item.ProjectId, If(ProcessAuto, 1, 0))
+                            ' Argument order is login, the fixed mode token, 1, project id, then 1
+                            ' when unattended or 0 when interactive. The child process receives
+                            ' the current user's password in its environment, off the command line.
+                            cancelProcess.StartInfo.UseShellExecute = False
+                            cancelProcess.StartInfo.EnvironmentVariables("CANCELANET_PASSWORD") = LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password
+                            cancelProcess.StartInfo.Arguments = String.Format("{0} PCAMWSCM 1 {1} {2} ", LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login, item.ProjectId, If(ProcessAuto, 1, 0))
                             cancelProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                             cancelProcess.Start()
                             ' This log write runs in both modes, not only when ProcessAuto is set.

@@ -316,10 +316,13 @@ Public Class xCNP110210
                         If (CancelacionesACancelarBAL.ComprobantesACancelarSinFechaDeSolicitudDeCancelacion()) = True Then
                             Using process As New System.Diagnostics.Process()
                             process.StartInfo.FileName = "CancelaNET.exe"
-                            ' Login and password are quoted because they may hold spaces or
-                            ' quotes. ProjectId is numeric and goes in bare. The last argument is
-                            ' 1 in automatic mode and 0 otherwise.
-                            process.StartInfo.Arguments = String.Format("{0} {1} PCAMWSCM 1 {2} {3} ", QuoteArgument(LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login), QuoteArgument(LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password), projects.ProjectId, If(IsAutomatic = True, 1, 0))
+                            ' The login is quoted because it may hold spaces or quotes; the
+                            ' password goes in the environment, off the command line. ProjectId is
+                            ' numeric and goes in bare. The last argument is 1 in automatic mode
+                            ' and 0 otherwise.
+                            process.StartInfo.UseShellExecute = False
+                            process.StartInfo.EnvironmentVariables("CANCELANET_PASSWORD") = LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password
+                            process.StartInfo.Arguments = String.Format("{0} PCAMWSCM 1 {1} {2} ", QuoteArgument(LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login), projects.ProjectId, If(IsAutomatic = True, 1, 0))
                             process.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                             process.Start()
                             ' Blocks the UI thread until the external process ends, so the reload

@@ -54,9 +54,12 @@ Public Class xCNM100010
                 splashScreenManager1.SetWaitFormCaption("Espere un momento...")
                 splashScreenManager1.SetWaitFormDescription("Cargando Formulario...")
                 ' Starts another instance of this same executable and does not wait for it. It
-                ' passes login, password and option key as one space-separated string with no
-                ' quoting, so a value containing a space arrives as more than one argument.
-                Process.Start(My.Application.Info.AssemblyName, String.Format("{0} {1} MCAN", [GLOBAL].gUsuario.Login, [GLOBAL].gUsuario.Password))
+                ' passes login and option key as one space-separated string with no quoting, so a
+                ' value containing a space arrives as more than one argument; the password goes in
+                ' the CANCELANET_PASSWORD variable, off the command line.
+                Dim startInfo As New ProcessStartInfo(My.Application.Info.AssemblyName, String.Format("{0} MCAN", [GLOBAL].gUsuario.Login)) With {.UseShellExecute = False}
+                startInfo.EnvironmentVariables("CANCELANET_PASSWORD") = [GLOBAL].gUsuario.Password
+                Process.Start(startInfo)
             Catch ex As Exception
                 ' The visibility check is needed because Catch and Finally both try to close the
                 ' wait form. Finally must work whether or not Catch already closed it.
@@ -86,7 +89,9 @@ Public Class xCNM100010
                 splashScreenManager1.SetWaitFormDescription("Cargando Formulario...")
                 ' Same launch as the monitor, but with option PCAN and a trailing 0. This matches
                 ' the "[PCAN 0]" caption in the application menu.
-                Process.Start(My.Application.Info.AssemblyName, String.Format("{0} {1} PCAN {2}", [GLOBAL].gUsuario.Login, [GLOBAL].gUsuario.Password, 0))
+                Dim startInfo As New ProcessStartInfo(My.Application.Info.AssemblyName, String.Format("{0} PCAN {1}", [GLOBAL].gUsuario.Login, 0)) With {.UseShellExecute = False}
+                startInfo.EnvironmentVariables("CANCELANET_PASSWORD") = [GLOBAL].gUsuario.Password
+                Process.Start(startInfo)
             Catch ex As Exception
                 If splashScreenManager1.IsSplashFormVisible Then splashScreenManager1.CloseWaitForm()
                 MessageBox.Show(String.Format("PendientesClientesBarButtonItem_ItemClick: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -119,7 +124,9 @@ Public Class xCNM100010
                 If splashScreenManager1.IsSplashFormVisible Then splashScreenManager1.CloseWaitForm()
 
                 ' This handler starts the process with option key CNAA.
-                Process.Start(My.Application.Info.AssemblyName, String.Format("{0} {1} CNAA", [GLOBAL].gUsuario.Login, [GLOBAL].gUsuario.Password))
+                Dim startInfo As New ProcessStartInfo(My.Application.Info.AssemblyName, String.Format("{0} CNAA", [GLOBAL].gUsuario.Login)) With {.UseShellExecute = False}
+                startInfo.EnvironmentVariables("CANCELANET_PASSWORD") = [GLOBAL].gUsuario.Password
+                Process.Start(startInfo)
             Catch ex As Exception
                 If splashScreenManager1.IsSplashFormVisible Then splashScreenManager1.CloseWaitForm()
                 MessageBox.Show(String.Format("PendientesProveedorBarButtonItem_ItemClick: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)

@@ -172,12 +172,13 @@ Namespace Forms
 
                     Dim cmdLineArgs As New List(Of String) From {
                         gUsuario.Login, ' //First Argument is Login
-                        gUsuario.Password, ' //Second Argument is Password 
                         "PCAND",
                         0
                     }
-                    ' //Execute application 
-                    Process.Start(_pApp, String.Join(" ", cmdLineArgs))
+                    ' //Execute application; the password goes in the environment, off the command line
+                    Dim startInfo As New ProcessStartInfo(_pApp, String.Join(" ", cmdLineArgs)) With {.UseShellExecute = False}
+                    startInfo.EnvironmentVariables("CANCELANET_PASSWORD") = gUsuario.Password
+                    Process.Start(startInfo)
                 Catch ex As Exception
                     MessageBox.Show(String.Format("CancelacionesPendientesbarButtonItem_ItemClick: {0}", ex.Message), "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Finally

@@ -22,6 +22,12 @@ Public Class StartTests
 
                     Assert.Equal(String.Empty, CancelaNET.Program.Run({Project.User, Project.Password}))
                     Assert.Equal({"xCNM100010"}, opened.ToArray())
+
+                    ' A relaunch hands the password in the environment, off the command line.
+                    Environment.SetEnvironmentVariable("CANCELANET_PASSWORD", Project.Password)
+                    Assert.Equal(String.Empty, CancelaNET.Program.Run({Project.User}))
+                    Assert.Null(Environment.GetEnvironmentVariable("CANCELANET_PASSWORD"))
+                    Assert.Equal({"xCNM100010", "xCNM100010"}, opened.ToArray())
                 Finally
                     IO.File.Delete(settings)
                 End Try
