@@ -193,9 +193,9 @@ Partial Public Class CancelacionFacturasForm
                                     "Procesando...")
                 SplashDownloadUUID.Show("Espere un momento",
                                             "Descargando Comprobantes.....")
-                ' Arguments are joined with spaces, so a value containing spaces reaches
-                ' AuditaNET.exe as several arguments.
-                Dim parameters As String = String.Format("{0} {1} {2} {3} {4}",
+                ' Arguments are joined with spaces; login and password are quoted, so a value
+                ' containing spaces reaches AuditaNET.exe as one argument.
+                Dim parameters As String = String.Format("""{0}"" ""{1}"" {2} {3} {4}",
                                                     gUsuario.Login, gUsuario.Password,
                                                     "ANED", ProjectID, UUIDS)
                 EnviarUUID = String.Empty

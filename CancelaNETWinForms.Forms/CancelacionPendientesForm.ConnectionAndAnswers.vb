@@ -544,10 +544,10 @@ Partial Public Class CancelacionPendientesForm
                 SplashDownloadUUID = New CTRL_LoadingSplash(Me)
                 SplashDownloadUUID.Show("Espere un momento", "Procesando...")
                 SplashDownloadUUID.Show("Espere un momento", "Descargando Comprobantes.....")
-                ' Arguments are joined with single spaces and no quoting, so a value containing a
-                ' space splits into several arguments. The UUID list has no spaces and stays one
-                ' argument.
-                Dim Argument = String.Format("{0} {1} {2} {3} {4}", LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login, LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password, "ANED", ProjectID, UUIDS)
+                ' Arguments are joined with single spaces; login and password are quoted, so a
+                ' value containing a space stays one argument. The UUID list has no spaces and
+                ' stays one argument.
+                Dim Argument = String.Format("""{0}"" ""{1}"" {2} {3} {4}", LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login, LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password, "ANED", ProjectID, UUIDS)
                 Using Proc1 As New Process With {.StartInfo = New ProcessStartInfo With {.FileName = String.Format("{0}\{1}", Application.StartupPath, "AuditaNET.exe"), .Arguments = Argument, .WindowStyle = ProcessWindowStyle.Hidden}}
                     Proc1.Start()
                     ' This blocks the calling thread until the external tool exits.

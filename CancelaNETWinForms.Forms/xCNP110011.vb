@@ -1527,7 +1527,7 @@ Public Class xCNP110011
                 SplashDownloadUUID.Show("Espere un momento", "Descargando Comprobantes.....")
 
                 Dim ArgumentosDescargaAutoUUID As String
-                ArgumentosDescargaAutoUUID = (String.Format("{0} {1} {2} {3} {4}",
+                ArgumentosDescargaAutoUUID = (String.Format("""{0}"" ""{1}"" {2} {3} {4}",
                                        PROCNASA.GLOBAL.gUsuario.Login,
                                        PROCNASA.GLOBAL.gUsuario.Password, "ANED", CStr(ProjectID),
                                        UUIDS))

@@ -123,7 +123,7 @@ Public Class frmDesgloseCuentasERPcarone
             Dim l_str_RFC_Emisor As String = ""
             Dim l_str_RFC_Receptor As String = ""
             Dim l_str_ConsoftsExeName As String = "eFacturas.exe"
-            Dim l_str_params As String = LORVAVEX.PROCNASA.[GLOBAL].gUsuario.Login & " " & LORVAVEX.PROCNASA.[GLOBAL].gUsuario.Password & " " & "CCB4" & " " & l_str_RFC_Emisor & l_str_RFC_Receptor
+            Dim l_str_params As String = """" & LORVAVEX.PROCNASA.[GLOBAL].gUsuario.Login & """ """ & LORVAVEX.PROCNASA.[GLOBAL].gUsuario.Password & """ " & "CCB4" & " " & l_str_RFC_Emisor & l_str_RFC_Receptor
             Dim l_info = New System.Diagnostics.ProcessStartInfo(l_str_ConsoftsExeName, l_str_params)
             Using l_proc As New System.Diagnostics.Process()
                 l_proc.StartInfo = l_info

@@ -1441,7 +1441,7 @@ Public Class xCNP110011
                 SplashDownloadUUID = New CTRL_LoadingSplash(Me, CTRL_LoadingSplash.eLoadingType.Default, DevExpress.Utils.HorzAlignment.Center)
                 SplashDownloadUUID.Show("Espere un momento", "Procesando...")
                 SplashDownloadUUID.Show("Espere un momento", "Descargando Comprobantes.....")
-                Dim Arguments As String = String.Format("{0} {1} {2} {3} {4}", gUsuario.Login, gUsuario.Password, "ANED", ProjectKey, UUIDS)
+                Dim Arguments As String = String.Format("""{0}"" ""{1}"" {2} {3} {4}", gUsuario.Login, gUsuario.Password, "ANED", ProjectKey, UUIDS)
                 EnviarUUID = ""
                 Using proc As New Process()
                     proc.StartInfo.FileName = Path.Combine(Application.StartupPath, "AuditaNET.exe")
