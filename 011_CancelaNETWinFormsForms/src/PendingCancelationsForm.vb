@@ -246,7 +246,10 @@ Public Class PendingCancelationsForm
                     Me.InstanceCancelacionCFDI(cBal)
                     Select Case Me.TipoPendiente
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.PorCancelarPorCliente
-                            cBal.ConsultarRespuestasPendientesDeClientes(0, newUUIDs, SelectedRFCsDictionary.Item(cp.RFC), True, Nothing)
+                            ' A configured project RFC with no selected row is skipped.
+                            If SelectedRFCsDictionary.ContainsKey(cp.RFC) Then
+                                cBal.ConsultarRespuestasPendientesDeClientes(0, newUUIDs, SelectedRFCsDictionary.Item(cp.RFC), True, Nothing)
+                            End If
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.PorResponderAProveedor
                             cBal.ConsultarRespuestasPendientesAProveedores(newUUIDs, True)
                             If String.IsNullOrEmpty(Me.CancelacionConfigInfo.GeneralConfig.DataSource) Then
