@@ -616,6 +616,7 @@ Public Class xCNR100011
     ''' </summary>
     Private Sub AcuseCancelacionBarButtonItem_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles AcuseCancelacionBarButtonItem.ItemClick
         Try
+            isAcuseSolicitud = False
             If (bEnableEvents) Then
                 bEnableEvents = False
                 Me.Cursor = Cursors.WaitCursor
@@ -776,9 +777,9 @@ Public Class xCNR100011
 #Region "Methods"
 
     ''' <summary>
-    ''' Returns True only when a final acuse is recorded, its path exists on disk and it was handed
-    ''' to the shell to open. Any other case returns False, and the callers then fall back to
-    ''' downloading.
+    ''' Returns True only when the acuse chosen by isAcuseSolicitud (the request acuse when True,
+    ''' else the final acuse) is recorded, its path exists on disk and it was handed to the shell
+    ''' to open. Any other case returns False, and the callers then fall back to downloading.
     ''' </summary>
     Private Function OpenFile(UUID As String, valid As Boolean) As Boolean
         Try
@@ -786,8 +787,8 @@ Public Class xCNR100011
             Dim CancelacionInfo As CLS_FacturasCancelacion_Info = BAL.GetCancelacionInfo(UUID)
 
             If (CancelacionInfo IsNot Nothing) Then
-                If (Not String.IsNullOrWhiteSpace(CancelacionInfo.AcuseCancelacionFinal)) Then
-                    Dim filePath As String = BAL.GetFile(CancelacionInfo.Id, "AcuseCancelacionFinal")
+                If (Not String.IsNullOrWhiteSpace(If(isAcuseSolicitud, CancelacionInfo.AcuseCancelacionSolicitud, CancelacionInfo.AcuseCancelacionFinal))) Then
+                    Dim filePath As String = BAL.GetFile(CancelacionInfo.Id, If(isAcuseSolicitud, "AcuseCancelacionSolicitud", "AcuseCancelacionFinal"))
                     If (Not String.IsNullOrWhiteSpace(filePath) AndAlso File.Exists(filePath)) Then
                         Process.Start(filePath)
                         Return True
@@ -896,8 +897,8 @@ Public Class xCNR100011
                     Dim CancelacionInfo As CLS_FacturasCancelacion_Info = BAL.GetCancelacionInfo(uuid)
 
                     If (CancelacionInfo IsNot Nothing) Then
-                        If (Not String.IsNullOrWhiteSpace(CancelacionInfo.AcuseCancelacionFinal)) Then
-                            Dim filePath As String = BAL.GetFile(CancelacionInfo.Id, "AcuseCancelacionFinal")
+                        If (Not String.IsNullOrWhiteSpace(If(isAcuseSolicitud, CancelacionInfo.AcuseCancelacionSolicitud, CancelacionInfo.AcuseCancelacionFinal))) Then
+                            Dim filePath As String = BAL.GetFile(CancelacionInfo.Id, If(isAcuseSolicitud, "AcuseCancelacionSolicitud", "AcuseCancelacionFinal"))
                             If (Not String.IsNullOrWhiteSpace(filePath) AndAlso File.Exists(filePath)) Then
                                 Process.Start(filePath)
                             End If

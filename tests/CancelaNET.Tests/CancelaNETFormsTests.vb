@@ -148,6 +148,31 @@ Public Class CancelaNETFormsTests
         Assert.Equal(pending.OrderBy(Function(u) u), table.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("UUID"))).OrderBy(Function(u) u))
     End Sub
 
+    ''' <summary>CNR / xCNR100011: "Acuses de solicitud" fetches the stored request acuse to open, not the final one.</summary>
+    <Fact>
+    Public Sub CancellationHistoryOpensTheRequestAcuseOnTheRequestButton()
+        Dim uuid As String = Guid.NewGuid().ToString().ToUpperInvariant()
+        Dim bal As New Facturak.BusinessLayer.CLS_FacturasCancelacion_BAL()
+        Dim id As Integer = bal.Save(New Facturak.EntityObjects.CLS_FacturasCancelacion_Info With {.UUID = uuid, .RFCEmisor = Project.Rfc,
+                                     .RFCReceptor = "XAXX010101000", .FechaEmision = Today, .FechaSolicitud = Now, .Total = 100})
+        bal.SaveFile(id, $"AcuseSolicitudCancelacion_{uuid}.pdf", "AcuseCancelacionSolicitud", {1})
+        bal.SaveFile(id, $"AcuseEstatusFinal_{uuid}.pdf", "AcuseCancelacionFinal", {2})
+        Using dialogs As New Dialogs(DialogResult.OK), form As New xCNR100011()
+            form.Show()
+            Dim table As New DataTable()
+            table.Columns.Add("UUID")
+            table.Rows.Add(uuid)
+            Item(Of DevExpress.XtraGrid.GridControl)(form, "ComprobantesGridControl").DataSource = table
+            Dim view = Item(Of DevExpress.XtraGrid.Views.Grid.GridView)(form, "ComprobantesGridView")
+            view.FocusedRowHandle = 0
+            view.SelectRow(0)
+            Click(form, "AcuseSolicitudBarButtonItem")
+        End Using
+        ' The acuse to open is written to the temporary folder before the shell is asked to open it.
+        Assert.True(File.Exists(Path.Combine(Path.GetTempPath(), $"AcuseSolicitudCancelacion_{uuid}.pdf")))
+        Assert.False(File.Exists(Path.Combine(Path.GetTempPath(), $"AcuseEstatusFinal_{uuid}.pdf")))
+    End Sub
+
     ''' <summary>PCAN: a request whose issuer RFC is blank, not null, counts as one whose data is still to be filled.</summary>
     <Fact>
     Public Sub PendingListPcanCountsABlankFieldAsMissing()
