@@ -36,7 +36,15 @@ Public Class CLS_CatalogoSAT_DAL
     ''' </summary>
     ''' <returns>Integer</returns>
     Public Function SaveCatalog(ByVal BookName As String, ByVal tb As DataTable) As Integer
+        ' Without a caller's transaction the steps run in one of their own, so a failure after the
+        ' truncation rolls it back and the catalog keeps its rows.
+        Dim OwnConnections As PROCNASA.Clases.CLS_CHKConnections = Nothing
         Try
+            If PROCNASA.DataAccess.SqlHelper.CHKConnections Is Nothing Then
+                OwnConnections = New PROCNASA.Clases.CLS_CHKConnections()
+                OwnConnections.StartConnectionsAndTransactions()
+                PROCNASA.DataAccess.SqlHelper.CHKConnections = OwnConnections
+            End If
             'Obtener el nombre de la tabla encabezado del libro
             Dim sTableName As String = dbMaestraDAL.GetHeaderTableName(BookName)
             'Inicializar al Select para obtener la estructura del objeto
@@ -97,9 +105,11 @@ Public Class CLS_CatalogoSAT_DAL
                 InsertBulk(BookName, dtCatalogo)
                 UpdateBulk(BookName)
             End Using
+            If OwnConnections IsNot Nothing Then OwnConnections.CloseWithCommit()
             'Retornar Exito
             Return 1
         Catch ex As Exception
+            If OwnConnections IsNot Nothing Then OwnConnections.CloseWithRollBack()
             Dim msg As String = String.Format("Save {0}: {1}", BookName, ex.Message)
             Throw New Exception(String.Format("SaveCatalog: {0}", msg))
         End Try

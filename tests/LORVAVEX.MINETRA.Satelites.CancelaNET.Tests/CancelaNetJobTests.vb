@@ -55,6 +55,17 @@ Public Class TableCheckTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub ACatalogReloadThatFailsKeepsTheRowsTheCatalogHad()
+        Dim table = New LORVAVEX.MINETRA.Satelites.Facturak.Business.CLS_CFDIMotivoCancelacionBAL().GetData()
+        table.Columns.Add("ColumnaAjena")
+
+        Assert.ThrowsAny(Of Exception)(Function() New CLS_CatalogoSAT_BAL().SaveCatalog("MotivoCancelacion", table))
+
+        Dim header = New CLS_MAESTRA With {.ConnectionString = project.Book}.GetHeaderTableName("MotivoCancelacion")
+        Assert.Equal(4, project.Query($"SELECT * FROM [{header}]").Rows.Count)
+    End Sub
+
 End Class
 
 ''' <summary>CNDP (005's dispatcher) over two companies, each a project of Projects.sys with the AUDITANET data source.</summary>
