@@ -150,7 +150,6 @@ Namespace BusinessLayer
             ContAuto = 0
             EnviarUUID = String.Empty
             Try
-                Dim RFCAndUUID As New Dictionary(Of String, List(Of String))
                 Dim NewUUIDs As New List(Of String)
                 For Each CancelacionConfig As CancelacionConfigProjectsConfig In CancelacionConfigInfo.ProjectsConfig
                     ChangeConfig99Connection(CancelacionConfig.ProjectId)
@@ -160,7 +159,9 @@ Namespace BusinessLayer
                     Select Case TipoPendiente
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.Enviadas
                             'Nuevo Esquema Permite Mas de un Rfc
-                            CancelacionBAL.ConsultarRespuestasPendientesDeClientes(0, NewUUIDs, RFCAndUUID(CancelacionConfig.RFC), True, Nothing)
+                            ' Asks for the requests StartProcess indexed under this issuer RFC; a
+                            ' project with none indexed is skipped.
+                            If LoadedUUIDsDictionary.ContainsKey(CancelacionConfig.RFC) Then CancelacionBAL.ConsultarRespuestasPendientesDeClientes(0, NewUUIDs, LoadedUUIDsDictionary(CancelacionConfig.RFC), True, Nothing)
                         Case CLS_FacturasCancelacion_Info.eTipoCancelacion.Recibidas
                             CancelacionBAL.ConsultarRespuestasPendientesAProveedores(NewUUIDs, True)
                             If String.IsNullOrEmpty(CancelacionConfigInfo.GeneralConfig.DataSource) Then

@@ -276,6 +276,26 @@ Public Class CancelaNetJobTests
     End Sub
 
     <Fact>
+    Public Sub PendingSentRequestsAreAskedAtSat()
+        ReadyForCancellation(10)
+        Dim uuid As String = Guid.NewGuid().ToString().ToUpperInvariant()
+        project.AddCfdi(uuid, Project.Rfc, "CLI010101CCC", 1160, "Cancelable con aceptación")
+        Call New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_FacturasCancelacion_BAL().Save(New LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info With {
+            .UUID = uuid, .Tipo = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.RespuestaPendienteDeCliente,
+            .RFCEmisor = Project.Rfc, .EmisorRazonSocial = "Emisor de pruebas", .RFCReceptor = "CLI010101CCC", .ReceptorRazonSocial = "Cliente", .FechaEmision = Today,
+            .FechaSolicitud = Now, .FechaSolicitudCancelacion = Now, .Total = 1160, .EstatusCancelacion = LORVAVEX.MINETRA.Satelites.Facturak.CLS_ComprobanteInfo.eEstatusCancelacion.EnProceso})
+        Dim pending As New CLS_CancelacionesPendientes_BAL With {.TipoPendiente = LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.Enviadas}
+
+        Try
+            pending.StartProcess()
+        Finally
+            File.Delete(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CancelacionConfig_1.xml"))
+        End Try
+
+        Assert.Equal(1, pending.ResultadosCancelacionesPendientes.TotalPendientes)
+    End Sub
+
+    <Fact>
     Public Sub ServerOptionCncsaNotifiesTheCancelledInvoicesWithoutAcuse()
         Dim uuid As String = Guid.NewGuid().ToString().ToUpperInvariant()
         Call New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_FacturasCancelacion_BAL().Save(New LORVAVEX.MINETRA.Satelites.Facturak.EntityObjects.CLS_FacturasCancelacion_Info With {
