@@ -81,11 +81,13 @@ Public Class CLS_DashboardDefault_DAL
             btnInfo.MinetraOptionType = CLS_OptionTypeInfo.eMinetraElement.eMinetraProcess
             btnInfo.Enabled = True
 
-            Dim iconFoundPath = GetResourceIconPath(iconName, btnInfo.IconPath)
+            ' A path other than the stored one is a newly written icon file, which is uploaded.
+            Dim storedIconPath As String = btnInfo.IconPath
+            Dim iconFoundPath = GetResourceIconPath(iconName, storedIconPath)
             btnInfo.IconPath = iconFoundPath
 
             rslt = btnBL.Save(btnInfo)
-            If iconFoundPath <> btnInfo.IconPath Then btnBL.UploadIconImageFile(rslt, iconFoundPath, gUsuario.Iniciales)
+            If iconFoundPath <> storedIconPath Then btnBL.UploadIconImageFile(rslt, iconFoundPath, gUsuario.Iniciales)
 
             Return rslt
 

@@ -56,6 +56,11 @@ Public Class TableCheckTests
     End Sub
 
     <Fact>
+    Public Sub TableCheckStoresTheIconOfEveryDashboardButton()
+        Assert.Equal(16, project.Query("SELECT DISTINCT RecordId FROM dbFileAttach WHERE TableName = 'dbEfConf20Btn'").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub ACatalogReloadThatFailsKeepsTheRowsTheCatalogHad()
         Dim table = New LORVAVEX.MINETRA.Satelites.Facturak.Business.CLS_CFDIMotivoCancelacionBAL().GetData()
         table.Columns.Add("ColumnaAjena")
