@@ -285,7 +285,9 @@ Partial Public Class CancelacionForm
                     RFCReceptorProcesado = row("RFCReceptor".ToUpper()).ToString
                     ' RFCReceptorAnterior starts empty, so the first row with a non-empty receptor
                     ' always switches the connection. The business objects are recreated after the
-                    ' switch, so later calls go through the instances built for that receptor.
+                    ' switch, so later calls go through the instances built for that receptor. The
+                    ' receptor is recorded only after a successful switch, so a failed one is tried
+                    ' again on the next row of that receptor.
                     If RFCReceptorProcesado <> RFCReceptorAnterior Then
                         ChangeConfig99ConnectionByRFC(RFCReceptorProcesado)
                         Dim CFDIBAL As New CLS_ComprobanteBAL
@@ -295,6 +297,7 @@ Partial Public Class CancelacionForm
                         InstanceCancelacionCFDI(CancelacionCFDIBAL)
                         Dim gmaestraObservacionBAL As New CLS_gMaestraObservaciones_BAL
                         ConfigInfo = New CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
+                        RFCReceptorAnterior = RFCReceptorProcesado
 
                     End If
 
@@ -458,11 +461,6 @@ Partial Public Class CancelacionForm
                                                             .StepCustom = "SETROWMESSAGE",
                                                             .Obj = row,
                                                             .StrValue = ex.Message})
-
-                Finally
-                    ' The previous receptor is recorded even when the row failed. A later row of
-                    ' the same receptor reuses the objects built for the failed one.
-                    RFCReceptorAnterior = RFCReceptorProcesado
 
                 End Try
 
