@@ -384,7 +384,8 @@ Partial Public Class CancelacionCfdiForm
 
                     ' ChangeConfig99Connection rewrites the global CONFIG, so the business objects
                     ' below are recreated after every switch to be built while CONFIG points to
-                    ' the new project.
+                    ' the new project. The RFC is recorded only after a successful switch, so a
+                    ' failed one is tried again on the next row of that RFC.
                     If (TempLastRFCReceptor <> LastRFCReceptor) Then
 
                         ChangeConfig99ConnectionByRFC(TempLastRFCReceptor)
@@ -397,6 +398,7 @@ Partial Public Class CancelacionCfdiForm
                         gMaestraObservacionesBAL = New CLS_gMaestraObservaciones_BAL
                         GeneralConfigBAL = New CLS_GeneralConfigBAL
                         GeneralConfig = GeneralConfigBAL.LoadGeneralConfiguracion()
+                        LastRFCReceptor = TempLastRFCReceptor
 
                     End If
 
@@ -511,10 +513,6 @@ Partial Public Class CancelacionCfdiForm
                                        .StrValue = ex.Message
                                        })
 
-                Finally
-                    ' Set in Finally so the connection switch for an RFC is attempted only once,
-                    ' even when that row fails.
-                    LastRFCReceptor = TempLastRFCReceptor
                 End Try
 
             Next
