@@ -1522,7 +1522,8 @@ Public Class PendingCancellationsForm
 
                     ' LastConfigRFC starts empty, so the first row switches project unless its
                     ' RFCReceptor is also empty. In that case CancelacionBAL is still Nothing, and
-                    ' the row fails with the message of that error.
+                    ' the row fails with the message of that error. LastConfigRFC is set only after
+                    ' a successful switch, so a failed one is tried again on the next row.
                     If ProjectRFC <> LastConfigRFC Then
                         'Cargar la configuración
                         'Para ello, obtenemos el proyecto a trabajar
@@ -1536,6 +1537,7 @@ Public Class PendingCancellationsForm
                         MaestraObservacionesBAL = New CLS_gMaestraObservaciones_BAL
                         'Cargar configuración general para validar la generación de archivos
                         GeneralConfigInfo = New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
+                        LastConfigRFC = ProjectRFC
                     End If
 
                     ' The status is read again from the database rather than from the grid row,
@@ -1659,11 +1661,6 @@ Public Class PendingCancellationsForm
 
                 Catch ex As Exception
                     Callback.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "SETROWMESSAGE", .Obj = Rows(I), .StrValue = ex.Message})
-                Finally
-                    ' This is set even when the row failed. If the project switch itself threw,
-                    ' the following rows with the same RFC do not retry it and keep using whatever
-                    ' BAL instances are current.
-                    LastConfigRFC = ProjectRFC
                 End Try
             Next
 
