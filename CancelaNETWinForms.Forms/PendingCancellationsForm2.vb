@@ -1287,6 +1287,7 @@ Public Class PendingCancellationsForm2
                         InstanceCancelacionCFDI(CancelacionBAL)
                         Dim GMaestraObservacionesBAL As New LORVAVEX.MINETRA.Satelites.Facturak.Business.CLS_gMaestraObservaciones_BAL()
                         GeneralConfigInfo = New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
+                        LastRFCEmisor = CurrentRFCEmisor
                     End If
 
                     'Obtener si existe o no la factura
@@ -1369,8 +1370,6 @@ Public Class PendingCancellationsForm2
                     Callback.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "UPDATEROW", .Obj = ComprobanteRow, .StrValue = CancelacionWs, .IntValue = CInt(ComprobanteInfo.EstatusCancelacion)})
                 Catch ex As Exception
                     Callback.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "SETROWMESSAGE", .Obj = ComprobanteRow, .StrValue = ex.Message})
-                Finally
-                    LastRFCEmisor = CurrentRFCEmisor
                 End Try
             Next
 
