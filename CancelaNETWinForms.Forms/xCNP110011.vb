@@ -1383,6 +1383,7 @@ Public Class xCNP110011
                         InstanceCancelacionCFDI(CancelacionCFDI)
                         Dim gMaestraObservacionesBAL = New LORVAVEX.MINETRA.Satelites.Facturak.Business.CLS_gMaestraObservaciones_BAL()
                         GeneralConfig = (New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_GeneralConfigBAL()).LoadGeneralConfiguracion()
+                        LastRFCReceptor = CurRFCReceptor
                     End If
 
                     Dim FacturasCancelacionInfo As CLS_FacturasCancelacion_Info = ComprobanteBAL.GetCancelacionInfo(DataRow.Item("UUID".ToUpper).ToString)
@@ -1473,8 +1474,6 @@ Public Class xCNP110011
                     Callback.FireEvent(New PROCNASA.BackgroundTask.CLS_BackgroundResponseInfo() With {.StepCustom = "UPDATEROW", .Obj = DataRow, .StrValue = WarningMessage, .IntValue = FacturasCancelacionInfo.EstatusCancelacion})
                 Catch ex As Exception
                     Callback.FireEvent(New PROCNASA.BackgroundTask.CLS_BackgroundResponseInfo() With {.StepCustom = "SETROWMESSAGE", .Obj = DataRow, .StrValue = ex.Message})
-                Finally
-                    LastRFCReceptor = CurRFCReceptor
                 End Try
             Next
 
