@@ -1436,6 +1436,7 @@ Public Class xCNP110210
                         Dim gmaestraObservacionesBAL As New CLS_gMaestraObservaciones_BAL
 
                         GeneralConfigInfo = New CLS_GeneralConfigBAL().LoadGeneralConfiguracion
+                        LastProjectId = ProjectId
                     End If
 
 
@@ -1534,9 +1535,6 @@ Public Class xCNP110210
                     Callback.FireEvent(New PROCNASA.BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "UPDATEROW", .Obj = dataRowCancelacion, .StrValue = strMensaje, .IntValue = CancelacionInfo.EstatusCancelacion})
                 Catch ex As Exception
                     Callback.FireEvent(New PROCNASA.BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "SETROWMESSAGE", .Obj = dataRowCancelacion, .StrValue = ex.Message})
-                Finally
-
-                    LastProjectId = ProjectId
                 End Try
 
             Next
