@@ -1296,6 +1296,7 @@ Public Class xCNP110011
                         Dim Observaciones = New Business.CLS_gMaestraObservaciones_BAL
 
                         GeneralConfig = New CLS_GeneralConfigBAL().LoadGeneralConfiguracion()
+                        RFCReceptorAnterior = RFCReceptorAcutal
                     End If
 
                     Dim CancelacionInfo As CLS_FacturasCancelacion_Info = FacturasCancelacionBAL.GetCancelacionInfo(dr("UUID".ToUpper()).ToString())
@@ -1381,8 +1382,6 @@ Public Class xCNP110011
                                                                             .Obj = dr,
                                                                             .StrValue = ex.Message
                                                                            })
-                Finally
-                    RFCReceptorAnterior = RFCReceptorAcutal
                 End Try
 
             Next
