@@ -1145,6 +1145,7 @@ Public Class xCNP110210
                         InstanceCancelacionCFDI(BALCancelacionesCFDI)
                         BALObservaciones = New LORVAVEX.MINETRA.Satelites.Facturak.Business.CLS_gMaestraObservaciones_BAL
                         GeneralConfig = (New CLS_GeneralConfigBAL).LoadGeneralConfiguracion()
+                        PreviusRFCReceptor = CurrentRFCReceptor
                     End If
 
 
@@ -1225,8 +1226,6 @@ Public Class xCNP110210
                     Callback.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "UPDATEROW", .Obj = row, .StrValue = msgError, .IntValue = CancelacionInfo.EstatusCancelacion})
                 Catch ex As Exception
                     Callback.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "SETROWMESSAGE", .Obj = row, .StrValue = ex.Message})
-                Finally
-                    PreviusRFCReceptor = CurrentRFCReceptor
                 End Try
             Next
             Callback.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "PROGRESS", .MssgGral = "Proceso finalizado", .MssgDet = String.Format("Respondidos {0} de {1}", contador, SelectedRows.Count), .IntValue = 100})
