@@ -1238,6 +1238,7 @@ Public Class PendingCancelationsForm
                         Dim GMaestraObservacionesBal As New LORVAVEX.MINETRA.Satelites.Facturak.Business.CLS_gMaestraObservaciones_BAL
                         Dim generalConfigBal As New LORVAVEX.MINETRA.Satelites.Facturak.BusinessLayer.CLS_GeneralConfigBAL
                         generalConfig = generalConfigBal.LoadGeneralConfiguracion
+                        RFCReceptorAntes = RFCReceptor
                     End If
 
                     Dim Pendiente As CLS_FacturasCancelacion_Info = BALPendiente.GetCancelacionInfo(row("UUID".ToUpper).ToString)
@@ -1334,10 +1335,6 @@ Public Class PendingCancelationsForm
 
                 Catch ex2 As Exception
                     Me.Callback.FireEvent(New CLS_BackgroundResponseInfo() With {.StepCustom = "SETROWMESSAGE", .Obj = row, .StrValue = ex2.Message})
-                Finally
-                    ' Runs even when the row failed, so the next row with the same receptor skips
-                    ' the set-up block.
-                    RFCReceptorAntes = RFCReceptor
                 End Try
             Next
 
