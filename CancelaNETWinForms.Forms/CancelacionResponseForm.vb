@@ -103,18 +103,18 @@ Public Class CancelacionResponseForm
     Private Sub AplicarSimpleButton_Click(sender As Object, e As EventArgs) Handles AplicarSimpleButton.Click
         Try
 
-            ' Only the reason is required. Both e-mail boxes may be empty and are still
-            ' copied.
+            ' Only the reason is required. Both e-mail boxes may be empty; an empty supplier
+            ' box keeps each row's supplier e-mail.
             If String.IsNullOrWhiteSpace(MotivoTextBox.Text) Then
                 Throw New Exception("Debe Ingresar un motivo de cancelación")
             End If
 
 
-            ' Overwrites every row, including supplier e-mails filled in from supplier records
-            ' and any edits made in the grid. An empty box blanks that field on all rows.
+            ' Overwrites every row, including any edits made in the grid, except that a blank
+            ' supplier box keeps the e-mail loaded from the supplier records or edited there.
             For Each row As DataRow In dtSolicitudes.Rows
                 row("CorreoInterno") = EmailTextEdit.Text
-                row("EmailEmisor") = CorreosProveedoresTextEdit.Text
+                If Not String.IsNullOrWhiteSpace(CorreosProveedoresTextEdit.Text) Then row("EmailEmisor") = CorreosProveedoresTextEdit.Text
                 row("MotivoCancelacion") = MotivoTextBox.Text
             Next
 
