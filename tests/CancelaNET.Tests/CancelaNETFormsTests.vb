@@ -186,6 +186,37 @@ Public Class CancelaNETFormsTests
         End Using
     End Sub
 
+    ''' <summary>PCANA / PendingCancellationsForm: after a request of the company, no selected request of a receiver outside the configuration is answered.</summary>
+    <Fact>
+    Public Sub PcanaAnswersNoRequestOfAReceiverOutsideTheConfiguration()
+        Dim tipo = Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.CancelacionesAProveedores
+        Using answering As New BookedProject(), dialogs As New Dialogs(DialogResult.Yes)
+            answering.SetDocument("eFact_CompanyInfo", "Rfc", Project.Rfc, "RazonSocial", "Empresa de pruebas")
+            answering.SetDocument("eFact_GeneralConfig", "CFDIEnProduccion", False, "CFDVersion", CInt(CLS_GeneralConfigInfo.eCFDVersion.Version_4_0_CFDI_PAC_2022), "PSECFDI", 0)
+            ' The user sees every request (classification DEFAULT).
+            Dim clasificaciones As New CLS_ClasificacionUsuario_BAL()
+            Call New LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.CLS_Book With {.ConnectionString = answering.Book}.CreateBook(clasificaciones.GetBookStructure("CancelaNet"))
+            clasificaciones.Save(New CLS_ClasificacionUsuario_Info With {.Clave = "DEFAULT", .Clasificacion = "DEFAULT",
+                                 .Usuarios = New List(Of CLS_ClasificacionUsuario_Info.DetailsInfo) From {New CLS_ClasificacionUsuario_Info.DetailsInfo With {.Usuario_ = LORVAVEX.PROCNASA.GLOBAL.gUsuario.Iniciales}}})
+            For Each receptor In {Project.Rfc, "ZZZ010101ZZ1", "ZZZ010101ZZ1"}
+                Call New Facturak.BusinessLayer.CLS_FacturasCancelacion_BAL().Save(New Facturak.EntityObjects.CLS_FacturasCancelacion_Info With {.UUID = Guid.NewGuid().ToString().ToUpperInvariant(),
+                     .Tipo = tipo, .RFCEmisor = "PRO010101BBB", .RFCReceptor = receptor, .FechaEmision = Today, .FechaSolicitud = Now, .Total = 100, .EstatusCancelacion = Facturak.CLS_ComprobanteInfo.eEstatusCancelacion.EnProceso})
+            Next
+            Using form As New PendingCancellationsForm With {.TipoPendiente = tipo}
+                form.Show()
+                Assert.Equal(3, LoadedTable(Item(Of DevExpress.XtraGrid.GridControl)(form, "FacturasGridControl"), dialogs).Rows.Count)
+                Item(Of DevExpress.XtraGrid.Views.Grid.GridView)(form, "FacturasGridView").SelectAll()
+                Click(form, "RechazarCancelacionBarButtonItem")
+                Dim until As Date = Now.AddSeconds(30)
+                While Now < until AndAlso Not dialogs.All.Contains("Respondidos")
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(20)
+                End While
+            End Using
+            Assert.Contains("Respondidos 1 de 3", dialogs.All)
+        End Using
+    End Sub
+
     ''' <summary>
     ''' CNAA / CancelacionCfdiForm: a supplier's request received through the PAC is listed; answered
     ''' through CLS_Cancelacion_BAL (as the answer form hands its rows over) it reaches the PAC with
