@@ -217,6 +217,30 @@ Public Class CancelaNETFormsTests
         End Using
     End Sub
 
+    ''' <summary>CancelacionResponseForm (the answer form of CNAA): Aplicar with only a reason keeps on the rows the e-mail of the supplier's record.</summary>
+    <Fact>
+    Public Sub AnswerFormApplyingOnlyAReasonKeepsTheSupplierEmail()
+        Const Proveedor As String = "PRO030303DDD"
+        Dim supplier As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_SupplierBAL()
+        Dim books As New LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.CLS_Book With {.ConnectionString = project.Book}
+        If Not books.ChkifBookExists("eFact_Supplier") Then books.CreateBook(supplier.GetBookStructure("CancelaNet"))
+        project.SetDocument("eFact_Supplier", "Rfc", Proveedor, "RazonSocial", "Proveedor", "Email", "proveedor@correo.example")
+        Dim uuid As String = Guid.NewGuid().ToString().ToUpperInvariant()
+        Call New Facturak.BusinessLayer.CLS_FacturasCancelacion_BAL().Save(New Facturak.EntityObjects.CLS_FacturasCancelacion_Info With {.UUID = uuid,
+             .Tipo = Facturak.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.Recibidas, .RFCEmisor = Proveedor, .RFCReceptor = Project.Rfc,
+             .FechaEmision = Today, .FechaSolicitud = Now, .Total = 100, .EstatusCancelacion = Facturak.CLS_ComprobanteInfo.eEstatusCancelacion.EnProceso})
+        Using dialogs As New Dialogs(DialogResult.OK)
+            Using form As New CancelacionResponseForm With {.UUIDs = New List(Of String) From {uuid}}
+                form.Show()
+                Dim table = LoadedTable(Item(Of DevExpress.XtraGrid.GridControl)(form, "SolicitudesGridControl"), dialogs)
+                Item(Of TextBox)(form, "MotivoTextBox").Text = "Factura duplicada"
+                Item(Of DevExpress.XtraEditors.SimpleButton)(form, "AplicarSimpleButton").PerformClick()
+                Assert.Equal("proveedor@correo.example", CStr(table.Rows(0)("EmailEmisor")))
+                Assert.Equal("Factura duplicada", CStr(table.Rows(0)("MotivoCancelacion")))
+            End Using
+        End Using
+    End Sub
+
     ''' <summary>
     ''' CNAA / CancelacionCfdiForm: a supplier's request received through the PAC is listed; answered
     ''' through CLS_Cancelacion_BAL (as the answer form hands its rows over) it reaches the PAC with
