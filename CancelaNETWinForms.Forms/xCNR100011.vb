@@ -123,6 +123,8 @@ Public Class xCNR100011
             End If
 
         Catch ex As Exception
+            ' A failed search also points CONFIG back at the starting project.
+            ChangeConfig99Connection(ProjectCode)
             ' Only the message is kept, prefixed with the method name; the original exception is
             ' not attached.
             Throw New Exception(String.Format("CargarDatos: {0}", ex.Message))
@@ -636,6 +638,8 @@ Public Class xCNR100011
                 End If
 
                 ' Works on the focused row, not on the checked rows counted above.
+                ' The row's acuse is looked up in its own project; Finally points CONFIG back.
+                ChangeConfig99ConnectionByRFC(CType(ComprobantesGridView.GetRowCellValue(ComprobantesGridView.FocusedRowHandle, If(TipoComprobante = 0, "RFCEmisor", "RFCReceptor")), String))
                 If (Not OpenFile(CType(ComprobantesGridView.GetRowCellValue(ComprobantesGridView.FocusedRowHandle, "UUID"), String), True)) Then
 
                     Dim BAL As New CLS_FacturasCancelacion_BAL
@@ -674,6 +678,7 @@ Public Class xCNR100011
         Finally
             bEnableEvents = True
             Me.Cursor = Cursors.Default
+            ChangeConfig99Connection(ProjectCode)
         End Try
     End Sub
 
@@ -833,10 +838,14 @@ Public Class xCNR100011
     Private Sub OnFinishedView(sender As Object, e As EventArgs)
         Try
             CloseSplash()
+            ' The download saved the acuse in the row's project; Finally points CONFIG back.
+            ChangeConfig99ConnectionByRFC(CType(ComprobantesGridView.GetRowCellValue(ComprobantesGridView.FocusedRowHandle, If(TipoComprobante = 0, "RFCEmisor", "RFCReceptor")), String))
             OpenFile(CType(ComprobantesGridView.GetRowCellValue(ComprobantesGridView.FocusedRowHandle, "UUID"), String), False)
             MessageBox.Show("Finalizado Correctamente", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
             MessageBox.Show(String.Format("OnFinished: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        Finally
+            ChangeConfig99Connection(ProjectCode)
         End Try
     End Sub
 
@@ -890,6 +899,8 @@ Public Class xCNR100011
                     Exit Try
                 End If
 
+                ' The row's acuse is looked up in its own project; Finally points CONFIG back.
+                ChangeConfig99ConnectionByRFC(CType(ComprobantesGridView.GetRowCellValue(ComprobantesGridView.FocusedRowHandle, If(TipoComprobante = 0, "RFCEmisor", "RFCReceptor")), String))
                 If (Not OpenFile(CType(ComprobantesGridView.GetRowCellValue(ComprobantesGridView.FocusedRowHandle, "UUID"), String), True)) Then
 
                     Dim BAL As New CLS_FacturasCancelacion_BAL
@@ -925,6 +936,7 @@ Public Class xCNR100011
         Finally
             bEnableEvents = True
             Me.Cursor = Cursors.Default
+            ChangeConfig99Connection(ProjectCode)
         End Try
     End Sub
 
@@ -1033,6 +1045,8 @@ Public Class xCNR100011
                 MessageBox.Show(String.Format("StatusBarButtonItem_ItemClick: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Finally
                 bEnableEvents = True
+                ' Points CONFIG back at the starting project after the row's switch.
+                ChangeConfig99Connection(ProjectCode)
             End Try
         End If
     End Sub

@@ -161,7 +161,8 @@ Public Class CancelaNETFormsTests
             form.Show()
             Dim table As New DataTable()
             table.Columns.Add("UUID")
-            table.Rows.Add(uuid)
+            table.Columns.Add("RFCEmisor")
+            table.Rows.Add(uuid, Project.Rfc)
             Item(Of DevExpress.XtraGrid.GridControl)(form, "ComprobantesGridControl").DataSource = table
             Dim view = Item(Of DevExpress.XtraGrid.Views.Grid.GridView)(form, "ComprobantesGridView")
             view.FocusedRowHandle = 0
@@ -171,6 +172,69 @@ Public Class CancelaNETFormsTests
         ' The acuse to open is written to the temporary folder before the shell is asked to open it.
         Assert.True(File.Exists(Path.Combine(Path.GetTempPath(), $"AcuseSolicitudCancelacion_{uuid}.pdf")))
         Assert.False(File.Exists(Path.Combine(Path.GetTempPath(), $"AcuseEstatusFinal_{uuid}.pdf")))
+    End Sub
+
+    ''' <summary>CNR / xCNR100011 with a second company first in the configuration: a search whose status query fails, and the status and acuse of that company's row, each use its project and leave CONFIG on the starting one.</summary>
+    <Fact>
+    Public Sub CancellationHistoryWorksOnARowOfAnotherCompanyAndComesBackToTheStartingProject()
+        Const otherRfc As String = "OTR010101AB1"
+        Dim projectsFile As String = New LORVAVEX.MINETRA.CoreFoundation.Chk_Net.BusinessLayer.CLS_Project().FilePath
+        Dim configFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CancelacionConfig_1.xml")
+        Dim uuid As String = Guid.NewGuid().ToString().ToUpperInvariant()
+        Dim describe = Function(id As Integer)
+                           Dim c = LORVAVEX.PROCNASA.GLOBAL.CONFIG
+                           Return New LORVAVEX.MINETRA.CoreFoundation.CHK_NET.EntityObjects.CLS_ProjectInfo With {.Id = id, .ConfigurationName = "Empresa " & id,
+                               .EbookServer = c.Server, .EbookUser = c.Username, .EbookPassword = c.Password, .EbookDatabase = c.DbSystem,
+                               .EstuderServer = c.Server, .EstuderUser = c.Username, .EstuderPassword = c.Password, .EstuderDatabase = c.DbEstuder,
+                               .PasswordServer = c.Server, .PasswordUser = c.Username, .PasswordPassword = c.Password, .PasswordDatabase = c.DbPass}
+                       End Function
+        Using other As New BookedProject(), dialogs As New Dialogs(DialogResult.OK)
+            other.SetDocument("eFact_CompanyInfo", "Rfc", otherRfc, "RazonSocial", "Otra empresa")
+            Dim bal As New Facturak.BusinessLayer.CLS_FacturasCancelacion_BAL()
+            Dim id As Integer = bal.Save(New Facturak.EntityObjects.CLS_FacturasCancelacion_Info With {.UUID = uuid, .RFCEmisor = otherRfc,
+                                         .RFCReceptor = "XAXX010101000", .FechaEmision = Today, .FechaSolicitud = Now, .Total = 100})
+            bal.SaveFile(id, $"AcuseEstatusFinal_{uuid}.pdf", "AcuseCancelacionFinal", {2})
+            Dim projects = New List(Of LORVAVEX.MINETRA.CoreFoundation.CHK_NET.EntityObjects.CLS_ProjectInfo) From {describe(2)}
+            project.Activate()
+            project.SetDocument("eFact_CompanyInfo", "Rfc", Project.Rfc, "RazonSocial", "Empresa de pruebas")
+            projects.Add(describe(1))
+            Using stream = File.Create(projectsFile)
+                Call New Xml.Serialization.XmlSerializer(projects.GetType(), New Xml.Serialization.XmlRootAttribute("Projects")).Serialize(stream, projects)
+            End Using
+            Dim settings As New CLS_CancelacionConfig_Info
+            settings.ProjectsConfig.Add(New CancelacionConfigProjectsConfig With {.ProjectId = 2, .RFC = otherRfc})
+            settings.ProjectsConfig.Add(New CancelacionConfigProjectsConfig With {.ProjectId = 1, .RFC = Project.Rfc})
+            settings.SaveToFile("CancelacionConfig_1.xml")
+            Try
+                Using form As New xCNR100011()
+                    form.Show()
+                    ' The search needs the status of the new row, and the status service does not answer.
+                    Dim statusUrl As String = Environment.GetEnvironmentVariable("SatCfdiStatusUrl")
+                    Environment.SetEnvironmentVariable("SatCfdiStatusUrl", "http://127.0.0.1:1/ConsultaCFDIService.svc")
+                    Item(Of DevExpress.XtraEditors.SimpleButton)(form, "SearchSimpleButton").PerformClick()
+                    Environment.SetEnvironmentVariable("SatCfdiStatusUrl", statusUrl)
+                    Assert.Contains("CargarDatos", dialogs.All)
+                    Assert.Equal("1", LORVAVEX.PROCNASA.GLOBAL.CONFIG.ProjectCode)
+
+                    Item(Of DevExpress.XtraEditors.SimpleButton)(form, "SearchSimpleButton").PerformClick()
+                    Dim view = Item(Of DevExpress.XtraGrid.Views.Grid.GridView)(form, "ComprobantesGridView")
+                    Dim row As Integer = Enumerable.Range(0, view.DataRowCount).First(Function(h) CStr(view.GetRowCellValue(h, "UUID")) = uuid)
+                    view.FocusedRowHandle = row
+                    view.SelectRow(row)
+                    Click(form, "StatusBarButtonItem")
+                    Assert.Contains("Estado: No Encontrado", dialogs.All)
+                    Assert.Equal("1", LORVAVEX.PROCNASA.GLOBAL.CONFIG.ProjectCode)
+
+                    view.SelectRow(row)
+                    Click(form, "AcuseCancelacionBarButtonItem")
+                    Assert.True(File.Exists(Path.Combine(Path.GetTempPath(), $"AcuseEstatusFinal_{uuid}.pdf")), dialogs.All)
+                    Assert.Equal("1", LORVAVEX.PROCNASA.GLOBAL.CONFIG.ProjectCode)
+                End Using
+            Finally
+                File.Delete(projectsFile)
+                File.Delete(configFile)
+            End Try
+        End Using
     End Sub
 
     ''' <summary>PCAN: a request whose issuer RFC is blank, not null, counts as one whose data is still to be filled.</summary>
