@@ -804,9 +804,8 @@ Public Class CLS_SATCancelados
             If AcusesDescargados Is Nothing Then
                 AcusesDescargados = New List(Of CLS_FacturasCancelacion_Info)
             End If
-            ' The list is cleared on every call, so after a run it holds only the rows saved by
-            ' the last results page or UUID searched.
-            AcusesDescargados.Clear()
+            ' The list is not cleared here, so after a run it holds the rows saved by every
+            ' results page and UUID searched.
             Dim Tbody As HtmlElement = HideWebBrowser.Document.GetElementById(Controls.FacturasEmitidas.ResultadosCFDITable)?.GetElementsByTagName("tbody")?.Item(0)
             If Tbody Is Nothing OrElse Tbody.Children.Count <= 0 Then
                 Return
@@ -814,7 +813,8 @@ Public Class CLS_SATCancelados
             If String.IsNullOrWhiteSpace(DownloadPath) Then
                 DownloadPath = $"{Environment.CurrentDirectory}\\Temp"
             End If
-            Dim CancelacionBAL As New CLS_FacturasCancelacion_BAL()
+            ' Saved in the project this run was created for, as the FIEL was read.
+            Dim CancelacionBAL As New CLS_FacturasCancelacion_BAL() With {.ConnectionString = ConnectionString}
             Dim CancellationMotives As DataTable = New CLS_CFDIMotivoCancelacionBAL().GetSimpleHelpTable()
             For i = 0 To Tbody.Children.Count - 1
                 ' The header row's first cell reads "Acciones". Every other row is one invoice.
