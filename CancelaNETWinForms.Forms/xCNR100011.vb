@@ -708,6 +708,9 @@ Public Class xCNR100011
                         SetMessageToSplash("Por favor, espere un momento...", "Guardado acuse")
                         If Not ComprobantesGridView.IsGroupRow(i) Then
                             Dim uuid As String = CType(ComprobantesGridView.GetRowCellValue(i, "UUID"), String)
+                            ' Each row's acuses are looked up in its own project.
+                            ChangeConfig99ConnectionByRFC(CType(ComprobantesGridView.GetRowCellValue(i, If(TipoComprobante = 0, "RFCEmisor", "RFCReceptor")), String))
+                            BAL.ConnectionString = CONFIG.SystemConnectionString
                             Dim Cancelacion As CLS_FacturasCancelacion_Info = BAL.GetCancelacionInfo(uuid)
                             If (Cancelacion IsNot Nothing) Then
                                 If (Not String.IsNullOrWhiteSpace(Cancelacion.AcuseCancelacionSolicitud)) Then
@@ -728,6 +731,8 @@ Public Class xCNR100011
                             listUUID.Add(uuid)
                         End If
                     Next
+                    ' The download below runs under the starting project.
+                    ChangeConfig99Connection(ProjectCode)
 
                     ' A download is started only for rows whose acuses were not all on disk.
                     If (listUUID IsNot Nothing AndAlso listUUID.Count > 0) Then
@@ -753,6 +758,7 @@ Public Class xCNR100011
         Finally
             bEnableEvents = True
             Me.Cursor = Cursors.Default
+            ChangeConfig99Connection(ProjectCode)
             ' CloseSplash does nothing when no splash exists, so this also covers the paths that
             ' never showed one.
             CloseSplash()
