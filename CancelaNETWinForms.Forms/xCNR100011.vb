@@ -703,14 +703,20 @@ Public Class xCNR100011
                 If (dialog.ShowDialog() = DialogResult.OK) Then
                     Dim listUUID As New List(Of String)
                     Dim BAL As New CLS_FacturasCancelacion_BAL
+                    Dim lastRFC As String = Nothing
 
                     For Each i As Integer In ComprobantesGridView.GetSelectedRows
                         SetMessageToSplash("Por favor, espere un momento...", "Guardado acuse")
                         If Not ComprobantesGridView.IsGroupRow(i) Then
                             Dim uuid As String = CType(ComprobantesGridView.GetRowCellValue(i, "UUID"), String)
-                            ' Each row's acuses are looked up in its own project.
-                            ChangeConfig99ConnectionByRFC(CType(ComprobantesGridView.GetRowCellValue(i, If(TipoComprobante = 0, "RFCEmisor", "RFCReceptor")), String))
-                            BAL.ConnectionString = CONFIG.SystemConnectionString
+                            ' Each row's acuses are looked up in its own project, switched to only
+                            ' when the company changes from the previous row.
+                            Dim RFC As String = CType(ComprobantesGridView.GetRowCellValue(i, If(TipoComprobante = 0, "RFCEmisor", "RFCReceptor")), String)
+                            If lastRFC Is Nothing OrElse RFC <> lastRFC Then
+                                ChangeConfig99ConnectionByRFC(RFC)
+                                BAL.ConnectionString = CONFIG.SystemConnectionString
+                                lastRFC = RFC
+                            End If
                             Dim Cancelacion As CLS_FacturasCancelacion_Info = BAL.GetCancelacionInfo(uuid)
                             If (Cancelacion IsNot Nothing) Then
                                 If (Not String.IsNullOrWhiteSpace(Cancelacion.AcuseCancelacionSolicitud)) Then
@@ -754,11 +760,12 @@ Public Class xCNR100011
             End If
 
         Catch ex As Exception
+            ' A failure inside the loop skips the switch back after it.
+            ChangeConfig99Connection(ProjectCode)
             MessageBox.Show(String.Format("SaveAcuseBarButtonItem_ItemClick:{0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Finally
             bEnableEvents = True
             Me.Cursor = Cursors.Default
-            ChangeConfig99Connection(ProjectCode)
             ' CloseSplash does nothing when no splash exists, so this also covers the paths that
             ' never showed one.
             CloseSplash()
